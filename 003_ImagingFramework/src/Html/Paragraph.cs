@@ -1,0 +1,15 @@
+namespace Imaging.Framework.Html
+{
+    //------------------------------------------------------------------------------
+    internal class Paragraph : BlockElement
+    {
+        public override bool LoadBitmap(string tag)
+        {
+            return false;
+        }
+        public override string TagName
+        {
+            get { return "p"; }
+        }
+    }
+}
