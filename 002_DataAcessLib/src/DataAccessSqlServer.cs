@@ -1,7 +1,7 @@
 using System;
 using System.Linq;
 using System.Data;
-using Microsoft.Data.SqlClient;
+using System.Data.SqlClient;
 using System.Threading.Tasks;
 
 namespace DataAcessLib
