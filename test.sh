@@ -1,0 +1,7 @@
+#!/usr/bin/env bash
+# Builds every project and runs every test project (net48 ones under Mono and Xvfb).
+set -euo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all LANG=en_GB.UTF-8 DOTNET_CLI_TELEMETRY_OPTOUT=1
+dotnet build EnterpriseApplications.sln -nologo -v q
+xvfb-run -a dotnet test EnterpriseApplications.sln --no-build -nologo
