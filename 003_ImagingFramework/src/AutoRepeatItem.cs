@@ -75,7 +75,7 @@ namespace Imaging.Framework
 
 		#region overrides
 
-		public override void OnMouseDown(MouseEventArgs e)
+		public override void OnMouseDown2(MouseEventArgs e)
 		{
 			if (e.Button == MouseButtons.Left)
 			{
@@ -85,17 +85,17 @@ namespace Imaging.Framework
 				// The first click fires at once and repeats start only once the delay has passed.
 				StartTimer();
 			}
-			base.OnMouseDown(e);
+			base.OnMouseDown2(e);
 		}
-		public override void OnMouseUp(MouseEventArgs e)
+		public override void OnMouseUp2(MouseEventArgs e)
 		{
 			if (e.Button == MouseButtons.Left)
 			{
 				StopTimer();
 			}
-			base.OnMouseUp(e);
+			base.OnMouseUp2(e);
 		}
-		public override void OnActivate(EventArgs e)
+		public override void OnActivated(EventArgs e)
 		{
 			if (_pressDelay > 0)
 			{
@@ -103,12 +103,12 @@ namespace Imaging.Framework
 				_startTime = DateTime.UtcNow;
 				StartTimer();
 			}
-			base.OnActivate(e);
+			base.OnActivated(e);
 		}
-		public override void OnDeactivate(EventArgs e)
+		public override void OnDeactivated(EventArgs e)
 		{
 			StopTimer();
-			base.OnDeactivate(e);
+			base.OnDeactivated(e);
 		}
 		#endregion
 

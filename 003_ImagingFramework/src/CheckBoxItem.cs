@@ -145,22 +145,22 @@ namespace Imaging.Framework
 			}
 			return GetThemedGlyph(state);
 		}
-		public override void OnRefreshState(EventArgs e)
+		public override void OnMouseLeave2(EventArgs e)
 		{
 			SetPressed(Checked);
 		}
-		public override void OnMouseUp(MouseEventArgs e)
+		public override void OnMouseUp2(MouseEventArgs e)
 		{
 			if (IsPressed && e.Button == MouseButtons.Left)
 			{
 				OnClick();
 			}
 		}
-		public override void OnLeave(EventArgs e)
+		public override void OnLeave2(EventArgs e)
 		{
 			SetSelected(false);
 		}
-		public override void OnKeyUp(KeyEventArgs e)
+		public override void OnKeyUp2(KeyEventArgs e)
 		{
 			if (e.KeyCode == Keys.Space && !e.Handled)
 			{
@@ -172,7 +172,7 @@ namespace Imaging.Framework
 				SetSelected(false);
 				e.Handled = true;
 			}
-			base.OnKeyUp(e);
+			base.OnKeyUp2(e);
 		}
 		/// <summary>
 		/// Clicking toggles between checked and unchecked, so an indeterminate item becomes
@@ -193,14 +193,14 @@ namespace Imaging.Framework
 			}
 			RefreshGlyph();
 		}
-		protected override void OnFlagsChanged(ElementFlags flags)
+		protected override void OnStateChanged(ElementFlags flags)
 		{
-			base.OnFlagsChanged(flags);
+			base.OnStateChanged(flags);
 			RefreshGlyph();
 		}
-		public override void OnMouseClick(MouseEventArgs e)
+		public override void OnMouseDown2(MouseEventArgs e)
 		{
-			base.OnMouseClick(e);
+			base.OnMouseDown2(e);
 			RefreshGlyph();
 		}
 		#endregion

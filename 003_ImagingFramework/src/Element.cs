@@ -531,7 +531,7 @@ namespace Imaging.Framework
 		{
 			TextStyle style = this.Container;
 			Thickness padding = style.Padding;
-			return padding.Horizontal + style.Border.Horizontal + style.Margin.Horizontal + TextStyle.ResolveFontHeight(this);
+			return padding.DoubleHorizontal + style.Border.DoubleHorizontal + style.Margin.DoubleHorizontal + TextStyle.ResolveFontHeight(this);
 		}
 
 		public virtual LayoutKind GetLayoutKind()
@@ -986,10 +986,10 @@ namespace Imaging.Framework
 		}
 
 		/// <summary>
-		/// Searches depth first and returns the first MnemonicTarget ancestor of a shown text value
+		/// Searches depth first and returns the first SplitButton ancestor of a shown text value
 		/// whose mnemonic matches. Hidden or disabled branches are skipped whole.
 		/// </summary>
-		public static MnemonicTarget FindMnemonicTarget(Element e, Char charCode)
+		public static SplitButton FindMnemonicTarget(Element e, Char charCode)
 		{
 			if (!e.AreAncestorsEnabled || !e.IsShown)
 				return null;
@@ -1000,7 +1000,7 @@ namespace Imaging.Framework
 				String s = valueElement.GetValue() as String;
 				if (s != null && Control.IsMnemonic(charCode, s))
 				{
-					MnemonicTarget result = valueElement.FindAncestor(typeof(MnemonicTarget)) as MnemonicTarget;
+					SplitButton result = valueElement.FindAncestor(typeof(SplitButton)) as SplitButton;
 					if (result != null)
 					{
 						return result;
@@ -1011,7 +1011,7 @@ namespace Imaging.Framework
 			{
 				foreach (Element child in e.Children)
 				{
-					MnemonicTarget result = FindMnemonicTarget(child, charCode);
+					SplitButton result = FindMnemonicTarget(child, charCode);
 					if (result != null)
 					{
 						return result;
@@ -1089,6 +1089,7 @@ namespace Imaging.Framework
 			Handled = 1 << 11, // 0x00000800
 			Locked = 1 << 12, // 0x00001000
 			LayoutPending = 1 << 13, // 0x00002000
+			Horizontal = 1 << 14, // 0x00004000
 		}
 	}
 }

@@ -32,7 +32,7 @@ namespace Imaging.Framework
         internal void UpdateFade(Element shape)
         {
             // only track elements shown in this view
-            if (shape == null || shape.Host == null || shape.Host.FadeManager == null || shape.GetControl() != _view) return;
+            if (shape == null || shape.Host == null || shape.Host.HoverStyle == null || shape.GetControl() != _view) return;
 
             // create collection if needed
             if (_shapes == null)
@@ -134,7 +134,7 @@ namespace Imaging.Framework
                 _shape = shape;
                 // Per-tick decrement, e.g. a 200 ms duration gives 20/200 = 0.1, about ten ticks
                 // from full to clear; zero or no host means one step.
-                _opacityStep = (shape.Host != null && shape.Host.FadeDuration > 0) ? TimerInterval / (double)shape.Host.FadeDuration : 1.0;
+                _opacityStep = (shape.Host != null && shape.Host.Opacity > 0) ? TimerInterval / (double)shape.Host.Opacity : 1.0;
 
                 // enable double buffering to avoid flickering
                 SetStyle(
@@ -159,7 +159,7 @@ namespace Imaging.Framework
                 // The region starts from the element outline inside its border, then child-control
                 // rectangles are added so overlapping children are covered.
                 rc = shape.Container.Border.Deflate(rc);
-                using (GraphicsPath pth = shape.Container.GetOutlinePath(rc))
+                using (GraphicsPath pth = shape.Container.CreateOutlinePath(rc))
                 {
                     // merge with shapes on top
                     foreach (Control c in shape.GetControl().Controls)
@@ -214,7 +214,7 @@ namespace Imaging.Framework
                 }
 
                 // update transparency
-                if (_shape.IsPressed && _shape.Host != null && _shape.Host.PressedElement != null)
+                if (_shape.IsPressed && _shape.Host != null && _shape.Host.PressedStyle != null)
                 {
                     // while pressed, hide the overlay at once
                     SetFadeOpacity(0);
@@ -317,12 +317,12 @@ namespace Imaging.Framework
                 g.TranslateTransform(rc.X, rc.Y);
 
                 // paint the object with its hot tracking state inverted
-                bool ht = _shape.HasFlag(Element.ElementFlags.HotTracked);
+                bool ht = _shape.HasFlag(Element.ElementFlags.Selected);
                 // Drawn with the opposite hot-track state, then the flag is put back, so the
                 // overlay shows the old look fading into the new one.
-                _shape.SetFlag(Element.ElementFlags.HotTracked, !ht);
+                _shape.SetFlag(Element.ElementFlags.Selected, !ht);
                 _shape.Paint(g, new Rectangle(Point.Empty, _shape.Size));
-                _shape.SetFlag(Element.ElementFlags.HotTracked, ht);
+                _shape.SetFlag(Element.ElementFlags.Selected, ht);
             }
 
             protected override bool ShowWithoutActivation

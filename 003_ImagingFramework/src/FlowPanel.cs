@@ -118,7 +118,7 @@ namespace Imaging.Framework
 								// The first tile of a line is never wrapped, so a tile wider than
 								// the panel still starts its own line instead of leaving an empty
 								// one.
-								if (!firstInCell && (_origin.X + _tile.Width > _clipRect.Width))
+								if (!firstInCell && (_origin.X + _tile.Width > _clipRect.Right))
 								{
 									firstInCell = true;
 									// The next row starts below this row's tallest tile plus the
@@ -141,7 +141,7 @@ namespace Imaging.Framework
 							}
 							else
 							{
-								if (!firstInCell && (_origin.Y + _tile.Height > _clipRect.Height))
+								if (!firstInCell && (_origin.Y + _tile.Height > _clipRect.Bottom))
 								{
 									firstInCell = true;
 									_origin.X += maxWidth + width;
@@ -180,7 +180,7 @@ namespace Imaging.Framework
 						}
 						else
 						{
-							if (!firstInCell && (_origin.Y + _tile.Height > _clipRect.Height))
+							if (!firstInCell && (_origin.Y + _tile.Height > _clipRect.Bottom))
 							{
 								firstInCell = true;
 								_origin.X -= maxWidth + width;

@@ -425,10 +425,10 @@ namespace Imaging.Framework
 
                         if (info != null)
                         {
-                            if (!info.IsActive)
+                            if (!info.IsActive())
                                 break;
 
-                            LinkClickEventArgs args = new LinkClickEventArgs(e.Button, info.Href, info.Target);
+                            LinkClickEventArgs args = new LinkClickEventArgs(e.Button, info.Href(), info.Target());
                             this.OnLinkClick(args);
                             return;
                         }
@@ -610,13 +610,13 @@ namespace Imaging.Framework
         [EditorBrowsable(EditorBrowsableState.Never)]
         public void RefreshDocument()
         {
-            if (_imageList != null) _box.Attributes = _imageList.ToHashtable();
+            if (_imageList != null) _box.Attributes(_imageList.ToHashtable());
             // Empty text is replaced with a non-breaking space so the document always has content
             // to lay out.
             _box.LoadImage((this.GetText().Length > 0) ? this.GetText() : "&nbsp;");
 
             // need an animator?
-            if (_box.HasAnimatedImages)
+            if (_box.HasAnimatedImages())
             {
                 // The timer is created only once and ticks every 80 ms while any image in the
                 // document is animated.

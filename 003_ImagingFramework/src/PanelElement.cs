@@ -82,7 +82,7 @@ namespace Imaging.Framework
         {
             // Work is done only while the arranged flag is set. The flag is cleared at the end, so
             // a second paint without a new arrange does nothing.
-            if (IsArranged())
+            if (IsArranged)
             {
                 // Children are painted first, so their Bounds are current when MeasureChildren
                 // reads them. The overlay is drawn last, on top of the children.
@@ -103,14 +103,14 @@ namespace Imaging.Framework
             // Runs only for fixed-size panels that have a parent. Each axis is copied from the
             // parent's visible bounds on its own, so a panel can follow only the width or only the
             // height.
-            if (HasFixedSize() && Parent != null)
+            if (HasFixedSize && Parent != null)
             {
                 Rectangle parentBounds = Parent.GetVisibleBounds();
-                if (IsWidthFixed())
+                if (IsWidthFixed)
                 {
                     BoundsRect.Width = parentBounds.Width;
                 }
-                if (IsHeightFixed())
+                if (IsHeightFixed)
                 {
                     BoundsRect.Height = parentBounds.Height;
                 }
@@ -125,7 +125,7 @@ namespace Imaging.Framework
         {
             foreach (Element element in Children)
             {
-                if (element.IsEnabled())
+                if (element.IsEnabled)
                 {
                     element.OnPaint2(g);
                 }
@@ -141,7 +141,7 @@ namespace Imaging.Framework
             // Bottom reached by any enabled child, less the panel's own visible origin. Example:
             // children reaching Right 120 and Bottom 40 inside an origin of (10, 5) give a content
             // size of 110 x 35.
-            if (HasFixedSize())
+            if (HasFixedSize)
             {
                 Size size = Size.Empty;
                 if (Children != null)
@@ -149,7 +149,7 @@ namespace Imaging.Framework
                     bool any = false;
                     foreach (Element element in Children)
                     {
-                        if (element.IsEnabled())
+                        if (element.IsEnabled)
                         {
                             Rectangle rc = element.Bounds;
                             size.Width = Math.Max(size.Width, rc.Right);
@@ -182,7 +182,7 @@ namespace Imaging.Framework
         {
             // The content size is placed at (0, 0) and passed through the container's
             // GetInnerBounds before it is applied as the fixed size.
-            if (HasFixedSize())
+            if (HasFixedSize)
             {
                 Rectangle rect = new Rectangle(Point.Empty, size);
                 rect = Container.GetInnerBounds(rect);
@@ -213,7 +213,7 @@ namespace Imaging.Framework
             if (Children.Count > 0)
             {
                 // move to the first visible element
-                while (count > 0 && !Children[index].IsEnabled())
+                while (count > 0 && !Children[index].IsEnabled)
                 {
                     ++index;
                     --count;
@@ -223,7 +223,7 @@ namespace Imaging.Framework
                 if (count > 0)
                 {
                     // move to last visible element
-                    while (!Children[index + count - 1].IsEnabled())
+                    while (!Children[index + count - 1].IsEnabled)
                     {
                         // This loop stops at the latest on the first element, because that one is
                         // known to be enabled.
@@ -235,7 +235,7 @@ namespace Imaging.Framework
                     int j;
                     for (j = 1; j < count; ++j)
                     {
-                        if (Children[index + j].IsEnabled())
+                        if (Children[index + j].IsEnabled)
                         {
                             ++countVisibleElements;
                         }
@@ -272,7 +272,7 @@ namespace Imaging.Framework
                                 for (j = 1; j < count; j++)
                                 {
                                     Element e = Children[index + j];
-                                    if (e.IsEnabled())
+                                    if (e.IsEnabled)
                                     {
                                         e.Offset(free * j / (countVisibleElements - 1), 0);
                                     }
@@ -296,7 +296,7 @@ namespace Imaging.Framework
                                 for (j = 1; j < count; j++)
                                 {
                                     Element e = Children[index + j];
-                                    if (e.IsEnabled())
+                                    if (e.IsEnabled)
                                     {
                                         e.Offset(-(free * j / (countVisibleElements - 1)), 0);
                                     }
@@ -322,7 +322,7 @@ namespace Imaging.Framework
             if (Children.Count > 0)
             {
                 // move to the first visible element
-                while (count > 0 && !Children[index].IsEnabled())
+                while (count > 0 && !Children[index].IsEnabled)
                 {
                     ++index;
                     --count;
@@ -331,7 +331,7 @@ namespace Imaging.Framework
                 if (count > 0)
                 {
                     // move to last visible element
-                    while (!Children[index + count - 1].IsEnabled())
+                    while (!Children[index + count - 1].IsEnabled)
                     {
                         --count;
                     }
@@ -341,7 +341,7 @@ namespace Imaging.Framework
                     int j;
                     for (j = 1; j < count; ++j)
                     {
-                        if (Children[index + j].IsEnabled())
+                        if (Children[index + j].IsEnabled)
                         {
                             ++countVisibleElements;
                         }
@@ -368,7 +368,7 @@ namespace Imaging.Framework
                             for (j = 1; j < count; j++)
                             {
                                 Element e = Children[index + j];
-                                if (e.IsEnabled())
+                                if (e.IsEnabled)
                                 {
                                     // The divisor is at least 1 here, because count > 1 means both
                                     // ends of the range are enabled.

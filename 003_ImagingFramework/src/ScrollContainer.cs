@@ -24,8 +24,8 @@ namespace Imaging.Framework
 			: base(style)
 		{
 			this.Children.Add(new ScrollContent());
-			this.Children.Add(new ScrollBarElement(false));
-			this.Children.Add(new ScrollBarElement(true));
+			this.Children.Add(new ScrollTrackBar(false));
+			this.Children.Add(new ScrollTrackBar(true));
 			// Area offset and bar values mirror each other with opposite signs; the change check
 			// in the offset setter stops the two handlers from looping.
 			this.Area.OffsetChanged += new EventHandler(Area_Scrolled);
@@ -123,16 +123,16 @@ namespace Imaging.Framework
 		/// <summary>
 		/// Retrieves the vertical scroll bar.
 		/// </summary>
-		public ScrollBarElement VerticalBar
+		public ScrollTrackBar VerticalBar
 		{
-			get { return Children[1] as ScrollBarElement; }
+			get { return Children[1] as ScrollTrackBar; }
 		}
 		/// <summary>
 		/// Retrieves the horizontal scroll bar.
 		/// </summary>
-		public ScrollBarElement HorizontalBar
+		public ScrollTrackBar HorizontalBar
 		{
-			get { return Children[2] as ScrollBarElement; }
+			get { return Children[2] as ScrollTrackBar; }
 		}
 		#endregion
 
@@ -145,10 +145,10 @@ namespace Imaging.Framework
 			if (IsArranged)
 			{
 				ScrollContent sarea = this.Area;
-				ScrollBarElement hbar = this.HorizontalBar;
-				ScrollBarElement vbar = this.VerticalBar;
-				vbar.Spacing = this.ScrollBarSpacing;
-				hbar.Spacing = vbar.Spacing;
+				ScrollTrackBar hbar = this.HorizontalBar;
+				ScrollTrackBar vbar = this.VerticalBar;
+				vbar.HotIndex = this.ScrollBarSpacing;
+				hbar.HotIndex = vbar.HotIndex;
 
 				// The layout-pending flag is read here as the right-to-left switch, placing the
 				// vertical bar on the left.

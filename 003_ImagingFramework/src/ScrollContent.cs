@@ -86,16 +86,16 @@ namespace Imaging.Framework
 				// bar's state is read, though the setter writes both bars.
 				ScrollContainer container = (ScrollContainer)FindAncestor(typeof(ScrollContainer));
 				if (container == null) return false;
-				return container.VerticalBar.IsActive;
+				return container.VerticalBar.IsHot;
 			}
 			set
 			{
 				ScrollContainer container = (ScrollContainer)FindAncestor(typeof(ScrollContainer));
 				if (container != null)
 				{
-					ScrollBarElement vbar = container.VerticalBar;
-					container.HorizontalBar.IsActive = value;
-					vbar.IsActive = value;
+					ScrollTrackBar vbar = container.VerticalBar;
+					container.HorizontalBar.IsHot = value;
+					vbar.IsHot = value;
 				}
 			}
 		}

@@ -176,7 +176,7 @@ namespace Imaging.Framework
 		{
 			get
 			{
-				return this.Children.a(0) as ArrowButton;
+				return this.Children.GetElement(0) as ArrowButton;
 			}
 		}
 
@@ -184,7 +184,7 @@ namespace Imaging.Framework
 		{
 			get
 			{
-				return this.Children.a(1) as TrackSection;
+				return this.Children.GetElement(1) as TrackSection;
 			}
 		}
 
@@ -192,7 +192,7 @@ namespace Imaging.Framework
 		{
 			get
 			{
-				return this.Children.a(2) as Thumb2;
+				return this.Children.GetElement(2) as Thumb2;
 			}
 		}
 
@@ -200,7 +200,7 @@ namespace Imaging.Framework
 		{
 			get
 			{
-				return this.Children.a(3) as TrackSection;
+				return this.Children.GetElement(3) as TrackSection;
 			}
 		}
 
@@ -208,7 +208,7 @@ namespace Imaging.Framework
 		{
 			get
 			{
-				return this.Children.a(4) as ArrowButton;
+				return this.Children.GetElement(4) as ArrowButton;
 			}
 		}
 
@@ -323,7 +323,7 @@ namespace Imaging.Framework
 				// orientation.
 				int size = horizontal ? SystemInformation.HorizontalScrollBarHeight : SystemInformation.VerticalScrollBarWidth;
 				Rectangle bounds = new Rectangle(0, 0, size, size);
-				bounds = this.Container.c(bounds);
+				bounds = this.Container.GetInnerBounds(bounds);
 				if (horizontal)
 				{
 					this.ApplyFixedSize(100, bounds.Height);
@@ -332,7 +332,7 @@ namespace Imaging.Framework
 					for (int i = 0; i < 5; i++)
 					{
 						bounds.Width = widths[i];
-						this.Children.a(i).SetBounds(bounds);
+						this.Children.GetElement(i).SetBounds(bounds);
 						bounds.X = bounds.Right;
 					}
 				}
@@ -344,7 +344,7 @@ namespace Imaging.Framework
 					for (int i = 0; i < 5; i++)
 					{
 						bounds.Height = heights[i];
-						this.Children.a(i).SetBounds(bounds);
+						this.Children.GetElement(i).SetBounds(bounds);
 						bounds.Y = bounds.Bottom;
 					}
 				}
@@ -356,9 +356,9 @@ namespace Imaging.Framework
 			} //end if
 		}
 
-		protected override void OnPartFlagsChanged(Element.ElementFlags flags)
+		protected override void OnStateChanged(Element.ElementFlags flags)
 		{
-			base.OnPartFlagsChanged(flags);
+			base.OnStateChanged(flags);
 			// Fires only when the Selected bit in flags differs from IsSelected.
 			if (this.IsSelected ^ ((flags & Element.ElementFlags.Selected) == Element.ElementFlags.Selected))
 			{
@@ -680,7 +680,7 @@ namespace Imaging.Framework
 		{
 			public ArrowButton()
 			{
-				this.b(50);
+				this.RepeatInterval = 50;
 			}
 
 			public override void Paint(System.Drawing.Graphics g, System.Drawing.Rectangle bounds)
@@ -696,17 +696,17 @@ namespace Imaging.Framework
 				} //end if
 			}
 
-			protected override void OnPartFlagsChanged(Element.ElementFlags flags)
+			protected override void OnStateChanged(Element.ElementFlags flags)
 			{
-				base.OnPartFlagsChanged(flags);
+				base.OnStateChanged(flags);
 				this.Invalidate2();
 			}
 
-			protected override void OnPress()
+			protected override void OnClick()
 			{
 				ScrollTrackBar owner = this.Parent as ScrollTrackBar;
 				owner.ClickPart(this);
-				base.OnPress();
+				base.OnClick();
 			}
 		}
 
@@ -729,17 +729,17 @@ namespace Imaging.Framework
 				} //end if
 			}
 
-			protected override void OnPartFlagsChanged(Element.ElementFlags flags)
+			protected override void OnStateChanged(Element.ElementFlags flags)
 			{
-				base.OnPartFlagsChanged(flags);
+				base.OnStateChanged(flags);
 				this.Invalidate2();
 			}
 
-			protected override void OnPress()
+			protected override void OnClick()
 			{
 				ScrollTrackBar owner = this.Parent as ScrollTrackBar;
 				owner.ClickPart(this);
-				base.OnPress();
+				base.OnClick();
 			}
 		}
 
@@ -751,27 +751,27 @@ namespace Imaging.Framework
 				this.SetHitTestable(true);
 			}
 
-			public override void OnMouseDown(System.Windows.Forms.MouseEventArgs e)
+			public override void OnMouseDown2(System.Windows.Forms.MouseEventArgs e)
 			{
 				if (e.Button == MouseButtons.Left)
 				{
 					ScrollTrackBar owner = this.Parent as ScrollTrackBar;
 					owner.BeginThumbDrag();
 				} //end if
-				base.OnMouseDown(e);
+				base.OnMouseDown2(e);
 			}
 
-			public override void OnMouseUp(System.Windows.Forms.MouseEventArgs e)
+			public override void OnMouseUp2(System.Windows.Forms.MouseEventArgs e)
 			{
 				if (e.Button == MouseButtons.Left)
 				{
 					ScrollTrackBar owner = this.Parent as ScrollTrackBar;
 					owner.EndThumbDrag();
 				} //end if
-				base.OnMouseUp(e);
+				base.OnMouseUp2(e);
 			}
 
-			public override void OnMouseMove(System.Windows.Forms.MouseEventArgs e)
+			public override void OnMouseMove2(System.Windows.Forms.MouseEventArgs e)
 			{
 				// Tests the left-button bit only, so a drag continues while other buttons are held
 				// too.
@@ -780,7 +780,7 @@ namespace Imaging.Framework
 					ScrollTrackBar owner = this.Parent as ScrollTrackBar;
 					owner.DragThumb();
 				} //end if
-				base.OnMouseMove(e);
+				base.OnMouseMove2(e);
 			}
 
 			public override void Paint(System.Drawing.Graphics g, System.Drawing.Rectangle bounds)
@@ -796,9 +796,9 @@ namespace Imaging.Framework
 				} //end if
 			}
 
-			protected override void OnPartFlagsChanged(Element.ElementFlags flags)
+			protected override void OnStateChanged(Element.ElementFlags flags)
 			{
-				base.OnPartFlagsChanged(flags);
+				base.OnStateChanged(flags);
 				this.Invalidate2();
 			}
 		}

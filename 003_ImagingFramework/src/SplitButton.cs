@@ -5,7 +5,7 @@ namespace Imaging.Framework
 	using System.Windows.Forms;
 	
 	// Button element that shows text and/or an image and raises Click when pressed.
-	internal class SplitButton : ButtonBase, IToolTipProvider
+	internal class SplitButton : StackLayout, IToolTipProvider
 	{
 		#region Events
 
@@ -33,7 +33,7 @@ namespace Imaging.Framework
 			// The button must receive hit tests to get the mouse and key events handled below.
 			this.SetHitTestable(true);
 			this.SetHost(owner);
-			this.HorzAlign = System.Windows.Forms.Orientation.Horizontal;
+			this.Orientation = System.Windows.Forms.Orientation.Horizontal;
 
 			if (contents != null)
 				foreach (object content in contents)
@@ -127,14 +127,14 @@ namespace Imaging.Framework
 			set { CaptionValue = value; }
 		}
 
-		string IToolTipProvider.GetToolTipText() { return this.Caption; }
+		string IToolTipProvider.ToolTipText { get { return this.Caption; } }
 
 		public void Press()
 		{
 			this.OnClick();
 		}
 
-		public override void OnKeyDown(KeyEventArgs e)
+		public override void OnKeyDown2(KeyEventArgs e)
 		{
 			// Enter clicks immediately; Space only presses, and the click follows on key up.
 			if (e.KeyCode == Keys.Return && !e.Handled)
@@ -147,10 +147,10 @@ namespace Imaging.Framework
 				this.SetPressed(true);
 				e.Handled = true;
 			}
-			base.OnKeyDown(e);
+			base.OnKeyDown2(e);
 		}
 
-		public override void OnKeyUp(KeyEventArgs e)
+		public override void OnKeyUp2(KeyEventArgs e)
 		{
 			// The click fires only if the button is still pressed, so Escape between the Space
 			// down and up cancels it.
@@ -165,11 +165,11 @@ namespace Imaging.Framework
 				this.SetPressed(false);
 				e.Handled = true;
 			}
-			base.OnKeyUp(e);
+			base.OnKeyUp2(e);
 		}
 
 		// Called when the mouse button is being released.
-		public override void OnMouseUp(MouseEventArgs e)
+		public override void OnMouseUp2(MouseEventArgs e)
 		{
 			// A left release clicks only while pressed; releasing without a press or with another
 			// button does nothing.

@@ -57,7 +57,7 @@ namespace Imaging.Framework
             }
         }
 
-        public override string DescribeValue()
+        public override string ToString()
         {
             return string.Format("{0}: [{1}]", GetType(), this.GetValue());
         }

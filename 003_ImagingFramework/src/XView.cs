@@ -34,7 +34,7 @@ namespace Imaging.Framework
       public Element GetElement()
       {
         // Returns null when no root element has been set.
-        return HasChildren() ? Children[0] : null;
+        return HasChildren ? Children[0] : null;
       }
 
       public void SetElement(Element value)
@@ -110,7 +110,7 @@ namespace Imaging.Framework
           _services.SetElement(value);
           // The hovered element is deselected before the reference to it is dropped, so it does
           // not stay in the selected state.
-          if (_elementHover != null && _elementHover.IsSelected())
+          if (_elementHover != null && _elementHover.IsSelected)
           {
             _elementHover.SetSelected(false);
           }
@@ -252,7 +252,7 @@ namespace Imaging.Framework
       // rectangle.
       if (element != null && Element != null && _invalidateCount <= 0)
       {
-        if (element.IsArranged())
+        if (element.IsArranged)
         {
           Invalidate();
         }
@@ -361,13 +361,13 @@ namespace Imaging.Framework
       // find first focusable element
       if (element != null)
       {
-        if (!element.IsInteractive())
+        if (!element.IsInteractive)
         {
           return false;
         }
         while (element != null &&
-          (!element.AreAncestorsEnabled() ||
-          (!element.IsShown() || !element.IsSelectable())))
+          (!element.AreAncestorsEnabled ||
+          (!element.IsShown || !element.IsSelectable)))
         {
           element = element.Parent;
         }
@@ -607,7 +607,7 @@ namespace Imaging.Framework
     /// <summary>
     /// Gets the tool tip on this view.
     /// </summary>
-    internal ElementToolTip ToolTip
+    internal ToolTip ToolTip
     {
       get
       {
@@ -615,9 +615,9 @@ namespace Imaging.Framework
         // active.
         if (_toolTipsCore == null)
         {
-          _toolTipsCore = new ElementToolTip();
-          _toolTipsCore.SetShowAlways(true);
-          _toolTipsCore.SetBadge(ToolTipBadge.None);
+          _toolTipsCore = new ToolTip();
+          _toolTipsCore.ShowAlways = true;
+          _toolTipsCore.ToolTipIcon = ToolTipIcon.None;
         }
         return _toolTipsCore;
       }
@@ -759,7 +759,7 @@ namespace Imaging.Framework
         if (host != null)
         {
           // remove the controls if they don't belong to this XView anymore
-          if (!host.AreAncestorsEnabled() || host.GetControl() != this)
+          if (!host.AreAncestorsEnabled || host.GetControl() != this)
           {
             Controls.RemoveAt(i--);
           }
@@ -802,7 +802,7 @@ namespace Imaging.Framework
         {
           // Host controls whose element is disabled, or whose element no longer reports this view,
           // are removed.
-          if (!host.IsEnabled() || host.GetControl() != this)
+          if (!host.IsEnabled || host.GetControl() != this)
           {
             // host cannot or no longer wants to be contained
             Controls.RemoveAt(i--);
@@ -884,7 +884,7 @@ namespace Imaging.Framework
     internal virtual Element GetNextElement(Element e, bool forward, bool tabStopOnly, bool nested, bool wrap)
     {
       Element result = null;
-      if (e != null && e.Parent != null && e.Parent.HasChildren())
+      if (e != null && e.Parent != null && e.Parent.HasChildren)
       {
         ElementCollection list = e.Parent.Children;
         int index = list.IndexOf(e);
@@ -892,7 +892,7 @@ namespace Imaging.Framework
         {
           #region Search forwards in the list
           // first check within the element
-          if (nested && e.HasChildren())
+          if (nested && e.HasChildren)
           {
             result = GetForwardResult(e.Children, 0, e.Children.Count - 1, tabStopOnly, nested);
           }
@@ -918,7 +918,7 @@ namespace Imaging.Framework
         {
           #region Search backwards in the list
           // first check within the element
-          if (nested && e.HasChildren())
+          if (nested && e.HasChildren)
           {
             result = GetReverseResult(e.Children, e.Children.Count - 1, 0, tabStopOnly, nested);
           }
@@ -951,7 +951,7 @@ namespace Imaging.Framework
         Element element = list[i];
         if (element != null)
         {
-          if (element.IsEnabled() && element.IsVisible() && element.IsSelectable())
+          if (element.IsEnabled && element.IsVisible && element.IsSelectable)
           {
             if (!tabStopOnly || element.HasFlag(ScrollableControl.TabStopFlag))
             {
@@ -961,7 +961,7 @@ namespace Imaging.Framework
 
           // Children are searched even when their parent is not selectable, so a disabled
           // container can still give up a focusable descendant.
-          if (nested && element.HasChildren())
+          if (nested && element.HasChildren)
           {
             element = GetForwardResult(element.Children, 0, element.Children.Count - 1, tabStopOnly, true);
             if (element != null)
@@ -981,14 +981,14 @@ namespace Imaging.Framework
         Element element = list[i];
         if (element != null)
         {
-          if (element.IsEnabled() && element.IsVisible() && element.IsSelectable())
+          if (element.IsEnabled && element.IsVisible && element.IsSelectable)
           {
             if (!tabStopOnly || element.HasFlag(ScrollableControl.TabStopFlag))
             {
               return element;
             }
           }
-          if (nested && element.HasChildren())
+          if (nested && element.HasChildren)
           {
             element = GetReverseResult(element.Children, element.Children.Count - 1, 0, tabStopOnly, true);
             if (element != null)
@@ -1051,7 +1051,7 @@ namespace Imaging.Framework
       if (HandleElementFocus)
       {
         // assign focus to first (or last, with Shift) focusable element, if needed
-        if (FocusedElement == null && Element != null && Element.HasChildren())
+        if (FocusedElement == null && Element != null && Element.HasChildren)
         {
           // Holding Shift starts from the last top-level child instead of the first, which matches
           // Shift+Tab entering the view.
@@ -1129,7 +1129,7 @@ namespace Imaging.Framework
         if (IsDisposed) return;
 
         // A key that caused the tree to rearrange needs a full repaint.
-        if (Element.IsArranged())
+        if (Element.IsArranged)
         {
           Invalidate();
         }
@@ -1151,7 +1151,7 @@ namespace Imaging.Framework
         _elementFocus.OnKeyUp2(e);
         if (IsDisposed) return;
 
-        if (Element.IsArranged())
+        if (Element.IsArranged)
         {
           Invalidate();
         }
@@ -1173,7 +1173,7 @@ namespace Imaging.Framework
         _elementFocus.OnKeyPress2(e);
         if (IsDisposed) return;
 
-        if (Element.IsArranged())
+        if (Element.IsArranged)
         {
           Invalidate();
         }
@@ -1192,13 +1192,13 @@ namespace Imaging.Framework
     protected override void OnMouseWheel(MouseEventArgs e)
     {
       Element element = GetElementAtMouse();
-      if (element != null && element.IsShown())
+      if (element != null && element.IsShown)
       {
         while (element != null)
         {
           // The wheel event goes up from the element under the mouse until a visible element
           // handles it. Only unhandled events reach the base control.
-          if (element.IsVisible())
+          if (element.IsVisible)
           {
             if (element.OnMouseWheel2(e))
               return;
@@ -1223,10 +1223,10 @@ namespace Imaging.Framework
         element = GetElementAtMouse();
       }
 
-      if (element != null && element.IsShown())
+      if (element != null && element.IsShown)
       {
         element.OnMouseMove2(e);
-        if (Element.IsArranged())
+        if (Element.IsArranged)
         {
           Invalidate();
         }
@@ -1248,12 +1248,12 @@ namespace Imaging.Framework
         Element element = GetElementAtMouse();
         // Activation happens only when the button is released over the same element that received
         // the mouse down.
-        if (element == _elementCapture && element.IsShown())
+        if (element == _elementCapture && element.IsShown)
         {
           element.OnActivated(e);
           if (IsDisposed) return;
 
-          if (Element.IsArranged())
+          if (Element.IsArranged)
           {
             Invalidate();
           }
@@ -1270,12 +1270,12 @@ namespace Imaging.Framework
     protected override void OnDoubleClick(EventArgs e)
     {
       Element element = GetElementAtMouse();
-      if (element != null && element.IsShown())
+      if (element != null && element.IsShown)
       {
         element.OnDeactivated(e);
         if (IsDisposed) return;
 
-        if (Element.IsArranged())
+        if (Element.IsArranged)
         {
           Invalidate();
         }
@@ -1293,7 +1293,7 @@ namespace Imaging.Framework
       Element element = GetElementAtMouse();
       if (element != null)
       {
-        if (element.IsShown())
+        if (element.IsShown)
         {
           // Clicking gives keyboard focus to the view only if it is selectable and not in design
           // mode. Otherwise element focus is cleared.
@@ -1307,7 +1307,7 @@ namespace Imaging.Framework
             _elementCapture.OnMouseDown2(e);
             if (IsDisposed) return;
 
-            if (Element.IsArranged())
+            if (Element.IsArranged)
             {
               Invalidate();
             }
@@ -1331,12 +1331,12 @@ namespace Imaging.Framework
       Element element = _elementCapture != null ? _elementCapture : GetElementAtMouse();
       if (element != null)
       {
-        if (element.IsShown())
+        if (element.IsShown)
         {
           element.OnMouseUp2(e);
           if (IsDisposed) return;
 
-          if (Element.IsArranged())
+          if (Element.IsArranged)
           {
             Invalidate();
           }
@@ -1416,7 +1416,7 @@ namespace Imaging.Framework
       // Without capture, the active element is the nearest shown ancestor of the hovered element.
       if (capture == null)
         for (Element e = hover; e != null; e = e.Parent)
-          if (e.IsShown())
+          if (e.IsShown)
           {
             capture = e;
             break;
@@ -1427,12 +1427,12 @@ namespace Imaging.Framework
       {
         // Leave is raised on the old hover before Enter is raised on the new one. Elements that
         // are not shown get neither event.
-        if (_elementHover != null && _elementHover.IsShown())
+        if (_elementHover != null && _elementHover.IsShown)
         {
           _elementHover.OnMouseLeave2(EventArgs.Empty);
         }
         _elementHover = hover;
-        if (_elementHover != null && _elementHover.IsShown())
+        if (_elementHover != null && _elementHover.IsShown)
         {
           _elementHover.OnMouseEnter2(EventArgs.Empty);
         }
@@ -1443,12 +1443,12 @@ namespace Imaging.Framework
       // check for changes on mouse capturing
       if (capture != _elementCapturePrev)
       {
-        if (_elementCapturePrev != null && _elementCapturePrev.IsShown())
+        if (_elementCapturePrev != null && _elementCapturePrev.IsShown)
         {
           _elementCapturePrev.OnLeave2(EventArgs.Empty);
         }
         _elementCapturePrev = capture;
-        if (_elementCapturePrev != null && _elementCapturePrev.IsShown())
+        if (_elementCapturePrev != null && _elementCapturePrev.IsShown)
         {
           _elementCapturePrev.OnEnter(EventArgs.Empty);
         }
@@ -1573,12 +1573,12 @@ namespace Imaging.Framework
 
         if (Element != null)
         {
-          Element.IsArranged();
+          Element.Arrange(false);
         }
 
         // render focus rectangle after the element tree
         if (ShowFocusRectangle && Focused && _elementFocus != null &&
-           _elementFocus.IsHovered())
+           _elementFocus.IsHovered)
         {
           // The focus rectangle is clipped to the visible part of the element, while its outline
           // uses the unclipped bounds.
@@ -1601,7 +1601,7 @@ namespace Imaging.Framework
       {
         // Focus is dropped when the focused element has a disabled ancestor or no longer belongs
         // to a control.
-        if (!_elementFocus.AreAncestorsEnabled() || _elementFocus.GetControl() == null)
+        if (!_elementFocus.AreAncestorsEnabled || _elementFocus.GetControl() == null)
         {
           _elementFocus = null;
           FocusElement(null);
@@ -1666,7 +1666,7 @@ namespace Imaging.Framework
 
     // other settings
     private FadeOverlayManager _fadeManager;
-    private ElementToolTip _toolTipsCore;
+    private ToolTip _toolTipsCore;
 
     #endregion
   }

@@ -199,12 +199,12 @@ namespace Imaging.Framework
 			{
 				// Only the previous button is read; the setter writes both buttons so they stay
 				// equal.
-				return this.PrevButton.TrackWidth;
+				return this.PrevButton.InitialDelay;
 			}
 			set
 			{
-				this.PrevButton.TrackWidth = value;
-				this.NextButton.TrackWidth = value;
+				this.PrevButton.InitialDelay = value;
+				this.NextButton.InitialDelay = value;
 			}
 		}
 
@@ -283,11 +283,11 @@ namespace Imaging.Framework
 		{	//panel is content to manage..
 			get
 			{
-				return this.Viewport.Panel;
+				return this.Viewport.Content;
 			}
 			set
 			{
-				this.Viewport.Panel = value;
+				this.Viewport.Content = value;
 			}
 		}
 
@@ -373,7 +373,7 @@ namespace Imaging.Framework
 					TabItem item = c as TabItem;
 					if(item != null)
 					{
-						if(item.IsActive)
+						if(item.Checked)
 						{
 							return item;
 						}
@@ -389,7 +389,7 @@ namespace Imaging.Framework
 					if(!this.TabStrip.Children.Contains(value))
 						throw new ArgumentException("Element is not a member of the TabArea.Children collection");
 					// set control behaviour
-					value.IsActive = true;					 
+					value.Checked = true;					 
 				}
 			}
 		}
@@ -499,7 +499,7 @@ namespace Imaging.Framework
 		private void UpdateVisualContent()
 		{
             // Syncing runs only for the active tab and only when it sits inside a TabArea.
-            if (this.IsActive)
+            if (this.Checked)
             {
                 TabArea TH = this.FindAncestor(typeof(TabArea)) as TabArea;
                 if (TH != null)

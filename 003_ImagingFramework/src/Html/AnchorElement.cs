@@ -13,7 +13,7 @@ namespace Imaging.Framework.Html
 			// clone with false after it, so the two bracket that content.
 			ElementInfo lc = new ElementInfo();
 			lc.IsOwnProcessForeground(true);
-			lc.Name = (string)context.GetAttributes()["name"];
+			lc.Name((string)context.GetAttributes()["name"]);
 			lc.LoadBitmap((string)context.GetAttributes()["href"]);
 			lc.LoadImage((string)context.GetAttributes()["target"]);
 			this.owner.Children.Add(lc);
@@ -27,7 +27,7 @@ namespace Imaging.Framework.Html
 			// also reaches the closing clone added at index j.
 			for (int k = i; k <= j; k++)
 			{
-				this.owner.Children.GetItem(k).SetHitTestable(true);
+				this.owner.Children.GetElement(k).SetHitTestable(true);
 			}
 		}
 	}

@@ -15,8 +15,8 @@ namespace Imaging.Framework.Html
 
         public HtmlTag(BodyElement setter)
         {
-            _styleSheetInfo = new HtmlHelper(setter.Src, setter.LoadImages());
-            _textLexer = new HtmlTokenizer(setter.Html);
+            _styleSheetInfo = new HtmlHelper(setter.Src(), setter.LoadImages());
+            _textLexer = new HtmlTokenizer(setter.Html());
             _inPre = setter.IsLayoutPending;
         }
         internal bool GetCollapseWhitespace()

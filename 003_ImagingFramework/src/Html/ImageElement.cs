@@ -4,7 +4,7 @@ namespace Imaging.Framework.Html
 
 	internal class ImageElement : InlineElement
 	{
-		private ImageSource imageSource;
+		private ImageItem imageSource;
 		/// <summary>
 		/// Placeholder shown while an image loads on a background thread.
 		/// </summary>
@@ -26,7 +26,7 @@ namespace Imaging.Framework.Html
 		public override void ParseInline(HtmlTag context)
 		{
 			context.OnText("img");
-			this.imageSource = new ImageSource();
+			this.imageSource = new ImageItem();
 			this.owner.Children.Add(this.imageSource);
 			TextStyle attr = HtmlHelper.CreateStyle();
 			// Only the attributes listed above are read as presentation attributes here.
@@ -57,10 +57,10 @@ namespace Imaging.Framework.Html
 		private void RequestImage(HtmlTag context, string src)
 		{
 			BodyElement body = this.owner.FindAncestor(typeof(BodyElement)) as BodyElement;
-			if (body != null && body.Attributes != null)
+			if (body != null && body.Attributes() != null)
 			{
 				string name = src.StartsWith("res://") ? src.Substring(6) : src;
-				System.Drawing.Image img = body.Attributes[name] as System.Drawing.Image;
+				System.Drawing.Image img = body.Attributes()[name] as System.Drawing.Image;
 				if (img != null)
 				{
 					this.SetImage(img);
@@ -68,7 +68,7 @@ namespace Imaging.Framework.Html
 				}
 			}
 			// With no body, the base URL is empty and the image loads synchronously.
-			string URL = body != null ? body.Src : string.Empty;
+			string URL = body != null ? body.Src() : string.Empty;
 			bool asynightLoad = body != null ? body.LoadImages() : false;
 			// Loads at once when background loading is off or the content is reported available; a
 			// failed load is swallowed and leaves no image.
@@ -85,7 +85,7 @@ namespace Imaging.Framework.Html
 			else
 			{
 				// Indicator of downloading
-				this.imageSource.SetImage(ImageElement.loadingImage);
+				this.imageSource.Image = ImageElement.loadingImage;
 				// The placeholder stays in place if the background load fails.
 				ImageElement.AsyncImageLoader y = new ImageElement.AsyncImageLoader(this, src, URL);
 				y.Start();
@@ -94,7 +94,7 @@ namespace Imaging.Framework.Html
 
 		internal void SetImage(System.Drawing.Image image)
 		{
-			this.imageSource.SetImage(image);
+			this.imageSource.Image = image;
 			// The placeholder is set straight on imageSource, so only a real image switches the
 			// layout to ImageOnly.
 			this.imageSource.Host.TextImageLayout = BulletStyle.ImageOnly;

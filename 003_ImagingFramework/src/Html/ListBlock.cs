@@ -302,7 +302,7 @@ namespace Imaging.Framework.Html
 
             static ListMarker()
             {
-                _spanSet = HtmlHelper.CreateClean();
+                _spanSet = HtmlHelper.CreateStyle();
                 _spanSet.HorizontalAlignment = SpacingMode.Far;
 
                 _bulletSet = _spanSet.Clone();

@@ -51,23 +51,23 @@ namespace Imaging.Framework.Html
 		{
 			tag.OnText("div");
 			this.tagName = tag.GetTagName();
-			if(tag.IsInlineTag())
+			if(tag.IsInlineTag)
 			{
 				this.ApplyAttributes(tag);
 				tag.ReadNextElement();
 			}
-			else if(tag.GetTagName() == string.Empty || tag.IsBlockTag())
+			else if(tag.GetTagName() == string.Empty || tag.IsBlockTag)
 				this.ApplyAttributes(tag,"p");
 			while(!tag.IsAtEnd())
 			{
 				tag.SkipWhitespace();
-				if(tag.IsVoidElement() || tag.IsBlockTag())
+				if(tag.IsVoidElement || tag.IsBlockTag)
 				{
 					InlineElement inline = InlineElement.Create(tag.GetTagName(),this,null);
 					inline.ParseInline(tag);
 
 				}
-				else if( tag.IsInlineTag())
+				else if( tag.IsInlineTag)
 				{
 					// A refused child ends this block without consuming the tag, so the enclosing
 					// block sees the same tag again and can open it as a sibling.
@@ -75,15 +75,15 @@ namespace Imaging.Framework.Html
 						break;
 					BlockElement child = LoadImage(tag.GetTagName());
 					child.SetLayoutPending(tag.GetCollapseWhitespace());
-					Children().Add(child);
+					Children.Add(child);
 					child.ParseContent(tag);
 				}
-				else if( tag.IsInlineEndTag())
+				else if( tag.IsInlineEndTag)
 				{
 					// The compare starts at index 1 of the end tag's name, so the stored name is
 					// expected to carry one leading character before the tag text. The match
 					// ignores case and covers only this block's name length.
-					if(string.Compare(tag.GetTagName(),1,TagName(),0,this.TagName().Length,true) != 0)
+					if(string.Compare(tag.GetTagName(),1,TagName,0,this.TagName.Length,true) != 0)
 						break;
 					// Only a matching end tag is consumed. A mismatched one is left for an outer
 					// block to close.
@@ -103,7 +103,7 @@ namespace Imaging.Framework.Html
 		/// </summary>
 		public virtual bool LoadBitmap(string childTag)
 		{
-			if(this.TagName() == "dd" || this.TagName() == "dt" )
+			if(this.TagName == "dd" || this.TagName == "dt" )
 				if(childTag == "dd" || childTag == "dt")
 					return false;
 			if(childTag == "tr" || childTag == "td")
@@ -134,22 +134,18 @@ namespace Imaging.Framework.Html
 													   "table",
 													   "tr",
 													   "td"};
-        public virtual string TagName()
+        public virtual string TagName
         {
-            return this.tagName;
+            get { return this.tagName; }
         }
 
 		private static string[] alignAttributes = new string[] {
 													  "align"};
 
-		public int Depth()
+		public int Depth
 		{
-			return depth;
-		}
-
-		public void Depth(int value)
-		{
-			depth = value;
+			get { return depth; }
+			set { depth = value; }
 		}
 
 		/// <summary>
@@ -194,9 +190,9 @@ namespace Imaging.Framework.Html
 					int overlap;
 					bool previousIsItem;
 					bool nextIsItem;
-					Thickness margin = previous.Container().Margin();
-					bottom = margin.b();
-					top = next.Container().Margin().Top();
+					Thickness margin = previous.Container.Margin;
+					bottom = margin.Bottom;
+					top = next.Container.Margin.Top;
 					if(bottom > 0 || top > 0)
 					{
 						overlap = System.Math.Min(bottom,top);
@@ -204,8 +200,8 @@ namespace Imaging.Framework.Html
 					}
 					// List items, children of list items and list containers sit with no extra gap
 					// next to each other.
-					previousIsItem = (previous as ListItem) != null || (previous.Parent() as ListItem) != null;
-					nextIsItem = (next as ListItem) != null || (next.Parent() as ListItem) != null;
+					previousIsItem = (previous as ListItem) != null || (previous.Parent as ListItem) != null;
+					nextIsItem = (next as ListItem) != null || (next.Parent as ListItem) != null;
 					if( previousIsItem && nextIsItem ||
 						previousIsItem && next as ListBlock != null ||
 						nextIsItem && previous as ListBlock != null)
@@ -220,11 +216,11 @@ namespace Imaging.Framework.Html
 			
 			// When not between two blocks, a fixed host height pads the gap by whatever that
 			// height leaves over the font height.
-			if(this.Host() != null)
+			if(this.Host != null)
 			{
-				Size fixedSize = this.Host().FixedSize();
+				Size fixedSize = this.Host.FixedSize;
 				if(fixedSize.Height > 0)
-					return this.Host().FixedSize().Height - TextStyle.ResolveFont(this).Height;
+					return this.Host.FixedSize.Height - TextStyle.ResolveFont(this).Height;
 			}
 			return 0;
 		}
@@ -241,7 +237,7 @@ namespace Imaging.Framework.Html
 				return;
 			}
 
-			this.Children().Add(new IndentedBox(style,text,this.IsLayoutPending(),depth));
+			this.Children.Add(new IndentedBox(style,text,this.IsLayoutPending,depth));
 		}
 
 		public override void PaintChildren(Graphics graphics, Rectangle bounds)
@@ -280,27 +276,27 @@ namespace Imaging.Framework.Html
 		/// </summary>
 		private void ApplyAttributes(HtmlTag tag,string styleName)
 		{
-			for(Element ancestor = this.Parent(); ancestor != null; ancestor= ancestor.Parent())
-				if( ancestor.Host() != null && ancestor.Host().HorizontalAlignment() != 0)
+			for(Element ancestor = this.Parent; ancestor != null; ancestor= ancestor.Parent)
+				if( ancestor.Host != null && ancestor.Host.HorizontalAlignment != 0)
 			{
-				this.SetHost(this.Host() != null? this.Host().Clone() : HtmlHelper.a() );
-				this.Host().HorizontalAlignment(ancestor.Host().HorizontalAlignment());
-				this.Host().RightToLeft(this.IsLayoutPending());
+				this.SetHost(this.Host != null? this.Host.Clone() : HtmlHelper.CreateStyle() );
+				this.Host.HorizontalAlignment = ancestor.Host.HorizontalAlignment;
+				this.Host.RightToLeft = this.IsLayoutPending;
 				break;
 			}
-			this.SetHost(tag.ApplyPresentationAttributes(this.Host(),this,this.InheritedAttributes()));
-			this.SetHost(tag.ApplyStyleRules(this.Host(),this,styleName));
+			this.SetHost(tag.ApplyPresentationAttributes(this.Host,this,this.InheritedAttributes()));
+			this.SetHost(tag.ApplyStyleRules(this.Host,this,styleName));
 
-			if(this.Host() != null)
+			if(this.Host != null)
 			{
 				// StartIndex and EndIndex of the style give an explicit width and height. Values
 				// of zero or below leave the size automatic.
-				if(this.Host().StartIndex() > 0)
-					this.SetWidth(this.Host().StartIndex());
-				if(this.Host().EndIndex() > 0)
-					this.SetHeight(this.Host().EndIndex());
+				if(this.Host.StartIndex > 0)
+					this.SetWidth(this.Host.StartIndex);
+				if(this.Host.EndIndex > 0)
+					this.SetHeight(this.Host.EndIndex);
 			}
-			if(this.Host() != null && this.Host().Cursor() != null)
+			if(this.Host != null && this.Host.Cursor != null)
 				this.SetHitTestable(true);
 			tag.SkipWhitespace();
 		}
@@ -330,13 +326,13 @@ namespace Imaging.Framework.Html
 		/// </summary>
 		static BodyElement()
 		{
-			leftToRightStyle = HtmlHelper.a();
-			leftToRightStyle.Font(new Font("Times New Roman",12.0f));
-			leftToRightStyle.Padding(new Thickness(12));
-			leftToRightStyle.Locked(true);
+			leftToRightStyle = HtmlHelper.CreateStyle();
+			leftToRightStyle.Font = new Font("Times New Roman",12.0f);
+			leftToRightStyle.Padding = new Thickness(12);
+			leftToRightStyle.Locked = true;
 			rightToLeftStyle = leftToRightStyle.Clone();
-			rightToLeftStyle.RightToLeft(true);
-			rightToLeftStyle.Locked(true);
+			rightToLeftStyle.RightToLeft = true;
+			rightToLeftStyle.Locked = true;
 		}
 
 		public BodyElement(TextStyle style,string html,bool rightToLeft)
@@ -415,7 +411,7 @@ namespace Imaging.Framework.Html
 		public void ResetContent()
 		{
 			this.animatedImages.Clear();
-			this.Children().Clear();
+			this.Children.Clear();
 			this.SetHost(this.defaultStyle);
 			int size;
 			// A size of -1 marks the width and height as automatic again after a reset.
@@ -496,7 +492,7 @@ namespace Imaging.Framework.Html
 		public override void Paint(Graphics graphics, Rectangle bounds)
 		{
 			base.Paint(graphics,bounds);
-			if(this.IsArranged())
+			if(this.IsArranged)
 				this.Arrange(false);
 		}
 
@@ -507,7 +503,7 @@ namespace Imaging.Framework.Html
 		public override void OnPaint2(Graphics graphics)
 		{
 			base.OnPaint2(graphics);
-			if(this.IsWidthFixed())
+			if(this.IsWidthFixed)
 			{
 				this.SetFlag(Element.ElementFlags.FixedWidth, false);
 				this.Arrange(true);
@@ -526,15 +522,15 @@ namespace Imaging.Framework.Html
 					this.ApplyAttributes(tag);
 					tag.ReadNextElement();
 				}
-				else if( tag.IsInlineTag() || tag.IsBlockTag())
+				else if( tag.IsInlineTag || tag.IsBlockTag)
 				{
 					BlockElement block = BlockElement.LoadImage(tag.GetTagName());
 					block.SetLayoutPending(tag.GetCollapseWhitespace());
-					this.Children().Add(block);
+					this.Children.Add(block);
 					block.ParseContent(tag);
 
 				}
-				else if(tag.IsVoidElement())
+				else if(tag.IsVoidElement)
 				{
 					// Whitespace-only text at body level is skipped. Other text gets wrapped in an
 					// anonymous paragraph.
@@ -542,7 +538,7 @@ namespace Imaging.Framework.Html
 					{
 						BlockElement textBlock = BlockElement.LoadImage(tag.GetTagName());
 						textBlock.SetLayoutPending(tag.GetCollapseWhitespace());
-						this.Children().Add(textBlock);
+						this.Children.Add(textBlock);
 						textBlock.ParseContent(tag);
 						continue;
 					}
@@ -563,8 +559,8 @@ namespace Imaging.Framework.Html
 								 "topmargin",
 								 "rightmargin",
 								 "bottommargin"};
-			this.SetHost(tag.ApplyPresentationAttributes(this.Host(),this,names));
-			this.SetHost(tag.ApplyTagStyles(this.Host(),this));
+			this.SetHost(tag.ApplyPresentationAttributes(this.Host,this,names));
+			this.SetHost(tag.ApplyTagStyles(this.Host,this));
 			tag.SkipWhitespace();
 		}
 
@@ -572,15 +568,15 @@ namespace Imaging.Framework.Html
 		{
 			if(element != null)
 			{
-				if(element.Host() == null)
+				if(element.Host == null)
 				{
 					element.SetHost(new TextStyle());
-					element.Host().RightToLeft(this.IsLayoutPending());
+					element.Host.RightToLeft = this.IsLayoutPending;
 				}
-				element.Host().HotkeyPrefix(System.Drawing.Text.HotkeyPrefix.Show);
+				element.Host.HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.Show;
 
-				if(element.HasChildren())
-					foreach(Element child in element.Children())
+				if(element.HasChildren)
+					foreach(Element child in element.Children)
 						this.ApplyHotkeyPrefix(child);
 			}
 		}
@@ -591,17 +587,17 @@ namespace Imaging.Framework.Html
 		/// </summary>
 		private static void CollectAnimatedImages(ArrayList images,Element element)
 		{
-			ImageSource source = element as ImageSource;
-			if(source != null && source.b() != null)
+			ImageItem source = element as ImageItem;
+			if(source != null && source.Image != null)
 			{
 				FrameDimension dimension = new FrameDimension(
-					source.b().FrameDimensionsList[0]);
-				if(source.b().GetFrameCount(dimension) > 1 && !images.Contains(source.b()))
-				   images.Add(source.b());
+					source.Image.FrameDimensionsList[0]);
+				if(source.Image.GetFrameCount(dimension) > 1 && !images.Contains(source.Image))
+				   images.Add(source.Image);
 			}
 
-			if(element != null && element.HasChildren())
-				foreach(Element child in element.Children())
+			if(element != null && element.HasChildren)
+				foreach(Element child in element.Children)
 					CollectAnimatedImages(images,child);
 		}
 	}

@@ -79,8 +79,8 @@ namespace Imaging.Framework.Html
 		{
 			tag.OnText("span");
 			tag.GetTagName();
-			int depth =  this.owner.Depth();
-			if(tag.IsBlockTag())
+			int depth =  this.owner.Depth;
+			if(tag.IsBlockTag)
 			{
 				this.ResolveStyle(tag);
 				tag.ReadNextElement();
@@ -90,7 +90,7 @@ namespace Imaging.Framework.Html
 				if(tag.GetTagName() == string.Empty)
 				{
 					// Text is normalized only when the owner's style turns word wrap off.
-					bool normalize = this.owner.Host() != null && !this.owner.Host().WordWrap();
+					bool normalize = this.owner.Host != null && !this.owner.Host.WordWrap;
 					string text = tag.GetNormalizedText(normalize);
 					if(text.Length > 0)
 					{
@@ -106,21 +106,21 @@ namespace Imaging.Framework.Html
 				}
 				else if(tag.GetTagName() == "hr")
 				{
-					this.owner.Children().Add(new HorizontalRule(tag));
+					this.owner.Children.Add(new HorizontalRule(tag));
 					tag.SkipWhitespace();
 					tag.ReadNextElement();
 				}
-				else if(tag.IsBlockTag())
+				else if(tag.IsBlockTag)
 				{
 					InlineElement inline = InlineElement.Create(tag.GetTagName(),this.owner,this.style);
 					inline.ParseInline(tag);
 				}
-				else if(tag.IsBlockEndTag())
+				else if(tag.IsBlockEndTag)
 				{
 					tag.ReadNextElement();
 					break;
 				}
-				else if(tag.IsInlineTag() || tag.IsInlineEndTag())
+				else if(tag.IsInlineTag || tag.IsInlineEndTag)
 					break;	
 				else
 				{
@@ -128,7 +128,7 @@ namespace Imaging.Framework.Html
 					tag.ReadNextElement();
 				}
 			}
-			this.owner.Depth(depth);
+			this.owner.Depth = depth;
 			tag.OnComment("span");
 		}
 
@@ -139,7 +139,7 @@ namespace Imaging.Framework.Html
 
 	}
 
-	internal class HorizontalRule : ContentElement
+	internal class HorizontalRule : StackLayout
 	{
 		private static System.Drawing.Bitmap edgeImage;
 		private int widthPercent = -1;
@@ -167,35 +167,35 @@ namespace Imaging.Framework.Html
 		{
 			bool collapseWhitespace = tag != null && tag.GetCollapseWhitespace();
 			this.SetLayoutPending(collapseWhitespace);
-			this.SetHost(HtmlHelper.a());
-			this.Host().VerticalAlignment(SpacingMode.Center);
-			this.Host().HorizontalAlignment(SpacingMode.Center);
-			this.Host().RightToLeft(collapseWhitespace);
-			TextStyle lineStyle = HtmlHelper.a();
-			lineStyle.Image(edgeImage);
-			lineStyle.ImageLayout(BulletStyle.Stretch);
-			lineStyle.RightToLeft(collapseWhitespace);
+			this.SetHost(HtmlHelper.CreateStyle());
+			this.Host.VerticalAlignment = SpacingMode.Center;
+			this.Host.HorizontalAlignment = SpacingMode.Center;
+			this.Host.RightToLeft = collapseWhitespace;
+			TextStyle lineStyle = HtmlHelper.CreateStyle();
+			lineStyle.Image = edgeImage;
+			lineStyle.ImageLayout = BulletStyle.Stretch;
+			lineStyle.RightToLeft = collapseWhitespace;
 			Element line = new Element(lineStyle);
 			line.SetHeight(2);
-			this.Children().Add(line);
+			this.Children.Add(line);
 			if(tag != null)
 			{
-				this.SetHost(tag.ApplyStyleRules(this.Host(),this,tag.GetTagName()));
+				this.SetHost(tag.ApplyStyleRules(this.Host,this,tag.GetTagName()));
 				// Noshade replaces the bevel image with a flat fill.
 				if(tag.GetAttributes().Contains("noshade"))
 				{
-					lineStyle.Image(null);
-					lineStyle.FillBrush(SystemBrushes.Control);
+					lineStyle.Image = null;
+					lineStyle.FillBrush = SystemBrushes.Control;
 				}
 				string color;
 				color = tag.GetAttributes()["color"] as string;
 				if(color != null && color.Length >0)
-					lineStyle.ForegroundColor(HtmlHelper.d(color));
+					lineStyle.ForegroundColor = HtmlHelper.ToColor(color);
 
 				string size;
 				size = tag.GetAttributes()["size"] as string;
 				if(size != null && size.Length > 0)
-					line.SetHeight(System.Math.Max(HtmlHelper.b(size),1));
+					line.SetHeight(System.Math.Max(HtmlHelper.ToInt(size),1));
 		
 				string width;
 				width = tag.GetAttributes()["width"] as string;
@@ -204,16 +204,16 @@ namespace Imaging.Framework.Html
 				if(width != null && width.Length > 0 && width.EndsWith("%"))
 				{
 					width = width.Substring(0,width.Length-1);
-					this.widthPercent = HtmlHelper.b(width);
+					this.widthPercent = HtmlHelper.ToInt(width);
 				}	
 
 				string align;
 				align = tag.GetAttributes()["align"] as string;
 				if(align != null && align.Length > 0)
 				{
-					object alignment = HtmlHelper.m(align);
+					object alignment = HtmlHelper.ToAlignment(align);
 					if(alignment != null)
-						this.Host().HorizontalAlignment((SpacingMode)alignment);
+						this.Host.HorizontalAlignment = (SpacingMode)alignment;
 				}
 			}
 		}
@@ -224,30 +224,30 @@ namespace Imaging.Framework.Html
 		
 		public override void OnPaint2(Graphics graphics)
 		{
-			if(this.IsArranged())
+			if(this.IsArranged)
 			{
 				int width =10;
 				// A parent width of 1000000 is treated as unbounded, and the rule then falls back
 				// to a width of 10.
-				if(this.Parent() != null && this.Parent().Width() != 1000000)
+				if(this.Parent != null && this.Parent.Width != 1000000)
 				{
-					if(this.Parent().GetVisibleBounds().Width > 0)
-						width = this.Parent().GetVisibleBounds().Width;
+					if(this.Parent.GetVisibleBounds().Width > 0)
+						width = this.Parent.GetVisibleBounds().Width;
 				}
 				this.SetWidth(width);
 
 				int percent = this.widthPercent;
 				if(percent < 0 || percent > 100)
 					percent = 100;
-				this.Children().a(0).SetWidth(this.GetVisibleBounds().Width*percent/100);
+				this.Children.GetElement(0).SetWidth(this.GetVisibleBounds().Width*percent/100);
 				
 				TextStyle style;
-				style = this.Host();
+				style = this.Host;
 				// A non-negative EndIndex fixes the height. Otherwise the height is the line
 				// height plus half the font height plus vertical margin and padding.
-				this.SetHeight((style.EndIndex() >= 0? style.EndIndex():
-					this.Children().a(0).Height()+ TextStyle.ResolveFont(this).Height/2 + style.Margin().Vertical() + 
-					style.Padding().Vertical()
+				this.SetHeight((style.EndIndex >= 0? style.EndIndex:
+					this.Children.GetElement(0).Height+ TextStyle.ResolveFont(this).Height/2 + style.Margin.Vertical + 
+					style.Padding.Vertical
 					));
 			
 				base.OnPaint2(graphics);

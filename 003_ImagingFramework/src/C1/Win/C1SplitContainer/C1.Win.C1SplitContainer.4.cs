@@ -8,7 +8,7 @@ namespace C1.Win.C1SplitContainer
     using System.Text;
     using System.Windows.Forms;
 
-    internal class FixedLinePainter : bc
+    internal class FixedLinePainter : StackLayout
     {
         private C1SplitterPanel panel;
         private bool isVertical;
@@ -32,7 +32,7 @@ namespace C1.Win.C1SplitContainer
         {
             C1SplitContainer splitContainer = this.panel.SplitContainer;
             TextStyle style = styles.a(ScStyles.FixedLine).Clone();
-            style.FillColor(splitContainer.FixedLineColor);
+            style.FillColor = splitContainer.FixedLineColor;
             if (this.isVertical)
             {
                 this.SetWidth(splitContainer.FixedLineWidth);
@@ -45,11 +45,11 @@ namespace C1.Win.C1SplitContainer
         }
     }
 
-    internal class PanelHeaderLayer : ad, r, IToolTipProvider
+    internal class PanelHeaderLayer : VerticalStackLayout, r, IToolTipProvider
     {
         private C1SplitterPanel panel;
         private EllipsisTextPainter textPainter;
-        private bc headerPainter;
+        private StackLayout headerPainter;
         private string toolTipText;
         private FixedLinePainter fixedLine;
 
@@ -62,25 +62,25 @@ namespace C1.Win.C1SplitContainer
             this.headerPainter = new HeaderPainter(panel);
             this.textPainter = new EllipsisTextPainter(this);
             this.fixedLine = new FixedLinePainter(panel, false);
-            this.headerPainter.Children().Add(this.textPainter);
-            this.Children().Add(this.headerPainter);
-            this.Children().Add(this.fixedLine);
+            this.headerPainter.Children.Add(this.textPainter);
+            this.Children.Add(this.headerPainter);
+            this.Children.Add(this.fixedLine);
         }
 
         internal void LayoutHeader(StyleSet styles)
         {
             this.textPainter.LoadBitmap(this.panel.Text);
             this.SetHost(styles.a(ScStyles.PanelHeader));
-            TextStyle style = this.textPainter.Host();
+            TextStyle style = this.textPainter.Host;
             // The bold font built on an earlier layout belongs to this style, so it is disposed
             // and cleared before a new one is made, which keeps GDI fonts from leaking.
-            if ((style != null) && (style.Font() != null))
+            if ((style != null) && (style.Font != null))
             {
-                style.Font().Dispose();
-                style.Font((Font) null);
-                if (style.SelectedStyle() != null)
+                style.Font.Dispose();
+                style.Font = (Font) null;
+                if (style.SelectedStyle != null)
                 {
-                    style.SelectedStyle().Font((Font) null);
+                    style.SelectedStyle.Font = (Font) null;
                 }
             }
             PanelTextAlign headerTextAlign = this.panel.HeaderTextAlign;
@@ -89,7 +89,7 @@ namespace C1.Win.C1SplitContainer
             // leading edge.
             if (this.panel.Rtl)
             {
-                style.RightToLeft(true);
+                style.RightToLeft = true;
                 if (headerTextAlign == PanelTextAlign.Left)
                 {
                     headerTextAlign = PanelTextAlign.Right;
@@ -102,15 +102,15 @@ namespace C1.Win.C1SplitContainer
             switch (headerTextAlign)
             {
                 case PanelTextAlign.Left:
-                    style.HorizontalAlignment(SpacingMode.Near);
+                    style.HorizontalAlignment = SpacingMode.Near;
                     break;
 
                 case PanelTextAlign.Right:
-                    style.HorizontalAlignment(SpacingMode.Far);
+                    style.HorizontalAlignment = SpacingMode.Far;
                     break;
 
                 case PanelTextAlign.Center:
-                    style.HorizontalAlignment(SpacingMode.Center);
+                    style.HorizontalAlignment = SpacingMode.Center;
                     break;
             }
             C1SplitContainer splitContainer = this.panel.SplitContainer;
@@ -119,11 +119,11 @@ namespace C1.Win.C1SplitContainer
             {
                 color = splitContainer.ForeColor;
             }
-            style.ForegroundColor(color);
+            style.ForegroundColor = color;
             if (splitContainer.BoldHeaderFont)
             {
-                style.Font(new Font(splitContainer.Font, splitContainer.Font.Style | FontStyle.Bold));
-                style.SelectedStyle().Font(style.Font());
+                style.Font = new Font(splitContainer.Font, splitContainer.Font.Style | FontStyle.Bold);
+                style.SelectedStyle.Font = style.Font;
             }
             this.textPainter.SetHost(style);
             style = styles.a(ScStyles.PanelTextCell).Clone();
@@ -132,15 +132,15 @@ namespace C1.Win.C1SplitContainer
                 case PanelTextAlign.Left:
                     // HeaderTextOffset pads only the aligned edge; the opposite side keeps 3
                     // pixels, so ellipsis text does not touch the border.
-                    style.Padding(new Thickness(splitContainer.HeaderTextOffset, 0, 3, 0));
+                    style.Padding = new Thickness(splitContainer.HeaderTextOffset, 0, 3, 0);
                     break;
 
                 case PanelTextAlign.Right:
-                    style.Padding(new Thickness(3, 0, splitContainer.HeaderTextOffset, 0));
+                    style.Padding = new Thickness(3, 0, splitContainer.HeaderTextOffset, 0);
                     break;
 
                 case PanelTextAlign.Center:
-                    style.Padding(new Thickness(3, 0, 3, 0));
+                    style.Padding = new Thickness(3, 0, 3, 0);
                     break;
             }
             color = this.panel.s();
@@ -148,7 +148,7 @@ namespace C1.Win.C1SplitContainer
             {
                 color = Color.Transparent;
             }
-            style.FillColor(color);
+            style.FillColor = color;
             this.headerPainter.SetHost(style);
             if (splitContainer.LineBelowHeader)
             {
@@ -162,22 +162,22 @@ namespace C1.Win.C1SplitContainer
                 }
                 this.headerPainter.SetHeight(Math.Max(0, splitContainer.HeaderHeight - lineWidth));
                 style = styles.a(ScStyles.FixedLine).Clone();
-                style.FillColor(this.panel.d());
+                style.FillColor = this.panel.d();
                 this.fixedLine.SetHeight(lineWidth);
                 this.fixedLine.SetHost(style);
                 // The line is added or removed only when its parent state differs, so repeated
                 // layouts never add it twice.
-                if (this.fixedLine.Parent() == null)
+                if (this.fixedLine.Parent == null)
                 {
-                    this.Children().Add(this.fixedLine);
+                    this.Children.Add(this.fixedLine);
                 }
             }
             else
             {
                 this.headerPainter.SetHeight(splitContainer.HeaderHeight);
-                if (this.fixedLine.Parent() != null)
+                if (this.fixedLine.Parent != null)
                 {
-                    this.Children().Remove(this.fixedLine);
+                    this.Children.Remove(this.fixedLine);
                 }
             }
         }
@@ -232,9 +232,9 @@ namespace C1.Win.C1SplitContainer
             this.toolTipText = text;
         }
 
-        string IToolTipProvider.a()
+        string IToolTipProvider.ToolTipText
         {
-            return this.toolTipText;
+            get { return this.toolTipText; }
         }
 
         public C1SplitterPanel OwnerPanel()
@@ -242,7 +242,7 @@ namespace C1.Win.C1SplitContainer
             return this.panel;
         }
 
-        private class HeaderPainter : bc
+        private class HeaderPainter : StackLayout
         {
             private C1SplitterPanel panel;
             private bool finished;
@@ -304,8 +304,8 @@ namespace C1.Win.C1SplitContainer
         /// </summary>
         internal void LayoutPanelHost(StyleSet styles)
         {
-            this.Children().Clear();
-            this.outerLayout.Children().Clear();
+            this.Children.Clear();
+            this.outerLayout.Children.Clear();
             this.SetHost(styles.a(ScStyles.PanelHost));
             if (this.panel.p())
             {
@@ -337,8 +337,8 @@ namespace C1.Win.C1SplitContainer
                 if (this.panel.BorderWidth > 0)
                 {
                     outerPanel = outerPanel.Clone();
-                    outerPanel.Border(new Thickness(this.panel.BorderWidth));
-                    outerPanel.BackgroundColor(this.panel.i());
+                    outerPanel.Border = new Thickness(this.panel.BorderWidth);
+                    outerPanel.BackgroundColor = this.panel.i();
                 }
                 this.outerLayout.SetHost(outerPanel);
                 this.AddElement(this.outerLayout, DockStyle.Fill);
@@ -351,7 +351,7 @@ namespace C1.Win.C1SplitContainer
         }
     }
 
-    internal abstract class SplitterHandle : bc
+    internal abstract class SplitterHandle : StackLayout
     {
         private Rectangle dragBounds;
         private C1SplitterPanel panel;
@@ -516,13 +516,13 @@ namespace C1.Win.C1SplitContainer
             TextStyle style = styles.a(ScStyles.Splitter).Clone();
             if (splitContainer.UseSizingCursor)
             {
-                style.Cursor(Cursors.SizeNS);
+                style.Cursor = Cursors.SizeNS;
             }
             else
             {
-                style.Cursor(Cursors.HSplit);
+                style.Cursor = Cursors.HSplit;
             }
-            style.FillColor(splitContainer.SplitterColor);
+            style.FillColor = splitContainer.SplitterColor;
             this.SetHeight(splitContainer.SplitterWidth);
             this.SetHost(style);
         }
@@ -543,7 +543,7 @@ namespace C1.Win.C1SplitContainer
             {
                 return false;
             }
-            this.startSize = this.OwnerPanel().PanelHost.Height();
+            this.startSize = this.OwnerPanel().Height;
             C1SplitContainer splitContainer = this.OwnerContainer();
             int splitterWidth = splitContainer.SplitterWidth;
             int fixedLineWidth = splitContainer.FixedLineWidth;
@@ -597,11 +597,11 @@ namespace C1.Win.C1SplitContainer
                 }
                 if ((panel.Dock != dock) || !panel.Resizable)
                 {
-                    availablePanelHostSpace -= panel.PanelHost.Height();
+                    availablePanelHostSpace -= panel.Height;
                     availablePanelHostSpace -= panel.Resizable ? splitterWidth : fixedLineWidth;
                     continue;
                 }
-                limit = Math.Min(limit, (this.startSize + panel.PanelHost.Height()) - panel.MinHeight);
+                limit = Math.Min(limit, (this.startSize + panel.Height) - panel.MinHeight);
                 break;
             }
             this.maxSize = limit;
@@ -853,13 +853,13 @@ namespace C1.Win.C1SplitContainer
             TextStyle style = styles.a(ScStyles.Splitter).Clone();
             if (splitContainer.UseSizingCursor)
             {
-                style.Cursor(Cursors.SizeWE);
+                style.Cursor = Cursors.SizeWE;
             }
             else
             {
-                style.Cursor(Cursors.VSplit);
+                style.Cursor = Cursors.VSplit;
             }
-            style.FillColor(splitContainer.SplitterColor);
+            style.FillColor = splitContainer.SplitterColor;
             this.SetWidth(splitContainer.SplitterWidth);
             this.SetHost(style);
         }
@@ -875,7 +875,7 @@ namespace C1.Win.C1SplitContainer
             {
                 return false;
             }
-            this.startSize = this.OwnerPanel().PanelHost.Width();
+            this.startSize = this.OwnerPanel().Width;
             C1SplitContainer splitContainer = this.OwnerContainer();
             int splitterWidth = splitContainer.SplitterWidth;
             int fixedLineWidth = splitContainer.FixedLineWidth;
@@ -924,11 +924,11 @@ namespace C1.Win.C1SplitContainer
                 }
                 if ((panel.Dock != dock) || !panel.Resizable)
                 {
-                    availablePanelHostSpace -= panel.PanelHost.Width();
+                    availablePanelHostSpace -= panel.Width;
                     availablePanelHostSpace -= panel.Resizable ? splitterWidth : fixedLineWidth;
                     continue;
                 }
-                limit = Math.Min(limit, (this.startSize + panel.PanelHost.Width()) - panel.MinWidth);
+                limit = Math.Min(limit, (this.startSize + panel.Width) - panel.MinWidth);
                 break;
             }
             this.maxSize = limit;
@@ -1152,7 +1152,7 @@ namespace C1.Win.C1SplitContainer
         public override void PaintSelf(Graphics g, Rectangle bounds)
         {
             string text = this.GetText();
-            TextStyle style = this.Container();
+            TextStyle style = this.Container;
             bool truncated = false;
             // Shortening only happens when the owner asks for it; otherwise the text is painted in
             // full.
@@ -1170,7 +1170,7 @@ namespace C1.Win.C1SplitContainer
                     needed.Size = style.MeasureContent(this, g, text, -1);
                     needed = style.GetInnerBounds(needed);
                     fits = true;
-                    if ((needed.Width > this.Width()) || (needed.Height > this.Height()))
+                    if ((needed.Width > this.Width) || (needed.Height > this.Height))
                     {
                         // The full, untruncated text is handed to the owner once, on the first
                         // shortening, so it can show it as a tooltip.
