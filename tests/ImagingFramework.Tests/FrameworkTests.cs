@@ -182,7 +182,10 @@ namespace ImagingFramework.Tests
             Assert.Same(SystemBrushes.GrayText, TextStyle.ResolveForegroundBrush(styled));
 
             Assert.True(TextStyle.ResolveFontHeight(child) > TextStyle.ResolveFontHeight(new TextElement("z")));
+            // the root style is locked: a change is refused (the setter keeps the value before it refuses, so set it back the same way)
+            var rootFont = TextStyle.RootStyle.Font;
             Assert.Throws<Exception>(() => TextStyle.RootStyle.Font = font);
+            Assert.Throws<Exception>(() => TextStyle.RootStyle.Font = rootFont);
 
             var alignedLeft = Layout(new StackLayout(new TextStyle { Font = font }), 300, 40, new TextElement("x"));
             var alignedRight = Layout(new StackLayout(new TextStyle { Font = font, HorizontalAlignment = SpacingMode.Far }), 300, 40, new TextElement("x"));

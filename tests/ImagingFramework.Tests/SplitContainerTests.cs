@@ -103,8 +103,6 @@ namespace ImagingFramework.Tests
                 Assert.Equal(new Rectangle(1, 22, 80, 177), narrow.Bounds);
                 IToolTipProvider[] headers = { Find<PanelHeaderLayer>(narrow.PanelHost), Find<PanelHeaderLayer>(wide.PanelHost) };
                 Assert.Equal("A header text far too long for its panel", headers[0].ToolTipText);
-                var tp = Find<EllipsisTextPainter>(wide.PanelHost);
-                using (var g = Graphics.FromImage(bitmap)) System.IO.File.WriteAllText("/tmp/dbg.txt", tp.Bounds + " " + tp.Container.MeasureContent(tp, g, "Short", -1) + " " + tp.Container.GetInnerBounds(new Rectangle(Point.Empty, tp.Container.MeasureContent(tp, g, "Short", -1))) + " font=" + TextStyle.ResolveFont(tp) + " rm=" + tp.Container.RenderMode);
                 Assert.Equal("", headers[1].ToolTipText);
             }
         }

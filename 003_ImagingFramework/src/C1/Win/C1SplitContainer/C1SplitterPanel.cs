@@ -2,7 +2,6 @@ namespace C1.Win.C1SplitContainer
 {
     using System;
     using System.Collections.Generic;
-    using System.ComponentModel;
     using System.Drawing;
     using System.Windows.Forms;
 
@@ -22,7 +21,6 @@ namespace C1.Win.C1SplitContainer
     /// Its size along the dock axis is SizeRatio percent of the room left for it, or Width/Height
     /// when SizeRatio is 0; the last visible panel fills what is left.
     /// </summary>
-    [ToolboxItem(false)]
     public class C1SplitterPanel : Panel
     {
         private C1SplitContainer container;
@@ -146,7 +144,11 @@ namespace C1.Win.C1SplitContainer
 
         internal bool Resizable { get; set; }
 
-        internal bool Collapsible { get; set; }
+        /// <summary>A hidden panel leaves no collapsed handle behind in this layout.</summary>
+        internal bool Collapsible
+        {
+            get { return false; }
+        }
 
         internal bool ResizeWhileDragging { get; set; }
 

@@ -152,7 +152,6 @@ namespace C1.Win.C1SplitContainer
                 this.FormBorderStyle = FormBorderStyle.None;
                 this.ShowInTaskbar = false;
                 this.StartPosition = FormStartPosition.Manual;
-                this.MinimumSize = new Size(1, 1);
             }
 
             protected override bool ShowWithoutActivation
