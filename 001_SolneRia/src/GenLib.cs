@@ -755,9 +755,9 @@ namespace SolneRia
                 return ConvertIntegerToWords(Convert.ToInt32(NumberValue));
             else
             {
-                int FracNo = Convert.ToInt32(Convert.ToInt32((NumberValue - Convert.ToInt32(NumberValue)) * 100));
+                int FracNo = Convert.ToInt32(Convert.ToInt32((NumberValue - Math.Truncate(NumberValue)) * 100));
 
-                return (ConvertIntegerToWords(Convert.ToInt32(NumberValue)) + " dollars  and " + ConvertIntegerToWords(FracNo) + " cents");
+                return (ConvertIntegerToWords((int)Math.Truncate(NumberValue)) + " dollars  and " + ConvertIntegerToWords(FracNo) + " cents");
             }
 
         }
@@ -818,10 +818,10 @@ namespace SolneRia
                         switch (i)
                         {
                             case 3:
-                                returnData = returnData + thousand[1] + Numberword;
+                                if (NumberValue / 1000 % 1000 != 0) returnData = returnData + thousand[1] + Numberword;
                                 break;
                             case 6:
-                                returnData = returnData + thousand[2] + Numberword;
+                                if (NumberValue / 1000000 % 1000 != 0) returnData = returnData + thousand[2] + Numberword;
                                 break;
                             case 9:
                                 returnData = returnData + thousand[3] + Numberword;
@@ -1030,7 +1030,7 @@ namespace SolneRia
 
             double MainQty = MainUnitPack == 1 ? Qty : Math.Truncate(Qty);
             double SubQty = SubUnitPack == 1 ? (Qty - MainQty) * MainUnitPack : Math.Truncate((Qty - MainQty) * MainUnitPack + 0.0000000001);
-            double SmallQty = (Qty - MainQty - SubQty / MainUnitPack) * SubUnitPack * MainUnitPack;
+            double SmallQty = Math.Round((Qty - MainQty - SubQty / MainUnitPack) * SubUnitPack * MainUnitPack, 2);
 
             string ret = String.Format("{0} {1} ", Math.Round(MainQty, 2), MainUnit);
 

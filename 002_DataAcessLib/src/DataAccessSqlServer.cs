@@ -243,8 +243,7 @@ namespace DataAcessLib
         }
 
         /// <summary>
-        /// Non-query execution. No reopen happens here, so an AutoClose connection closed by an
-        /// earlier call makes this return Error.
+        /// Non-query execution. A connection closed by AutoClose is reopened first.
         /// </summary>
         public ExecResult ExecuteData(string Sql, bool GetNewID = false, bool RaiseErr = false)
         {
@@ -253,6 +252,7 @@ namespace DataAcessLib
             SqlCommand Cmd = new SqlCommand();
             try
             {
+                if (MyDc.State == ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = MyTrans;
                 Cmd.CommandText = Sql;
@@ -295,6 +295,7 @@ namespace DataAcessLib
             SqlCommand Cmd = new SqlCommand();
             try
             {
+                if (MyDc.State == ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = MyTrans;
                 Cmd.CommandText = Sql;
@@ -332,6 +333,7 @@ namespace DataAcessLib
             SqlCommand Cmd = new SqlCommand();
             try
             {
+                if (MyDc.State == ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = MyTrans;
                 Cmd.CommandText = Sql;
@@ -364,6 +366,7 @@ namespace DataAcessLib
             SqlCommand Cmd = new SqlCommand();
             try
             {
+                if (MyDc.State == ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = MyTrans;
                 Cmd.CommandText = Sql;

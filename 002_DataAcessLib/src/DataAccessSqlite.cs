@@ -276,8 +276,8 @@ namespace DataAcessLib
             SqliteCommand Cmd = new SqliteCommand();
             try
             {
-                // Unlike GetData, this does not reopen a closed connection, so after an AutoClose
-                // call this method fails and returns Error.
+                // AutoClose closes the connection after each call, so it is reopened here.
+                if (MyDc.State == System.Data.ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = MyTrans;
                 Cmd.CommandText = Sql;
@@ -321,6 +321,7 @@ namespace DataAcessLib
             SqliteCommand Cmd = new SqliteCommand();
             try
             {
+                if (MyDc.State == System.Data.ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = MyTrans;
                 Cmd.CommandText = Sql;
@@ -358,7 +359,7 @@ namespace DataAcessLib
             SqliteCommand Cmd = new SqliteCommand();
             try
             {
-                // Like ExecuteData, this does not reopen a closed connection.
+                if (MyDc.State == System.Data.ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = MyTrans;
                 Cmd.CommandText = Sql;
@@ -391,6 +392,7 @@ namespace DataAcessLib
             SqliteCommand Cmd = new SqliteCommand();
             try
             {
+                if (MyDc.State == System.Data.ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = MyTrans;
                 Cmd.CommandText = Sql;
@@ -415,8 +417,8 @@ namespace DataAcessLib
         }
         /// <summary>
         /// Replaces DBNull in place according to the column's declared type name, which must match
-        /// a case exactly. Any other type name keeps DBNull. The switch compares case-sensitively,
-        /// so "INT" does not match "int".
+        /// a case, compared in lower case: the provider gives some declared names in upper case
+        /// (int as INT). Any other type name keeps DBNull.
         /// </summary>
         private void FixDbNullValues(ref object[] dt, string[] Types)
         {
@@ -424,7 +426,7 @@ namespace DataAcessLib
             {
                 if (dt[i] == DBNull.Value)
                 {
-                    switch (Types[i])
+                    switch (Types[i].ToLowerInvariant())
                     {
                         case "int":
                         case "bigint":

@@ -192,7 +192,7 @@ Public Class FinalReports
         lRTotal.BackColor = FormRed
         lRHeader.BackColor = FormRed
 
-        Dim DTA As IDataAccess = GetDataEngin(False, ConBehavior.Default)
+        Dim DTA As IDataAccess = GetDataEngin(False, ConBehavior.None)
         Dim Rs As ResultSet
         Dim AccList As New List(Of AccInfo)
         Dim Sql As String
@@ -479,7 +479,7 @@ Public Class FinalReports
         lRTotal.BackColor = FormGreen
         lRHeader.BackColor = FormGreen
 
-        Dim DTA As IDataAccess = GetDataEngin(False, ConBehavior.Default)
+        Dim DTA As IDataAccess = GetDataEngin(False, ConBehavior.None)
         Dim Rs As ResultSet
         Dim AccList As New List(Of AccInfo)
         Dim Sql As String
@@ -699,7 +699,7 @@ Public Class FinalReports
         fgITree.Cols("BalDb").Visible = True
         fgITree.Cols("BalCr").Visible = True
 
-        Dim DTA As IDataAccess = GetDataEngin(False, ConBehavior.Default)
+        Dim DTA As IDataAccess = GetDataEngin(False, ConBehavior.None)
         Dim Rs As ResultSet
         Dim AccList As New List(Of AccInfo)
         Dim Sql As String

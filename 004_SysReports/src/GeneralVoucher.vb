@@ -111,7 +111,7 @@ Public Class GeneralVoucher
                 End If
                 ' AccName and CurSign are given the IDs, not names; their combo lists from
                 ' Form_Load are keyed on ID.
-                fgAddItem(fgMain, {"ID‚" & MyReader("ID") _
+                fgAddItem(fgMain, New String() {"ID‚" & MyReader("ID") _
                                   , "Date‚" & SafeDate(MyReader("MoveDate"), "", "dd/MM/yyyy") _
                                   , "Ser‚" & BatchNo _
                                   , "AccID‚" & MyReader("AccID") _

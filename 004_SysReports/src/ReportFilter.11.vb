@@ -171,7 +171,7 @@ Partial Public Class ReportFilter
         ' The report and the grid read from this copy, not from the filled DataSet itself.
         SelectDs1 = SelectDs.Copy
 
-        Dim CatList() As String
+        Dim CatList As String
         If ShowType = "Rep" Then
             Rep = New ReportDocument
             Rep.Load(ReportName)

@@ -112,7 +112,7 @@ Partial Public Class ReportFilter
             If Not ItSpec(I) Is Nothing AndAlso ItSpec(I).Trim <> "" Then SDA.SelectCommand.Parameters.AddWithValue("@Spec" & I, ItSpec(I))
         Next
         SDA.Fill(MyDS) : MyDT = MyDS.Copy
-        Dim Rs As String, T() As String
+        Dim Rs As String, T As String
         If ShowType = "Rep" Then
             Dim MyRepDoc As New ReportDocument
             MyRepDoc.Load(ReportName)

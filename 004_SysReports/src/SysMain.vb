@@ -439,7 +439,7 @@ Module SysMain
         c.ResumeBinding()
     End Sub
 
-    Public Sub LoadFormDims(ByVal f As Form, ByVal job As String)
+    Public Sub LoadFormDims(ByVal f As Form, Optional ByVal job As String = "")
         Dim xDoc As New XmlDocument, xPar As XmlNode, xItem As XmlNode
         Dim FT As Long, FL As Long, FH As Long, FW As Long, WS As Integer
         Try
@@ -472,7 +472,7 @@ Module SysMain
         End Try
     End Sub
 
-    Public Sub SaveFormDims(ByVal f As Form, ByVal job As String)
+    Public Sub SaveFormDims(ByVal f As Form, Optional ByVal job As String = "")
         Dim xDoc As New XmlDocument, xPar As XmlNode, xItem As XmlNode
         Try
             xDoc.Load(MySysPaths.DimsInfo)
@@ -496,7 +496,7 @@ Module SysMain
         End Try
     End Sub
 
-    Public Sub LoadGridDims(ByVal fg As C1.Win.C1FlexGrid.C1FlexGrid, ByVal fName As String, ByVal fJob As String)
+    Public Sub LoadGridDims(ByVal fg As C1.Win.C1FlexGrid.C1FlexGrid, ByVal fName As String, Optional ByVal fJob As String = "")
         Dim xDoc As New XmlDocument, xPar As XmlNode, xItem As XmlNode, arrCols As Array
         Try
             xDoc.Load(MySysPaths.DimsInfo)
@@ -521,7 +521,7 @@ Module SysMain
         End Try
     End Sub
 
-    Public Sub SaveGridDims(ByVal fg As C1.Win.C1FlexGrid.C1FlexGrid, ByVal fName As String, ByVal fJob As String)
+    Public Sub SaveGridDims(ByVal fg As C1.Win.C1FlexGrid.C1FlexGrid, ByVal fName As String, Optional ByVal fJob As String = "")
         Dim xDoc As New XmlDocument, xPar As XmlNode, xItem As XmlNode, Dims As String = ""
         For i = 0 To fg.RightCol
             If fg.Cols(i).Name <> "" AndAlso fg.Cols(i).Format <> "SysHide" Then
@@ -546,7 +546,7 @@ Module SysMain
         End Try
     End Sub
 
-    Public Sub LoadIgDims(ByVal ig As InputGrid, ByVal fName As String, ByVal fJob As String)
+    Public Sub LoadIgDims(ByVal ig As InputGrid, ByVal fName As String, Optional ByVal fJob As String = "")
         Dim xDoc As New XmlDocument, xPar As XmlNode, xItem As XmlNode, Items As String
         Try
             xDoc.Load(MySysPaths.DimsInfo)
@@ -562,7 +562,7 @@ Module SysMain
         End Try
     End Sub
 
-    Public Sub SaveIgDims(ByVal ig As InputGrid, ByVal fName As String, ByVal fJob As String)
+    Public Sub SaveIgDims(ByVal ig As InputGrid, ByVal fName As String, Optional ByVal fJob As String = "")
         Dim xDoc As New XmlDocument, xPar As XmlNode, xItem As XmlNode
         Try
             xDoc.Load(MySysPaths.DimsInfo)
@@ -581,7 +581,7 @@ Module SysMain
         End Try
     End Sub
 
-    Public Sub LoadSplitDims(ByVal splt As C1.Win.C1SplitContainer.C1SplitContainer, ByVal fName As String, ByVal fJob As String)
+    Public Sub LoadSplitDims(ByVal splt As C1.Win.C1SplitContainer.C1SplitContainer, ByVal fName As String, Optional ByVal fJob As String = "")
         Dim xDoc As New XmlDocument, xPar As XmlNode, xItem As XmlNode, arrCols As Array
         Try
             xDoc.Load(MySysPaths.DimsInfo)
@@ -612,7 +612,7 @@ Module SysMain
         End Try
     End Sub
 
-    Public Sub SaveSplitDims(ByVal splt As C1.Win.C1SplitContainer.C1SplitContainer, ByVal fName As String, ByVal fJob As String)
+    Public Sub SaveSplitDims(ByVal splt As C1.Win.C1SplitContainer.C1SplitContainer, ByVal fName As String, Optional ByVal fJob As String = "")
         Dim xDoc As New XmlDocument, xPar As XmlNode, xItem As XmlNode, Dims As String = ""
         For i = 0 To splt.Panels.Count - 1
             Dims &= splt.Panels(i).Name & ";" & splt.Panels(i).Width & ";" & splt.Panels(i).Height & ","
@@ -1002,7 +1002,7 @@ Module SysMain
     End Sub
 
     Public Function GetCustGroups() As List(Of SysItem)
-        Dim DE1 As IDataAccess = GetDataEngin(, ConBehavior.OpenClose), RS1 As ResultSet
+        Dim DE1 As IDataAccess = GetDataEngin(, ConBehavior.AutoClose), RS1 As ResultSet
         Dim BL As New List(Of SysItem)
         Try
             RS1 = DE1.GetData("SELECT ID, [Name] As GrName FROM FixedGroups Where GroupType=1 Order By ID", True)
@@ -1024,7 +1024,7 @@ Module SysMain
     End Function
 
     Public Function GetVendGroups() As List(Of SysItem)
-        Dim DE1 As IDataAccess = GetDataEngin(, ConBehavior.OpenClose), RS1 As ResultSet
+        Dim DE1 As IDataAccess = GetDataEngin(, ConBehavior.AutoClose), RS1 As ResultSet
         Dim BL As New List(Of SysItem)
         Try
             RS1 = DE1.GetData("SELECT ID, [Name] As GrName FROM FixedGroups Where GroupType=2 Order By ID", True)
@@ -1047,7 +1047,7 @@ Module SysMain
 
 
     Public Function GetOtherInfoInv() As List(Of SysItem)
-        Dim DE1 As IDataAccess = GetDataEngin(, ConBehavior.OpenClose), RS1 As ResultSet
+        Dim DE1 As IDataAccess = GetDataEngin(, ConBehavior.AutoClose), RS1 As ResultSet
         Dim BL As New List(Of SysItem)
         Try
             RS1 = DE1.GetData("SELECT ID, [Name] As GrName FROM FixedGroups Where GroupType=16 Order By ID", True)
@@ -1069,7 +1069,7 @@ Module SysMain
     End Function
 
     Public Function GetOtherInfoInvPur() As List(Of SysItem)
-        Dim DE1 As IDataAccess = GetDataEngin(, ConBehavior.OpenClose), RS1 As ResultSet
+        Dim DE1 As IDataAccess = GetDataEngin(, ConBehavior.AutoClose), RS1 As ResultSet
         Dim BL As New List(Of SysItem)
         Try
             RS1 = DE1.GetData("SELECT ID, [Name] As GrName FROM FixedGroups Where GroupType=17 Order By ID", True)
@@ -1108,7 +1108,7 @@ Module SysMain
     End Sub
 
     Public Function GetReportPrev(ByVal ReportID As Integer) As List(Of Integer)
-        Dim DE1 As IDataAccess = GetDataEngin(, ConBehavior.OpenClose), RS1 As ResultSet
+        Dim DE1 As IDataAccess = GetDataEngin(, ConBehavior.AutoClose), RS1 As ResultSet
         Dim RL As New List(Of Integer)
         Try
             RS1 = DE1.GetData(String.Format("Select UserID From UsersReportsPrev Where ReportID={0}", ReportID), True)

@@ -51,14 +51,14 @@ namespace SqlServerStandIn
                 foreach (var st in batch.Statements)
                 {
                     try { Run(st, onResult); }
-                    catch (SqliteException e) { var f = _fnError; _fnError = null; throw f ?? new SqlServerError(SqliteMessage(e), 50000); }
+                    catch (SqliteException e) { var f = _fnError; _fnError = null; throw f ?? SqliteError(e); }
                 }
         }
 
         [ThreadStatic] static SqlServerError? _fnError;   // an error raised inside a SQLite function call
         static SqlServerError Err(string message, int number) => _fnError = new(message, number);
 
-        string SqliteMessage(SqliteException e)
+        SqlServerError SqliteError(SqliteException e)
         {
             var m = e.Message;
             int q = m.IndexOf(": '", StringComparison.Ordinal);
@@ -66,10 +66,10 @@ namespace SqlServerStandIn
             string After(string p) { var t = m.Substring(p.Length).Split('.'); return t.Length > 1 ? t[1] : t[0]; }
             string Tbl(string p) => m.Substring(p.Length).Split('.')[0];
             if (m.StartsWith("NOT NULL constraint failed: "))
-                return $"Cannot insert the value NULL into column '{After("NOT NULL constraint failed: ")}', table '{_dbName}.dbo.{Tbl("NOT NULL constraint failed: ")}'; column does not allow nulls. INSERT fails.";
+                return new($"Cannot insert the value NULL into column '{After("NOT NULL constraint failed: ")}', table '{_dbName}.dbo.{Tbl("NOT NULL constraint failed: ")}'; column does not allow nulls. INSERT fails.", 515);
             if (m.StartsWith("UNIQUE constraint failed: "))
-                return $"Violation of PRIMARY KEY constraint. Cannot insert duplicate key in object 'dbo.{Tbl("UNIQUE constraint failed: ")}'.";
-            return m;
+                return new($"Violation of PRIMARY KEY constraint. Cannot insert duplicate key in object 'dbo.{Tbl("UNIQUE constraint failed: ")}'.", 2627);
+            return new(m, 50000);
         }
 
         // ---------------- statements ----------------
@@ -116,8 +116,9 @@ namespace SqlServerStandIn
         int Insert(InsertSpecification s)
         {
             var o = Lookup(((NamedTableReference)s.Target).SchemaObject, 'U');
-            var cols = s.Columns.Count > 0 ? s.Columns.Select(c => o.Find(c.MultiPartIdentifier.Identifiers.Last().Value) ?? throw InvalidColumn(c)).ToList()
-                                           : o.Cols.Where(c => c.Seed == null).ToList();
+            var cols = s.InsertSource is ValuesInsertSource { IsDefaultValues: true } ? new List<Col>()
+                : s.Columns.Count > 0 ? s.Columns.Select(c => o.Find(c.MultiPartIdentifier.Identifiers.Last().Value) ?? throw InvalidColumn(c)).ToList()
+                : o.Cols.Where(c => c.Seed == null).ToList();
             if (cols.Any(c => c.Seed != null) && !_identityInsert.Contains(o.Name))
                 throw Err($"Cannot insert explicit value for identity column in table '{o.Name}' when IDENTITY_INSERT is set to OFF.", 544);
             var missing = o.Cols.Where(c => !cols.Contains(c) && c.Seed == null && c.Dflt != null).ToList();
@@ -130,7 +131,7 @@ namespace SqlServerStandIn
                 else sql = $"INSERT INTO {Qi(o.Name)} ({names}) VALUES " + string.Join(", ", v.RowValues.Select(r =>
                 {
                     if (r.ColumnValues.Count != cols.Count)
-                        throw Err(r.ColumnValues.Count > cols.Count ? "There are more columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement."
+                        throw Err(r.ColumnValues.Count < cols.Count ? "There are more columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement."
                                                                     : "There are fewer columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement.", 109);
                     var vals = r.ColumnValues.Select((e, i) => e is DefaultLiteral ? cols[i].Dflt ?? "NULL" : Conv(E(e, new Scope()), cols[i].Type));
                     return "(" + string.Join(", ", vals.Concat(missing.Select(c => c.Dflt!))) + ")";
@@ -216,7 +217,7 @@ namespace SqlServerStandIn
                 }
             var ident = cols.FirstOrDefault(c => c.Seed != null);
             var pk = cols.Where(c => c.Pk && c != ident).Select(c => Qi(c.Name)).ToList();
-            var defs = cols.Select(c => $"{Qi(c.Name)} {Affinity(c.Type)}" + (c == ident ? " PRIMARY KEY AUTOINCREMENT" : c.Nullable ? "" : " NOT NULL")).ToList();
+            var defs = cols.Select(c => $"{Qi(c.Name)} {(c != ident && IsInt(c.Type) ? "INT" : Affinity(c.Type))}" + (c == ident ? " PRIMARY KEY AUTOINCREMENT" : c.Nullable ? "" : " NOT NULL")).ToList();
             if (pk.Count > 0) defs.Add((ident == null ? "PRIMARY KEY (" : "UNIQUE (") + string.Join(", ", pk) + ")");
             defs.AddRange(uniques.Select(u => $"UNIQUE ({u})"));
             NonQuery($"CREATE TABLE {Qi(name)} ({string.Join(", ", defs)})");
@@ -340,7 +341,7 @@ namespace SqlServerStandIn
             foreach (var o in cat.Values.Where(o => o.Cols.Count == 0))   // made outside the stand-in: guess from SQLite's declared types
                 foreach (var r in Rows($"PRAGMA table_info({Qi(o.Name)})"))
                     o.Cols.Add(new Col { Name = r[1]!.ToString()!, Type = GuessType(r[2]?.ToString() ?? "") });
-            _catVersion = Convert.ToInt64(Scalar("PRAGMA schema_version")) * 1_000_000 + Convert.ToInt64(Scalar("PRAGMA data_version"));
+            _catVersion = v;
             return _cat = cat;
         }
 
@@ -504,6 +505,11 @@ namespace SqlServerStandIn
                 try { return (double)(n >= 0 ? Math.Round((decimal)d, (int)Math.Min(n, 28), MidpointRounding.AwayFromZero) : Math.Round((decimal)d / (decimal)Math.Pow(10, -n), MidpointRounding.AwayFromZero) * (decimal)Math.Pow(10, -n)); }
                 catch (OverflowException) { return Math.Round(d, (int)Math.Clamp(n, 0, 15), MidpointRounding.AwayFromZero); }
             }, true);
+            _db.CreateFunction("__num", (object? x, long real) => x is not string s ? x : (s = s.Trim()) == "" ? (real == 0 ? 0L : 0.0)
+                : real == 0 && long.TryParse(s, System.Globalization.NumberStyles.AllowLeadingSign, Inv, out var l) ? l
+                : real != 0 && double.TryParse(s, System.Globalization.NumberStyles.Float, Inv, out var d) ? d
+                : throw Err(real == 0 ? $"Conversion failed when converting the nvarchar value '{s}' to data type int." : "Error converting data type nvarchar to float.", real == 0 ? 245 : 8114), true);
+            _db.CreateFunction("__nz", (object? x) => x is long l && l == 0 || x is double d && d == 0 ? throw Err("Divide by zero error encountered.", 8134) : x, true);
             _db.CreateFunction("__xml", (string? s) => s?.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;"), true);
         }
 

@@ -18,7 +18,14 @@ namespace SqlServerStandIn
             public Col? Find(string n) => Cols.FirstOrDefault(c => c.Name.Equals(n, StringComparison.OrdinalIgnoreCase));
         }
 
-        internal sealed class Scope { public List<Src> Sources = new(); public Scope? Outer; }
+        internal sealed class Scope
+        {
+            public List<Src> Sources = new();
+            public Scope? Outer;
+            public List<(string Sql, string Name)>? Refs;   // columns read outside aggregates by the select item being translated
+            public int Agg;                                  // depth of aggregate calls being translated
+            public bool HasAgg;
+        }
 
         internal sealed class Q { public string Sql = ""; public List<Col> Cols = new(); }
 
@@ -45,6 +52,7 @@ namespace SqlServerStandIn
             if (IsText(to)) return IsText(x.T) ? x.Sql : IsDate(x.T) ? $"__fmtdate({x.Sql}, 0)" : $"CAST({x.Sql} AS TEXT)";
             if (IsDate(to)) return IsDate(x.T) ? x.Sql : $"__date({x.Sql}, 0)";
             if (to == "bit") return $"(CAST({x.Sql} AS REAL) <> 0)";
+            if (IsText(x.T)) return $"__num({x.Sql}, {(IsInt(to) ? 0 : 1)})";
             if (IsInt(to)) return IsInt(x.T) ? x.Sql : $"CAST({x.Sql} AS INTEGER)";
             return IsInt(x.T) || !IsNum(x.T) ? $"CAST({x.Sql} AS REAL)" : x.Sql;
         }
@@ -89,17 +97,25 @@ namespace SqlServerStandIn
             var sc = new Scope { Outer = outer };
             var from = s.FromClause == null ? "" : " FROM " + string.Join(", ", s.FromClause.TableReferences.Select(t => From(t, sc)));
             var items = new List<(string Sql, Col C)>();
+            var refs = new List<(string Sql, List<(string Sql, string Name)> Refs)>();
             foreach (var el in s.SelectElements)
                 if (el is SelectStarExpression st)
                 {
                     var srcs = st.Qualifier == null ? sc.Sources : new List<Src> { FindSrc(sc, st.Qualifier) };
                     if (srcs.Count == 0) throw Err("Must specify table to select from.", 263);
                     foreach (var src in srcs)
-                        foreach (var col in src.Cols) items.Add(($"{Qi(src.Alias)}.{Qi(col.Name)}", Plain(col)));
+                        foreach (var col in src.Cols)
+                        {
+                            items.Add(($"{Qi(src.Alias)}.{Qi(col.Name)}", Plain(col)));
+                            refs.Add((items[^1].Sql, new() { (items[^1].Sql, src.Alias + "." + col.Name) }));
+                        }
                 }
                 else if (el is SelectScalarExpression se)
                 {
+                    sc.Refs = new();
                     var x = E(se.Expression, sc);
+                    refs.Add((x.Sql, sc.Refs));
+                    sc.Refs = null;
                     var c = x.Src != null ? Plain(x.Src) : new Col { Prec = 38, Scale = (byte)(x.T is "money" or "smallmoney" ? 4 : 6) };
                     c.Name = se.ColumnName?.Value ?? (x.Src != null && se.Expression is ColumnReferenceExpression ? x.Src.Name : "");
                     c.Type = x.T;
@@ -110,10 +126,14 @@ namespace SqlServerStandIn
                 for (int i = 0; i < items.Count && i < target.Count; i++)
                     if (target[i] != "") { var c = items[i].C; items[i] = (Conv(new X(items[i].Sql, c.Type), target[i]), c); if (c.Type != target[i]) { c.Type = target[i]; c.Scale = (byte)(target[i] is "money" ? 4 : c.Scale); } }
             var cols = items.Select(i => i.C).ToList();
+            var groups = s.GroupByClause == null ? new List<string>() : s.GroupByClause.GroupingSpecifications.Select(g =>
+                E((g as ExpressionGroupingSpecification ?? throw Err("Only plain GROUP BY is supported by the stand-in.", 50000)).Expression, sc).Sql).ToList();
+            if (groups.Count > 0 || sc.HasAgg)
+                foreach (var r in refs.Where(r => !groups.Contains(r.Sql)).SelectMany(r => r.Refs).Where(r => !groups.Contains(r.Sql)))
+                    throw Err($"Column '{r.Name}' is invalid in the select list because it is not contained in either an aggregate function or the GROUP BY clause.", 8120);
             var rest = from
                 + (s.WhereClause?.SearchCondition == null ? "" : " WHERE " + B(s.WhereClause.SearchCondition, sc))
-                + (s.GroupByClause == null ? "" : " GROUP BY " + string.Join(", ", s.GroupByClause.GroupingSpecifications.Select(g =>
-                    E((g as ExpressionGroupingSpecification ?? throw Err("Only plain GROUP BY is supported by the stand-in.", 50000)).Expression, sc).Sql)))
+                + (groups.Count == 0 ? "" : " GROUP BY " + string.Join(", ", groups))
                 + (s.HavingClause == null ? "" : " HAVING " + B(s.HavingClause.SearchCondition, sc))
                 + OrderBy(s.OrderByClause, cols, sc)
                 + (s.TopRowFilter == null ? "" : " LIMIT " + E(s.TopRowFilter.Expression, sc).Sql);
@@ -228,18 +248,24 @@ namespace SqlServerStandIn
                 {
                     var hits = s.Sources.Select(src => (src, c: src.Find(col))).Where(h => h.c != null).ToList();
                     if (hits.Count > 1) throw Err($"Ambiguous column name '{col}'.", 209);
-                    if (hits.Count == 1) return new X($"{Qi(hits[0].src.Alias)}.{Qi(hits[0].c!.Name)}", hits[0].c!.Type, hits[0].c);
+                    if (hits.Count == 1) return Ref(s, hits[0].src, hits[0].c!);
                 }
                 else
                 {
                     var src = s.Sources.LastOrDefault(x => x.Alias.Equals(q, StringComparison.OrdinalIgnoreCase));
                     if (src == null) continue;
-                    var cc = src.Find(col) ?? throw Err($"Invalid column name '{col}'.", 207);
-                    return new X($"{Qi(src.Alias)}.{Qi(cc.Name)}", cc.Type, cc);
+                    return Ref(s, src, src.Find(col) ?? throw Err($"Invalid column name '{col}'.", 207));
                 }
             }
             if (q != "") throw Err($"The multi-part identifier \"{string.Join(".", ids)}\" could not be bound.", 4104);
             throw Err($"Invalid column name '{col}'.", 207);
+        }
+
+        static X Ref(Scope s, Src src, Col c)
+        {
+            var sql = $"{Qi(src.Alias)}.{Qi(c.Name)}";
+            if (s.Agg == 0) s.Refs?.Add((sql, src.Alias + "." + c.Name));
+            return new X(sql, c.Type, c);
         }
 
         X Param(string name)
@@ -342,7 +368,7 @@ namespace SqlServerStandIn
             };
             if (IsDate(t) && op is "+" or "-")
                 return new($"__date(julianday({Conv(a, t)}) {op} {(IsDate(c.T) ? $"julianday({c.Sql})" : c.Sql)} - julianday('1900-01-01'), 0)", t);
-            return new($"({Conv(a, t)} {op} {Conv(c, t)})", t);
+            return new($"({Conv(a, t)} {op} {(op is "/" or "%" ? $"__nz({Conv(c, t)})" : Conv(c, t))})", t);
         }
 
         X Cast(DataTypeReference dt, X x, ScalarExpression? style)
@@ -366,6 +392,14 @@ namespace SqlServerStandIn
         }
 
         X Fn(FunctionCall f, Scope sc)
+        {
+            if (f.FunctionName.Value.ToUpperInvariant() is not ("COUNT" or "COUNT_BIG" or "SUM" or "AVG" or "MIN" or "MAX" or "STRING_AGG")) return Fn2(f, sc);
+            sc.Agg++;
+            sc.HasAgg = true;
+            try { return Fn2(f, sc); } finally { sc.Agg--; }
+        }
+
+        X Fn2(FunctionCall f, Scope sc)
         {
             var n = f.FunctionName.Value.ToUpperInvariant();
             var a = f.Parameters;
@@ -467,8 +501,8 @@ namespace SqlServerStandIn
             string l = a.Sql, r = c.Sql;
             if (IsDate(a.T) && !IsDate(c.T)) r = Conv(c, a.T);
             else if (IsDate(c.T) && !IsDate(a.T)) l = Conv(a, c.T);
-            else if (IsNum(a.T) && IsText(c.T)) r = $"CAST({r} AS NUMERIC)";
-            else if (IsText(a.T) && IsNum(c.T)) l = $"CAST({l} AS NUMERIC)";
+            else if (IsNum(a.T) && IsText(c.T)) r = Conv(c, a.T);
+            else if (IsText(a.T) && IsNum(c.T)) l = Conv(a, c.T);
             else if (IsText(a.T) || IsText(c.T)) r += " COLLATE NOCASE";
             return $"({l} {op} {r})";
         }
