@@ -121,21 +121,26 @@ namespace C1.Win.C1FlexGrid
             return res;
         }
 
+        /// <summary>Where rows and columns sit on screen now: the top of each drawn row, the left of each column (unmirrored).</summary>
+        class ScreenLayout { public Dictionary<int, int> RowTop = new Dictionary<int, int>(); public int[] ColX; public List<int> Drawn = new List<int>(); }
+        ScreenLayout BuildLayout()
+        {
+            var l = new ScreenLayout { ColX = new int[Cols.Count] };
+            int y = 0;
+            for (int i = 0; i < Math.Min(Rows.Fixed, Rows.Count); i++) { l.RowTop[i] = y; if (Rows[i].Visible) { l.Drawn.Add(i); y += Rows[i].HeightDisplay; } }
+            foreach (int r in ShownRows().Skip(topRow)) { if (y > DataHeight) break; l.RowTop[r] = y; l.Drawn.Add(r); y += Rows[r].HeightDisplay; }
+            int x = 0;
+            for (int c = 0; c < Cols.Count; c++) { l.ColX[c] = x; if (Cols[c].Visible) x += Cols[c].WidthDisplay; }
+            return l;
+        }
+
         /// <summary>The cell's rectangle in client coordinates (mirrored under right-to-left); empty when not on screen.</summary>
         public Rectangle GetCellRect(int r, int c) => CellBounds(r, c);
-        Rectangle CellBounds(int r, int c)
+        Rectangle CellBounds(int r, int c) => CellBounds(BuildLayout(), r, c);
+        Rectangle CellBounds(ScreenLayout l, int r, int c)
         {
-            if (r < 0 || c < 0 || r >= Rows.Count || c >= Cols.Count) return Rectangle.Empty;
-            int y;
-            if (r < Rows.Fixed) y = Enumerable.Range(0, r).Where(i => Rows[i].Visible).Sum(i => Rows[i].HeightDisplay);
-            else
-            {
-                var shown = ShownRows();
-                int k = shown.IndexOf(r);
-                if (k < topRow) return Rectangle.Empty;
-                y = FixedHeight + shown.Skip(topRow).Take(k - topRow).Sum(i => Rows[i].HeightDisplay);
-            }
-            int x = ColLeft(c) - (c >= Cols.Fixed ? leftX : 0);
+            if (r < 0 || c < 0 || r >= Rows.Count || c >= Cols.Count || !l.RowTop.TryGetValue(r, out int y)) return Rectangle.Empty;
+            int x = l.ColX[c] - (c >= Cols.Fixed ? leftX : 0);
             var rc = new Rectangle(x, y, Cols[c].Visible ? ColWidth(c) : 0, Rows[r].HeightDisplay);
             return Mirror(rc);
         }
@@ -199,7 +204,8 @@ namespace C1.Win.C1FlexGrid
             var g = e.Graphics;
             g.Clear(BackColor);
             var hidden = HiddenByTree();
-            var rowsToDraw = Enumerable.Range(0, Math.Min(Rows.Fixed, Rows.Count)).Where(i => Rows[i].Visible).Concat(ShownRows().Skip(topRow)).ToList();
+            var layout = BuildLayout();
+            var rowsToDraw = layout.Drawn;
             var drawn = new HashSet<(int, int)>();
             // scrollable cells first, fixed cells over them
             foreach (bool fixedPass in new[] { false, true })
@@ -207,7 +213,7 @@ namespace C1.Win.C1FlexGrid
                     for (int c = 0; c < Cols.Count; c++)
                     {
                         if (!Cols[c].Visible || (r < Rows.Fixed || c < Cols.Fixed) != fixedPass) continue;
-                        var rc = CellBounds(r, c);
+                        var rc = CellBounds(layout, r, c);
                         if (rc.IsEmpty || rc.Y > DataHeight) continue;
                         var m = GetMergedRange(r, c);
                         if (!m.IsSingleCell)
@@ -218,7 +224,7 @@ namespace C1.Win.C1FlexGrid
                                 for (int mc = m.c1; mc <= m.c2; mc++)
                                 {
                                     if (!Rows[mr].Visible || hidden[mr] || !Cols[mc].Visible) continue;
-                                    var b = CellBounds(mr, mc);
+                                    var b = CellBounds(layout, mr, mc);
                                     if (!b.IsEmpty) rc = Rectangle.Union(rc, b);
                                 }
                             DrawCell(g, m.r1, m.c1, rc, r);

@@ -419,8 +419,10 @@ namespace C1.Win.C1FlexGrid
             if (!list[rowIndex].Visible) return false;
             return !HiddenByTree()[rowIndex];
         }
+        bool[] hiddenCache;
         bool[] HiddenByTree()
         {
+            if (hiddenCache != null && hiddenCache.Length == Rows.Count) return hiddenCache;
             var list = Rows.list;
             var hidden = new bool[list.Count];
             int? hideAbove = null;
@@ -432,7 +434,7 @@ namespace C1.Win.C1FlexGrid
                 hidden[i] = hideAbove != null;
                 if (!hidden[i] && r.isNode && r.collapsed) hideAbove = r.level;
             }
-            return hidden;
+            return hiddenCache = hidden;
         }
         #endregion
 
@@ -470,7 +472,7 @@ namespace C1.Win.C1FlexGrid
         public int RightCol => Cols.Count - 1;
         public int BottomRow => Rows.Count - 1;
 
-        internal void Changed() { if (redraw && updating == 0) Invalidate(); }
+        internal void Changed() { hiddenCache = null; if (redraw && updating == 0) Invalidate(); }
         /// <summary>After rows or columns come or go: a cursor past the end moves to the last row (column); with rows below the fixed ones it
         /// goes to the first of them when it was on none or on a fixed row; with none it is -1. AfterRowColChange fires when it moves.</summary>
         internal void RowsChanged()

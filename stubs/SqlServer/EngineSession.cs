@@ -133,7 +133,7 @@ namespace SqlServerStandIn
                     if (r.ColumnValues.Count != cols.Count)
                         throw Err(r.ColumnValues.Count < cols.Count ? "There are more columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement."
                                                                     : "There are fewer columns in the INSERT statement than values specified in the VALUES clause. The number of values in the VALUES clause must match the number of columns specified in the INSERT statement.", 109);
-                    var vals = r.ColumnValues.Select((e, i) => e is DefaultLiteral ? cols[i].Dflt ?? "NULL" : Conv(E(e, new Scope()), cols[i].Type));
+                    var vals = r.ColumnValues.Select((e, i) => e is DefaultLiteral ? cols[i].Dflt ?? "NULL" : Chk(Conv(E(e, new Scope()), cols[i].Type), cols[i], o.Name));
                     return "(" + string.Join(", ", vals.Concat(missing.Select(c => c.Dflt!))) + ")";
                 }));
             }
@@ -162,11 +162,14 @@ namespace SqlServerStandIn
                 var col = o.Find(a.Column.MultiPartIdentifier.Identifiers.Last().Value) ?? throw InvalidColumn(a.Column);
                 var val = E(a.NewValue, sc);
                 if (a.AssignmentKind != AssignmentKind.Equals) val = new X($"({Qi(col.Name)} {Op(a.AssignmentKind)} {val.Sql})", col.Type);
-                return $"{Qi(col.Name)} = {Conv(val, col.Type)}";
+                return $"{Qi(col.Name)} = {Chk(Conv(val, col.Type), col, o.Name)}";
             }).ToList();
             var where = s.WhereClause?.SearchCondition == null ? "" : " WHERE " + B(s.WhereClause.SearchCondition, sc);
             return NonQuery($"UPDATE {Qi(o.Name)}{(t.Alias != null ? " AS " + Qi(t.Alias.Value) : "")} SET {string.Join(", ", sets)}{where}");
         }
+
+        /// <summary>Text longer than its column fails, as on SQL Server.</summary>
+        string Chk(string sql, Col c, string table) => IsText(c.Type) && c.Len > 0 ? $"__chk({sql}, {c.Len}, {Lit($"{_dbName}.dbo.{table}', column '{c.Name}")})" : sql;
 
         static string Op(AssignmentKind k) => k switch
         {
@@ -509,6 +512,8 @@ namespace SqlServerStandIn
                 : real == 0 && long.TryParse(s, System.Globalization.NumberStyles.AllowLeadingSign, Inv, out var l) ? l
                 : real != 0 && double.TryParse(s, System.Globalization.NumberStyles.Float, Inv, out var d) ? d
                 : throw Err(real == 0 ? $"Conversion failed when converting the nvarchar value '{s}' to data type int." : "Error converting data type nvarchar to float.", real == 0 ? 245 : 8114), true);
+            _db.CreateFunction("__chk", (string? s, long len, string where) => s == null || s.Length <= len ? s
+                : throw Err($"String or binary data would be truncated in table '{where}'. Truncated value: '{s.Substring(0, (int)len)}'.", 2628), true);
             _db.CreateFunction("__nz", (object? x) => x is long l && l == 0 || x is double d && d == 0 ? throw Err("Divide by zero error encountered.", 8134) : x, true);
             _db.CreateFunction("__xml", (string? s) => s?.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;"), true);
         }

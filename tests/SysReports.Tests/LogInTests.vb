@@ -6,13 +6,43 @@ Public Class LogInTests
         MyBase.New(Db)
     End Sub
 
+    Private Shared Function Attempts(ByVal F As LogIn) As Integer
+        ' cmdOk_Click's Static Loops counter
+        Return GetType(LogIn).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
+            .First(Function(x) x.Name.EndsWith("Loops")).GetValue(F).Value
+    End Function
+
+    ' J1: a wrong password is refused with the message and counted; the right one sets the user, the admin flag and
+    ' LogInSuccess, and keeps the name as LastUserName, which fills the name box at the next start.
     <Fact>
-    Public Sub Probe()
-        Console.WriteLine("StartupPath=" & Application.StartupPath & " thread=" & Threading.Thread.CurrentThread.ManagedThreadId)
-        Console.WriteLine("Bin=" & AppDomain.CurrentDomain.BaseDirectory)
-        Console.WriteLine(String.Join(",", Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "*.so")))
-        Console.WriteLine(Exec("Select Count(*) From Users"))
-        MessageBox.Show("hello")
-        Console.WriteLine(String.Join("|", Boxes))
+    Public Sub J1_LogIn()
+        Exec("Insert Into Users (ID, Name, Password, UserIsSupervisor) Values (@p0, @p1, @p2, @p3)", 7, "Sara", "pw7", True)
+        Dim F As New LogIn
+        F.Show()
+        Assert.Equal("", F.txtUserName.Text)
+        F.txtUserName.Text = "Sara"
+        F.txtPassword.Text = "pw8"
+        F.cmdOk.PerformClick()
+        Assert.Equal({"خطأ في اسم المستخدم أو كلمة المرور "}, Boxes)
+        Assert.Equal(1, Attempts(F))
+        Assert.NotEqual(1357, LogInSuccess)
+        Assert.Null(MySysUser.UserName)
+        Assert.True(F.Visible)
+
+        F.txtPassword.Text = "pw7"
+        F.cmdOk.PerformClick()
+        Assert.Equal(1357, LogInSuccess)
+        Assert.Equal("7", MySysUser.UserID)
+        Assert.Equal("Sara", MySysUser.UserName)
+        Assert.True(MySysUser.IsAdmin)
+        Assert.Equal(MySysUser.SysUserType.Admin, MySysUser.UserType)
+        Assert.True(F.IsDisposed)
+        Assert.Equal("Sara", SettingAtt(MySysPaths.SysSettings, "//General/SysLogIn", "LastUserName"))
+        Assert.Single(Boxes)
+
+        Dim F2 As New LogIn
+        F2.Show()
+        Assert.Equal("Sara", F2.txtUserName.Text)
     End Sub
+
 End Class

@@ -20,7 +20,7 @@ Public Class StandIn
         Me.New(0)
     End Sub
 
-    Public Sub New(ByVal WantedPort As Integer)
+    Friend Sub New(ByVal WantedPort As Integer)
         Directory.CreateDirectory(DataDir)
         Dim Psi As New ProcessStartInfo("dotnet", String.Format("""{0}"" --port {1} --data ""{2}"" --schema ""{3}""",
             Path.Combine(Root, "stubs", "SqlServer", "bin", "Debug", "net10.0", "SqlServerStandIn.dll"), WantedPort, DataDir,
