@@ -85,6 +85,18 @@ namespace C1.Win.C1FlexGrid
         public TextAlignEnum TextAlign { get => textAlign ?? TextAlignEnum.GeneralCenter; set => textAlign = value; }
         internal ImageAlignEnum? imageAlign;
         public ImageAlignEnum ImageAlign { get => imageAlign ?? ImageAlignEnum.LeftCenter; set => imageAlign = value; }
+        /// <summary>Styles StyleNew makes for one row, column or range (not shared by name).</summary>
+        internal bool IsOwn => Name.StartsWith("_");
+        internal static CellStyle NewOwn(CellStyle basedOn)
+        {
+            var s = new CellStyle("_" + Guid.NewGuid().ToString("N"));
+            if (basedOn != null)
+            {
+                s.BackColor = basedOn.BackColor; s.ForeColor = basedOn.ForeColor; s.Font = basedOn.Font; s.WordWrap = basedOn.WordWrap;
+                s.DataType = basedOn.DataType; s.DataMap = basedOn.DataMap; s.Format = basedOn.Format; s.textAlign = basedOn.textAlign; s.imageAlign = basedOn.imageAlign;
+            }
+            return s;
+        }
     }
 
     public class CellStyleCollection : IEnumerable<CellStyle>
@@ -137,13 +149,13 @@ namespace C1.Win.C1FlexGrid
             get => grid?.GetCellStyle(r1, c1);
             set { for (int r = r1; r <= r2; r++) for (int c = c1; c <= c2; c++) grid.SetCellStyle(r, c, value); }
         }
-        /// <summary>The range's own style, made (and given to every cell) when it has none.</summary>
+        /// <summary>The range's own style: made from the first cell's style (and given to every cell) unless the cell already has its own.</summary>
         public CellStyle StyleNew
         {
             get
             {
                 var s = Style;
-                if (s == null) { s = grid.Styles.Add("_Range" + Guid.NewGuid().ToString("N")); Style = s; }
+                if (s == null || !s.IsOwn) { s = CellStyle.NewOwn(s); Style = s; }
                 return s;
             }
         }
@@ -179,7 +191,8 @@ namespace C1.Win.C1FlexGrid
         public bool AllowEditing { get; set; } = true;
         public bool AllowMerging { get; set; }
         public CellStyle Style { get; set; }
-        public CellStyle StyleNew => Style ?? (Style = grid.Styles.Add("_RowCol" + Guid.NewGuid().ToString("N")));
+        /// <summary>The row's (column's) own style, made from its current style unless it has its own already.</summary>
+        public CellStyle StyleNew => Style != null && Style.IsOwn ? Style : (Style = CellStyle.NewOwn(Style));
         public object UserData { get; set; }
         public abstract int Index { get; }
     }
@@ -199,7 +212,8 @@ namespace C1.Win.C1FlexGrid
         internal int level;
         internal Row(C1FlexGrid g) : base(g) { Node = new Node(this); }
         public override int Index => grid.Rows.IndexOf(this);
-        public int Height { get; set; } = -1;
+        int height = -1;
+        public int Height { get => height; set { height = value; grid.Changed(); } }
         public int HeightDisplay => Height > 0 ? Height : grid.Rows.DefaultSize;
         /// <summary>True for outline rows (tree nodes, subtotal rows).</summary>
         public bool IsNode { get => isNode; set { isNode = value; grid.Changed(); } }
@@ -229,7 +243,8 @@ namespace C1.Win.C1FlexGrid
             set { caption = value ?? ""; if (grid.Rows.Fixed > 0 && grid.Rows.Count > 0) grid.Rows[0].GetCell(this, true).Value = caption; grid.Changed(); }
         }
         /// <summary>-1 means the default width (Cols.DefaultSize).</summary>
-        public int Width { get; set; } = -1;
+        int width = -1;
+        public int Width { get => width; set { width = value; grid.Changed(); } }
         public int WidthDisplay { get => Width >= 0 ? Width : grid.Cols.DefaultSize; set => Width = value; }
         public Type DataType { get; set; }
         public IDictionary DataMap { get; set; }

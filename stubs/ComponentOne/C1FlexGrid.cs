@@ -159,7 +159,7 @@ namespace C1.Win.C1FlexGrid
             var r = Rows.InsertRow(index);
             var parts = (item ?? "").Split('\t');
             for (int i = 0; i < parts.Length && i < Cols.Count; i++)
-                if (parts[i] != "" || i == 0) { if (parts[i] != "") this[index, i] = parts[i]; }
+                if (parts[i] != "") this[index, i] = parts[i];
             RowsChanged();
             return r;
         }

@@ -99,6 +99,11 @@ namespace SqlServerStandIn
                 case DropViewStatement s: Drop(s.Objects, s.IsIfExists, 'V'); break;
                 case DropTableStatement s: Drop(s.Objects, s.IsIfExists, 'U'); break;
                 case TruncateTableStatement s: Truncate(s.TableName); break;
+                case CreateIndexStatement s:
+                    var t = Lookup(s.OnName, 'U');
+                    NonQuery($"CREATE {(s.Unique ? "UNIQUE " : "")}INDEX {Qi(t.Name + "." + s.Name.Value)} ON {Qi(t.Name)} (" +
+                             string.Join(", ", s.Columns.Select(c => Qi((t.Find(c.Column.MultiPartIdentifier.Identifiers.Last().Value) ?? throw InvalidColumn(c.Column)).Name))) + ")");
+                    break;
                 case SetIdentityInsertStatement s:
                     var o = Lookup(s.Table);
                     if (s.IsOn) _identityInsert.Add(o.Name); else _identityInsert.Remove(o.Name);

@@ -366,8 +366,11 @@ namespace SqlServerStandIn
                 BinaryExpressionType.Divide => "/", BinaryExpressionType.Modulo => "%", BinaryExpressionType.BitwiseAnd => "&",
                 BinaryExpressionType.BitwiseOr => "|", _ => throw Err($"The stand-in does not support the operator {b.BinaryExpressionType}.", 50000),
             };
-            if (IsDate(t) && op is "+" or "-")
-                return new($"__date(julianday({Conv(a, t)}) {op} {(IsDate(c.T) ? $"julianday({c.Sql})" : c.Sql)} - julianday('1900-01-01'), 0)", t);
+            if (IsDate(t) && op is "+" or "-")   // datetime arithmetic counts days from 1900-01-01
+            {
+                string Days(X x) => IsDate(x.T) || IsText(x.T) ? $"(julianday({Conv(x, t)}) - julianday('1900-01-01'))" : x.Sql;
+                return new($"__date({Days(a)} {op} {Days(c)}, 0)", t);
+            }
             return new($"({Conv(a, t)} {op} {(op is "/" or "%" ? $"__nz({Conv(c, t)})" : Conv(c, t))})", t);
         }
 

@@ -9,7 +9,7 @@ Public Class LogInTests
     Private Shared Function Attempts(ByVal F As LogIn) As Integer
         ' cmdOk_Click's Static Loops counter
         Return GetType(LogIn).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) _
-            .First(Function(x) x.Name.EndsWith("Loops")).GetValue(F).Value
+            .First(Function(x) x.Name.EndsWith("Loops")).GetValue(F)
     End Function
 
     ' J1: a wrong password is refused with the message and counted; the right one sets the user, the admin flag and
