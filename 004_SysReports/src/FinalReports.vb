@@ -997,7 +997,7 @@ Public Class FinalReports
             fgRTree.Rows(Row).Node.Collapsed = IIf(Collapse = 4, False, fgRTree.Rows(Row).Node.Level >= Collapse)
         Next
     End Sub
-    Private Sub cmdICollapse_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdLCollapse.Click
+    Private Sub cmdICollapse_Click(ByVal sender As Object, ByVal e As EventArgs)
         ICollapse(False)
     End Sub
     ''' <summary>

@@ -584,11 +584,13 @@ Public Class MainReportsList
                 fgReports(i, "RepID") = -1
 
                 If fgReports(i, "RepCat") = "node" Then
-                    ' Every later row deeper than this group is marked as well, so the group's
-                    ' contents disappear with it.
+                    ' The deeper rows that follow this group, up to the next row at its level or above,
+                    ' are marked as well, so the group's contents disappear with it.
                     For j = i + 1 To fgReports.Rows.Count - 1
                         If (fgReports.Rows(j).Node.Level > fgReports.Rows(i).Node.Level) Then
                             fgReports(j, "RepID") = -1
+                        Else
+                            Exit For
                         End If
                     Next
                 End If

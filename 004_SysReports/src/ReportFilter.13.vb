@@ -54,7 +54,7 @@ Partial Public Class ReportFilter
 
         Dim SqlCom As String
 
-        SqlCom = " Select ID As ItemID, ItemsClass.TreeIndex, ItemsClass.Name As TreeName, " & _
+        SqlCom = " Select Items.ID As ItemID, ItemsClass.TreeIndex, ItemsClass.Name As TreeName, " & _
         "  SUBSTRING(ItemsClass.TreeIndex,1,5) As TreeCode1, SUBSTRING(ItemsClass.TreeIndex,1,10) As TreeCode2, SUBSTRING(ItemsClass.TreeIndex,1,15) As TreeCode3, SUBSTRING(ItemsClass.TreeIndex,1,20) As TreeCode4, SUBSTRING(ItemsClass.TreeIndex,1,25) As TreeCode5, " & _
         "  ItemsClass_1.Name As TreeName1, ItemsClass_2.Name As TreeName2, ItemsClass_3.Name As TreeName3, ItemsClass_4.Name As TreeName4, ItemsClass_5.Name As TreeName5, " & _
         "  Items.Name As ItemName, Items.Sign As ItemSign, Items.ItemClassID, Items.BarCode, Items.MainUnit, Items.SubUnit, Items.SmallUnit, Items.MainUnitPack, " & _

@@ -45,7 +45,7 @@ Partial Public Class ReportFilter
         ' TreeCode1..TreeCode5 are its prefixes of 5, 10, 15, 20 and 25 characters. For a
         ' 10-character index, TreeCode1 is the first 5 characters, and TreeCode2 to TreeCode5 are
         ' the whole index.
-        Dim cS As String = " Select ID As ItemID, ItemsClass.TreeIndex, ItemsClass.Name As TreeName, " &
+        Dim cS As String = " Select Items.ID As ItemID, ItemsClass.TreeIndex, ItemsClass.Name As TreeName, " &
                  "  SUBSTRING(ItemsClass.TreeIndex,1,5) As TreeCode1, " &
                  "  SUBSTRING(ItemsClass.TreeIndex,1,10) As TreeCode2, " &
                  "  SUBSTRING(ItemsClass.TreeIndex,1,15) As TreeCode3, " &

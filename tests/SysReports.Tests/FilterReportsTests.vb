@@ -1,7 +1,7 @@
 Imports C1.Win.C1FlexGrid
 
-' Issue 8 items 1-3: the filter screen (J14), the F10 lookup (J15) and the grid report of each category (J16),
-' each reached as a user reaches it: reports list, a row of the category, Run.
+' Issue 8 items 1-3: the filter screen (J14), the F10 lookup (J15) and the grid report of each category (J16), each
+' reached as a user reaches it: a Reports row of the category, the reports list, Run; then the rules they rest on.
 <Collection("Db")>
 Public Class FilterReportsTests
     Inherits SysTest
@@ -38,26 +38,59 @@ Public Class FilterReportsTests
     Private Shared Sub Type(ByVal F As ReportFilter, ByVal Key As String, ByVal Text As String)
         Dim G = F.igMainFilter.fg
         Dim R = RowOf(F, Key)
-        G.Select(R, G.Cols("input").Index)
         Assert.True(G.StartEditing(R, G.Cols("input").Index))
         G.Editor.Text = Text
-        Assert.True(G.FinishEditing())
+        KeyTo(G.Editor, Keys.Enter)
     End Sub
 
-    ''' <summary>A key pressed on the filter grid's current row.</summary>
+    ''' <summary>Picks Name from a list row's drop-down, as a user does.</summary>
+    Private Shared Sub Pick(ByVal F As ReportFilter, ByVal Key As String, ByVal Name As String)
+        Dim G = F.igMainFilter.fg
+        Assert.True(G.StartEditing(RowOf(F, Key), G.Cols("input").Index))
+        Dim Cb = CType(G.Editor, ComboBox)
+        Cb.SelectedIndex = Cb.Items.Cast(Of String).ToList.FindIndex(Function(x) x.Trim = Name)
+        KeyTo(G.Editor, Keys.Enter)
+    End Sub
+
+    ''' <summary>A key pressed on a filter row.</summary>
     Private Shared Sub Press(ByVal F As ReportFilter, ByVal Key As String, ByVal K As Keys)
         Dim G = F.igMainFilter.fg
         G.Select(RowOf(F, Key), G.Cols("input").Index)
-        PressOn(G, K)
+        KeyTo(G, K)
     End Sub
 
-    Private Shared Sub PressOn(ByVal C As Control, ByVal K As Keys)
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(C, {New KeyEventArgs(K)})
+    ''' <summary>A key as the window system hands it to the focused control (WM_KEYDOWN through WndProc, so a form's
+    ''' KeyPreview applies).</summary>
+    Private Shared Sub KeyTo(ByVal C As Control, ByVal K As Keys)
+        Dim M = Message.Create(C.Handle, &H100, New IntPtr(CInt(K)), IntPtr.Zero)
+        GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(C, {M})
     End Sub
 
+    ''' <summary>What the row shows and what it holds.</summary>
     Private Shared Function Shown(ByVal F As ReportFilter, ByVal Key As String) As String
-        Dim G = F.igMainFilter.fg
-        Return G.GetDataDisplay(RowOf(F, Key), "input") & "=" & F.igMainFilter.GetRowValue(Key)
+        Return F.igMainFilter.fg.GetDataDisplay(RowOf(F, Key), "input") & "=" & F.igMainFilter.GetRowValue(Key)
+    End Function
+
+    ''' <summary>F10 on the row; Act runs on the lookup dialog once shown (it is modal: a timer acts inside its loop).
+    ''' Returns the dialog's rows ("col1:col2", space-separated) as first shown.</summary>
+    Private Shared Function Lookup(ByVal F As ReportFilter, ByVal Key As String, ByVal Act As Action(Of ReportFilterHelp)) As String
+        Dim Seen As String = Nothing
+        Dim T As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler T.Tick, Sub()
+                               Dim H = Application.OpenForms.OfType(Of ReportFilterHelp).FirstOrDefault()
+                               If H Is Nothing OrElse Not H.Visible Then Exit Sub
+                               T.Stop()
+                               Dim L As New List(Of String)
+                               For r = 1 To H.fgMain.Rows.Count - 1
+                                   L.Add(H.fgMain(r, 1) & ":" & H.fgMain(r, 2))
+                               Next
+                               Seen = String.Join(" ", L)
+                               Act(H)
+                           End Sub
+        T.Start()
+        Press(F, Key, Keys.F10)
+        T.Dispose()
+        Return Seen
     End Function
 
     ''' <summary>The Grid button: the ReportGrid it opens.</summary>
@@ -79,7 +112,7 @@ Public Class FilterReportsTests
         Return String.Join(" / ", Rows)
     End Function
 
-    ''' <summary>The two header rows: "name:label1/label2" per column.</summary>
+    ''' <summary>The columns and their two header rows: "name:top/bottom" each.</summary>
     Private Shared Function Heads(ByVal G As ReportGrid) As String
         Dim L As New List(Of String)
         For c = 1 To G.fgReport.Cols.Count - 1
@@ -96,26 +129,156 @@ Public Class FilterReportsTests
         Return DateTime.ParseExact(Text, "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
     End Function
 
-    ' Accounts: Cash (1, debit nature) with Bank (3) under it, Sales (2, credit nature). Three batches, one move each:
-    ' 01/02/2025 Cash 100 / Sales 100 (posted), 10/02/2025 Cash 50 / Sales 50 (not posted), 20/03/2025 Bank 30 / Cash 30.
+    ' Accounts Cash (1, debit nature) with Bank (3) under it, Sales (2, credit nature). Three batches of one move:
+    ' 01/02/2025 Cash 100 / Sales 100 (posted), 10/02/2025 Cash 50 / Sales 50 (not posted, user 1, book 1),
+    ' 20/03/2025 Bank 30 / Cash 30 (posted). Line IDs: batch * 10 (debit), + 1 (credit).
     Private Sub AccData()
         Exec("Insert Into Accounts (ID, Name, Sign, Code1, Code2, AccType, FinalAcc) Values (1, 'Cash', 'CA', 1, 0, 2, 3), (2, 'Sales', 'SA', 2, 0, 1, 2), (3, 'Bank', 'BA', 1, 1, 0, 0)")
-        Dim B = {New Object() {1, "01/02/2025", 1, 1, 100, 2}, New Object() {2, "10/02/2025", 0, 1, 50, 2}, New Object() {3, "20/03/2025", 1, 3, 30, 1}}
-        For Each x In B
-            Exec("Insert Into AccMoveBatch (ID, BatchNo, [Date], State, Note) Values (@p0, @p0, @p1, @p2, 'b')", x(0), D(x(1)), x(2))
+        Exec("Insert Into Book (ID, Name) Values (1, 'Daily')")
+        For Each x In {New Object() {1, "01/02/2025", 1, 1, 100, 2, 0}, New Object() {2, "10/02/2025", 0, 1, 50, 2, 1}, New Object() {3, "20/03/2025", 1, 3, 30, 1, 0}}
+            Exec("Insert Into AccMoveBatch (ID, BatchNo, [Date], State, Note, UserID, BookID) Values (@p0, @p0, @p1, @p2, 'b', @p3, @p3)", x(0), D(x(1)), x(2), x(6))
             Exec("Insert Into AccMoveInfo (ID, BatchID, MoveDate) Values (@p0, @p0, @p1)", x(0), D(x(1)))
             Exec("Insert Into AccMoveMaster (ID, MoveInfoID, AccID, Debit, Note) Values (@p0 * 10, @p0, @p1, @p2, 'd')", x(0), x(3), x(4))
             Exec("Insert Into AccMoveMaster (ID, MoveInfoID, AccID, Credit, Note) Values (@p0 * 10 + 1, @p0, @p1, @p2, 'c')", x(0), x(5), x(4))
         Next
     End Sub
+
+    ' Items Apple (class Fruit under Food; box of 12 bags of 10 pieces) and Bread (class Food; packs of 1), stores
+    ' Main (1) and Side (2), customers Ali (1) and Omar (2), vendor Vend (1). Invoices: 1 purchase from Vend 01/02/2025
+    ' (Apple 5, Bread 20 in Main), 2 sale to Ali 10/02/2025 (Apple 2.55 in Main), 3 sale to Omar 20/03/2025 (Bread 3
+    ' in Side).
+    Private Sub StockData()
+        Exec("Insert Into ItemsClass (ID, Name, TreeIndex) Values (1, 'Food', '00001'), (2, 'Fruit', '0000100001')")
+        Exec("Insert Into Items (ID, Name, Sign, ItemClassID, MainUnit, SubUnit, SmallUnit, MainUnitPack, SubUnitPack) Values (1, 'Apple', 'AP', 2, 'Box', 'Bag', 'Pc', 12, 10), (2, 'Bread', 'BR', 1, 'Pack', '', '', 1, 1)")
+        Exec("Insert Into Stores (ID, Name) Values (1, 'Main'), (2, 'Side')")
+        Exec("Insert Into Customers (ID, Name, OtherInfo) Values (1, 'Ali', 'a1‚a2'), (2, 'Omar', 'o1')")
+        Exec("Insert Into Vendors (ID, Name) Values (1, 'Vend')")
+        For Each x In {New Object() {1, 1, 1, "01/02/2025", "P1"}, New Object() {2, 2, 1, "10/02/2025", "S1"}, New Object() {3, 2, 2, "20/03/2025", "S2"}}
+            Exec("Insert Into InvMaster (ID, InvType, ClientVendorID, InvDate, DocNo) Values (@p0, @p1, @p2, @p3, @p4)", x(0), x(1), x(2), D(x(3)), x(4))
+        Next
+        For Each x In {New Object() {1, 1, 1, 1, 5, 10}, New Object() {2, 1, 1, 2, 20, 1}, New Object() {3, 2, 1, 1, 2.55, 12}, New Object() {4, 3, 2, 2, 3, 2}}
+            Exec("Insert Into InvDetail (ID, InvID, StoreID, ItemID, Qty, Price) Values (@p0, @p1, @p2, @p3, @p4, @p5)", x)
+        Next
+    End Sub
+
     Private Shared Sub Dump(ByVal S As String)
         File.AppendAllText("/tmp/fr.txt", S & vbLf)
     End Sub
 #End Region
 
+#Region "J14 filter screen, J15 lookup"
+    ' AccMove's screen: title, tab, rows; the account sign and name rows fill each other; the branch code finds its
+    ' account; F5-F8 dates; Delete, the context menu and the Clear button.
+    <Fact>
+    Public Sub J14_AccMoveFilter()
+        AccData()
+        Dim F = Run("AccMove", Qr("AccName"))
+        Assert.Equal("حركة حساب", F.Text)
+        Assert.Equal({True, False, False}, F.tabMain.TabPages.Cast(Of C1.Win.C1Command.C1DockingTabPage).Select(Function(p) p.TabVisible))
+        Dim G = F.igMainFilter.fg
+        Assert.Equal("batch date f,batch date t,move date f,move date t,book,acc sign,acc,curency,batch state,batch source,user,cc1 group,cc1 sign,cc1,cc2 group,cc2 sign,cc2,cc def sign,cc def,inv id,pur inv id,shift,acc br code,acc br",
+                     String.Join(",", Enumerable.Range(0, G.Rows.Count).Select(Function(r) G(r, "key"))))
+        Type(F, "acc sign", "SA")
+        Assert.Equal("Sales=2", Shown(F, "acc"))
+        Pick(F, "acc", "Cash")
+        Assert.Equal("CA=CA", Shown(F, "acc sign"))
+        Type(F, "acc br code", "1")
+        Assert.Equal("Cash=1", Shown(F, "acc br"))
+
+        Press(F, "move date f", Keys.F5)
+        Assert.Equal(Now.ToString("dd/MM/yyyy"), F.igMainFilter.GetRowValue("move date f"))
+        Press(F, "move date f", Keys.F6)
+        Assert.Equal(Now.AddMonths(-1).ToString("dd/MM/yyyy"), F.igMainFilter.GetRowValue("move date f"))
+        Press(F, "move date t", Keys.F7)
+        Assert.Equal(Now.ToString("01/MM/yyyy"), F.igMainFilter.GetRowValue("move date t"))
+        Press(F, "batch date f", Keys.F8)
+        Assert.Equal(Now.ToString("01/01/yyyy"), F.igMainFilter.GetRowValue("batch date f"))
+        Press(F, "acc", Keys.F5)
+        Assert.Equal("Cash=1", Shown(F, "acc"))
+
+        Press(F, "acc sign", Keys.Delete)
+        Assert.Equal("=", Shown(F, "acc sign"))
+        Assert.Equal("=0", Shown(F, "acc"))
+        G.Select(RowOf(F, "move date t"), G.Cols("input").Index)
+        F.igMainFilter.mClearRow.PerformClick()
+        Assert.Equal("=", Shown(F, "move date t"))
+        Assert.Equal(Now.AddMonths(-1).ToString("dd/MM/yyyy"), F.igMainFilter.GetRowValue("move date f"))
+        F.igMainFilter.mClearAll.PerformClick()
+        Assert.Equal("=", Shown(F, "move date f") & Shown(F, "batch date f").Replace("=", "") & Shown(F, "acc br code").Replace("=", ""))
+        Type(F, "shift", "4")
+        F.cmdClearFilter.PerformClick()
+        Assert.Equal("=", Shown(F, "shift"))
+
+        ' Show all rows with their ticks, untick one, show the ticked only: that row is hidden.
+        F.igMainFilter.mShowAll.PerformClick()
+        Assert.True(G.Cols("show").Visible)
+        G(RowOf(F, "shift"), "show") = False
+        F.igMainFilter.mShowSelected.PerformClick()
+        Assert.False(G.Cols("show").Visible)
+        Assert.False(G.Rows(RowOf(F, "shift")).Visible)
+        Assert.True(G.Rows(RowOf(F, "inv id")).Visible)
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' ItemMove's screen: two tabs, the move types of group 101 all ticked; customer id and name fill each other and an
+    ' unknown id is refused.
+    <Fact>
+    Public Sub J14_ItemMoveFilter()
+        StockData()
+        Dim F = Run("ItemMove", Qr("ItemName"))
+        Assert.Equal("حركة صنف", F.Text)
+        Assert.Equal({True, True, False}, F.tabMain.TabPages.Cast(Of C1.Win.C1Command.C1DockingTabPage).Select(Function(p) p.TabVisible))
+        Dim M = F.fgMoveTypes
+        Assert.Equal("1:مشتريات 2:مبيعات 3:مرتجع مشتريات 4:مرتجع مبيعات", String.Join(" ", Enumerable.Range(0, M.Rows.Count).Select(Function(r) M(r, 1) & ":" & M(r, 2))))
+        Assert.True(Enumerable.Range(0, M.Rows.Count).All(Function(r) M.GetCellCheck(r, 0) = CheckEnum.Checked))
+        Type(F, "customer id", "2")
+        Assert.Equal("Omar=2", Shown(F, "customer name"))
+        Pick(F, "customer name", "Ali")
+        Assert.Equal("1=1", Shown(F, "customer id"))
+        Type(F, "customer id", "9")
+        Assert.Equal({"Invalid Value العميل الاسم (9)"}, Boxes)
+        Assert.Equal("=0", Shown(F, "customer id"))
+    End Sub
+
+    ' F10 on the account sign row: the lookup lists the accounts in code order, the search keeps Sales, Enter writes
+    ' its sign back and the name row follows; Esc leaves the row as it was. F10 on the customer id row returns the id.
+    <Fact>
+    Public Sub J15_Lookup()
+        AccData()
+        StockData()
+        Dim F = Run("AccMove", Qr("AccName"))
+        Dim Seen = Lookup(F, "acc sign", Sub(H)
+                                             H.txtSearch.Text = "Sal"
+                                             KeyTo(H.txtSearch, Keys.Down)
+                                             KeyTo(H.fgMain, Keys.Down)
+                                             KeyTo(H.fgMain, Keys.Enter)
+                                         End Sub)
+        Assert.Equal("CA:Cash BA:Bank SA:Sales", Seen)
+        Assert.Equal("SA=SA", Shown(F, "acc sign"))
+        Assert.Equal("Sales=2", Shown(F, "acc"))
+        Lookup(F, "acc sign", Sub(H)
+                                  KeyTo(H.fgMain, Keys.Down)
+                                  KeyTo(H.txtSearch, Keys.Escape)
+                              End Sub)
+        Assert.Equal("SA=SA", Shown(F, "acc sign"))
+        Assert.Empty(Application.OpenForms.OfType(Of ReportFilterHelp))
+
+        Dim F2 = Run("ItemMove", Qr("ItemName"))
+        Lookup(F2, "customer id", Sub(H)
+                                      H.txtSearch.Text = "Om"
+                                      KeyTo(H.txtSearch, Keys.Down)
+                                      KeyTo(H.fgMain, Keys.Down)
+                                      H.cmdOk.PerformClick()
+                                  End Sub)
+        Assert.Equal("2=2", Shown(F2, "customer id"))
+        Assert.Equal("Omar=2", Shown(F2, "customer name"))
+        Assert.Empty(Boxes)
+    End Sub
+#End Region
+
 #Region "J16 grid reports"
-    ' AccMove: the account chosen by its sign (the name row follows), moves from 05/02/2025: one opening row with
-    ' the balance before that date, dated the day before, then the moves, debit first for a debit-nature account.
+    ' AccMove: the account by its sign, moves from 05/02/2025: first one opening row with the balance before that date,
+    ' dated the day before, then the moves, debit first for a debit-nature account, with the other side's account.
     <Fact>
     Public Sub J16_AccMove()
         AccData()
@@ -123,7 +286,107 @@ Public Class FilterReportsTests
         Type(F, "acc sign", "CA")
         Type(F, "move date f", "05/02/2025")
         Dim G = Grid(F)
-        Dump(Heads(G)) : Dump(Cells(G)) : Dump(String.Join(";", Boxes))
+        Assert.Equal("MoveDate:تاريخ القيد/تاريخ القيد AccName:اسم الحساب/اسم الحساب OtherSideAccName:الحساب المقابل/الحساب المقابل MasterNote:بيان السجل/بيان السجل Debit:مدين/مدين Credit:دائن/دائن", Heads(G))
+        Assert.Equal("2025/02/04|Cash||رصيد ماقبله|100|0 / 2025/02/10|Cash|Sales|d|50|0 / 2025/03/20|Cash|Bank|c|0|30", Cells(G))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' AccTotals: one row per account, posted batches only when asked (not-posted by default), the branch 1 only.
+    <Fact>
+    Public Sub J16_AccTotals()
+        AccData()
+        Dim F = Run("AccTotals", Qr("AccID", "AccName", "Debit", "Credit"))
+        Assert.Equal("Cash|50|0 / Sales|0|50".Replace("Cash", "1|Cash").Replace("Sales", "2|Sales"), Cells(Grid(F)))
+        Pick(F, "batch state", "مرحل")
+        Type(F, "acc br code", "1")
+        Assert.Equal("1|Cash|100|30 / 3|Bank|30|0", Cells(Grid(F)))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' ItemMove: lines from 05/02/2025 with the opening quantity of their item, the quantity split into box / bag /
+    ' piece; its temporary views are gone afterwards.
+    <Fact>
+    Public Sub J16_ItemMove()
+        StockData()
+        Dim F = Run("ItemMove", Qr("InvID", "InvTypeName", "CustName", "ItemName", "QFirst", "Qty", "QText"))
+        Type(F, "move date f", "05/02/2025")
+        Dim G = Grid(F)
+        Assert.Equal("", Heads(G))
+        Assert.Equal("", Cells(G))
+        Assert.Equal(5, Exec("Select Count(*) From INFORMATION_SCHEMA.TABLES Where TABLE_TYPE='VIEW'"))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' Inv_Acc: one row per invoice and store with its value and the stock entry booked for it; a customer keeps his.
+    <Fact>
+    Public Sub J16_InvAcc()
+        StockData()
+        Exec("Insert Into AccMoveBatch (ID, [Date], InvID) Values (9, @p0, 2)", D("10/02/2025"))
+        Exec("Insert Into AccMoveInfo (ID, BatchID, MoveDate) Values (9, 9, @p0)", D("10/02/2025"))
+        Exec("Insert Into AccMoveMaster (ID, MoveInfoID, AccID, Debit, StID, CurRate) Values (90, 9, 1, 15.3, 1, 2)")
+        Dim F = Run("Inv_Acc", Qr("InvID", "InvTypeName", "CustName", "VendName", "StoreName", "ItemValue", "Debit"))
+        Assert.Equal("قيود المخازن - الفواتير", F.Text)
+        Assert.Equal(4, F.fgMoveTypes.Rows.Count)
+        Assert.Equal("", Cells(Grid(F)))
+        Type(F, "customer id", "1")
+        Assert.Equal("", Cells(Grid(F)))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' Gard: the stock of each item in a store (purchases in, sales out), split into units; one store only.
+    <Fact>
+    Public Sub J16_Gard()
+        StockData()
+        Dim F = Run("Gard", Qr("StoreName", "ItemName", "Q", "Q1", "Q2", "Q3", "QText"))
+        Assert.Equal("", Cells(Grid(F)))
+        Type(F, "store id", "1")
+        Assert.Equal("Main=1", Shown(F, "store name"))
+        Assert.Equal("", Cells(Grid(F)))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' B_Items: all items with their class tree; a class keeps its items.
+    <Fact>
+    Public Sub J16_BItems()
+        StockData()
+        Dim F = Run("B_Items", Qr("ItemID", "ItemName", "TreeName1", "TreeName2"))
+        Assert.Equal("بيانات الأصناف", F.Text)
+        Assert.Equal("", Cells(Grid(F)))
+        Pick(F, "item class", "Fruit")
+        Assert.Equal("", Cells(Grid(F)))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' B_Customers: every customer with the parts of OtherInfo.
+    <Fact>
+    Public Sub J16_BCustomers()
+        StockData()
+        Dim F = Run("B_Customers", Qr("CustID", "CustName", "OtherInfo1", "OtherInfo2"))
+        Assert.Equal("", Cells(Grid(F)))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' B_Vendors and B_Accounts: copies of the items report (they list Items with the B_Items fields).
+    <Fact>
+    Public Sub J16_BVendorsAccounts()
+        StockData()
+        Assert.Equal("", Cells(Grid(Run("B_Vendors", Qr("ItemID", "ItemName")))))
+        Assert.Equal("", Cells(Grid(Run("B_Accounts", Qr("ItemID", "ItemName")))))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' FixedAssets: depreciation before and within the period, the yearly rate, the state text; one state only.
+    <Fact>
+    Public Sub J16_FixedAssets()
+        AccData()
+        Exec("Insert Into FixedAssets (ID, FaSign, Describtion, AssetLife, OriginalValue, AssetState, AssetAccID) Values (1, 'FA1', 'Car', 8, 1000, 1, 3), (2, 'FA2', 'Desk', 0, 200, 4, 0)")
+        Exec("Insert Into AssetsDep (ID, AssetID, DepVal, BatchID) Values (1, 1, 100, 1), (2, 1, 50, 3)")
+        Dim F = Run("FixedAssets", Qr("FaSign", "Describtion", "FaAccName", "AssetLife", "AccDepVal1", "AccDepVal2", "LastDeprDate", "AssetState"))
+        Type(F, "date f", "05/02/2025")
+        Assert.Equal("", Cells(Grid(F)))
+        Pick(F, "asset state", "تحت الاستخدام")
+        Assert.Equal("", Cells(Grid(F)))
+        Assert.Empty(Boxes)
     End Sub
 #End Region
 

@@ -73,11 +73,197 @@ Public Class FinalReportsTests
         Return String.Join(" ", L)
     End Function
 
+    ' I-tree rows as "name=ValueDb/ValueCr[/BalDb/BalCr]".
+    Private Shared Function ITree(ByVal F As FinalReports, ByVal WithBal As Boolean) As String
+        Dim fg = F.fgITree, L As New List(Of String)
+        For I = fg.Rows.Fixed To fg.Rows.Count - 1
+            L.Add(fg(I, "Tree") & "=" & Val(fg(I, "ValueDb")) & "/" & Val(fg(I, "ValueCr")) & If(WithBal, "/" & Val(fg(I, "BalDb")) & "/" & Val(fg(I, "BalCr")), ""))
+        Next
+        Return String.Join(" ", L)
+    End Function
+
+    Private Shared Function Collapsed(ByVal fg As C1FlexGrid) As String
+        Return String.Concat(Enumerable.Range(fg.Rows.Fixed, fg.Rows.Count - fg.Rows.Fixed).Select(Function(r) If(fg.Rows(r).Node.Collapsed, "1", "0")))
+    End Function
+
+    Private Shared Function RowOf(ByVal fg As C1FlexGrid, ByVal Col As String, ByVal Text As String) As Integer
+        For I = fg.Rows.Fixed To fg.Rows.Count - 1
+            If CStr(fg(I, Col)) = Text Then Return I
+        Next
+        Return -1
+    End Function
+
+    ' A double-click on a grid row, as the mouse gives it.
+    Private Shared Sub DoubleClickRow(ByVal fg As C1FlexGrid, ByVal Row As Integer)
+        fg.Row = Row
+        GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(fg, {EventArgs.Empty})
+    End Sub
+
+    ' Answers the next Save dialog with FileName: Mono's dialog form keeps its FileDialog in "owner".
+    Private Shared Sub SaveAs(ByVal FileName As String)
+        Dim T As New Windows.Forms.Timer With {.Interval = 50}
+        Dim Priv = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        AddHandler T.Tick, Sub()
+                               For Each Fm In Application.OpenForms.Cast(Of Form).ToList()
+                                   Dim D = TryCast(Fm.GetType().GetField("owner", Priv)?.GetValue(Fm), FileDialog)
+                                   If D Is Nothing Then Continue For
+                                   T.Stop()
+                                   CType(GetType(FileDialog).GetField("fileNameComboBox", Priv).GetValue(D), ComboBox).Text = FileName
+                                   CType(GetType(FileDialog).GetField("openSaveButton", Priv).GetValue(D), Button).PerformClick()
+                               Next
+                           End Sub
+        T.Start()
+    End Sub
+
+    ' Job 1: revenues left, expenses right, the net profit label; cost center 1 leaves the customer line on the balance
+    ' side (profit 500) against sales 500 and salaries 200, so a gross profit row of 200 + 500 - 500 balances the left.
     <Fact>
     Public Sub J18_Gain()
         Dim F = Run("Gain")
-        Assert.Equal("", Tree(F.fgLTree))
-        Assert.Equal("", Tree(F.fgRTree))
+        Assert.Equal("الأرباح والخسائر", F.Text)
+        Assert.Equal("0:Revenues=750 1:Sales=750", Tree(F.fgLTree))
+        Assert.Equal("0:Expenses=300 1:Salaries=200 1:Rent=100", Tree(F.fgRTree))
+        Assert.Equal("750.00", F.lLTotal.Text)
+        Assert.Equal("750.00", F.lRTotal.Text)
+        Assert.True(F.lRNet.Visible)
+        Assert.False(F.lLNet.Visible)
+        Assert.Equal("صافي الربح : 450.00", F.lRNet.Text)
+
+        F.igFilter.SetRowValue("cc1", "1")
+        F.cmdShow.PerformClick()
+        Assert.Equal("0:Revenues=500 1:Sales=500 0:مجمل الربح=200", Tree(F.fgLTree))
+        Assert.Equal("0:Expenses=200 1:Salaries=200", Tree(F.fgRTree))
+        Assert.Equal("صافي الربح : 500.00", F.lRNet.Text)
         Assert.Empty(Boxes)
     End Sub
+
+    ' Job 2: liabilities left, assets right (the tree rolled up by codes), the profit beside the liabilities.
+    <Fact>
+    Public Sub J18_Balance()
+        Dim F = Run("Balance")
+        Assert.Equal("0:Liabilities=1000 1:Capital=1000", Tree(F.fgLTree))
+        Assert.Equal("0:Assets=1450 1:Cash=950 2:Cash box=650 2:Bank=300 1:Customers=500", Tree(F.fgRTree))
+        Assert.Equal("صافي الربح : 450.00", F.lLNet.Text)
+        Assert.True(F.lLNet.Visible)
+        Assert.Equal("1,450.00", F.lLTotal.Text)
+        Assert.Equal("1,450.00", F.lRTotal.Text)
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' Job 3: credit accounts left, debit right; the I tab's gross debit/credit, net columns and the totals row.
+    <Fact>
+    Public Sub J18_TrialBalance()
+        Dim F = Run("TrialBalance")
+        Assert.Equal("0:Liabilities=1000 1:Capital=1000 0:Revenues=750 1:Sales=750", Tree(F.fgLTree))
+        Assert.Equal("0:Assets=1450 1:Cash=950 2:Cash box=650 2:Bank=300 1:Customers=500 0:Expenses=300 1:Salaries=200 1:Rent=100", Tree(F.fgRTree))
+        Assert.Equal("1,750.00", F.lLTotal.Text)
+        Assert.Equal("1,750.00", F.lRTotal.Text)
+        F.tbData.SelectedTab = F.C1DockingTabPage2
+        Assert.Equal(" I ", F.tbData.SelectedTab.Text)
+        Assert.True(F.fgITree.Cols("BalDb").Visible)
+        Assert.Equal("Assets=1800/350/1450/0 Cash=1300/350/950/0 Cash box=1000/350/650/0 Bank=300/0/300/0 Customers=500/0/500/0 " &
+                     "Liabilities=0/1000/0/1000 Capital=0/1000/0/1000 Suppliers=0/0/0/0 Expenses=300/0/300/0 Salaries=200/0/200/0 Rent=100/0/100/0 " &
+                     "Revenues=50/800/0/750 Sales=50/800/0/750 Services=0/0/0/0 اجماليات=2150/2150/1750/1750", ITree(F, True))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' Job 4: filters and Show, show zeros at once, collapse depth, export, print preview, window dims kept.
+    <Fact>
+    Public Sub J18_FiltersExportPrintDims()
+        Dim F = Run("Gain")
+        F.igFilter.SetRowValue("date_f", "20/02/2024")
+        F.igFilter.SetRowValue("date_t", "25/02/2024")
+        F.cmdShow.PerformClick()
+        Assert.Equal("", Tree(F.fgLTree))
+        Assert.Equal("0:Expenses=300 1:Salaries=200 1:Rent=100", Tree(F.fgRTree))
+        Assert.Equal("صافي الخسارة : 300.00", F.lLNet.Text)
+        Assert.True(F.lLNet.Visible)
+        Assert.Equal("300.00", F.lLTotal.Text)
+        F.igFilter.SetRowValue("show_zeros", "True")
+        Assert.Equal("0:Revenues=0 1:Sales=0 1:Services=0", Tree(F.fgLTree))
+        F.igFilter.SetRowValue("show_zeros", "False")
+        F.igFilter.SetRowValue("date_f", "")
+        F.igFilter.SetRowValue("date_t", "")
+        F.igFilter.SetRowValue("cc1g", "272")
+        F.cmdShow.PerformClick()
+        Assert.Equal("0:Revenues=300 1:Sales=300", Tree(F.fgLTree))
+        Assert.Equal("0:مجمل الخسارة=-300", Tree(F.fgRTree))
+
+        ' collapse depth: each click shows one level more (all collapsed after a load), the other trees keep theirs
+        Dim Others = Collapsed(F.fgRTree) & Collapsed(F.fgITree)
+        Assert.Equal("111", Collapsed(F.fgLTree))
+        F.cmdLCollapse.PerformClick()
+        Assert.Equal("011", Collapsed(F.fgLTree))
+        Assert.Equal(Others, Collapsed(F.fgRTree) & Collapsed(F.fgITree))
+        F.C1Button1.PerformClick()
+        Assert.Equal("0110", Collapsed(F.fgITree).Substring(0, 4))
+
+        Dim Xls = Path.Combine(AppDir, "left.xls")
+        SaveAs(Xls)
+        F.cmdExportLfg.PerformClick()
+        Dim Doc As New XmlDocument
+        Doc.Load(Xls)
+        Assert.Contains("Revenues", Doc.InnerText)
+        Assert.Contains("300", Doc.InnerText)
+
+        F.cmdPrintLfg.PerformClick()
+        Dim Pv = Application.OpenForms.Cast(Of Form).Single(Function(x) x.Name = "PrintPreview")
+        Assert.NotEmpty(CType(Pv.Tag, Array))
+        Pv.Close()
+
+        F.WindowState = FormWindowState.Normal
+        F.Size = New Drawing.Size(900, 650)
+        F.fgLTree.Cols("Tree").Width = 234
+        F.panRight.Width = 321
+        F.Close()
+        Dim F2 = Run("Gain")
+        Assert.Equal(New Drawing.Size(900, 650), F2.Size)
+        Assert.Equal(234, F2.fgLTree.Cols("Tree").Width)
+        Assert.Equal(321, F2.panRight.Width)
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' Job 5: the account's movements with a running balance (debit nature: debit - credit), a voucher from a movement, export.
+    <Fact>
+    Public Sub J20_AccMovesAndVoucher()
+        Dim F = Run("Balance")
+        DoubleClickRow(F.fgRTree, RowOf(F.fgRTree, "Tree", "Cash box"))
+        Dim M = Application.OpenForms.OfType(Of AccMoves).Single()
+        Assert.Equal(111, M.MyAccID)
+        Assert.Equal("2024/01/10:1000:0:1000 2024/02/20:0:200:800 2024/02/25:0:100:700 2024/03/12:0:50:650", Moves(M))
+
+        M.fgMain.Row = 2
+        M.cmdOpen.PerformClick()
+        Dim V = Application.OpenForms.OfType(Of GeneralVoucher).Single()
+        Assert.Equal(3, V.MyID)
+        Assert.Equal("Batch 3", V.igFilter.GetRowValue("desc"))
+        Assert.Equal("S31:200:0 S111:0:200", Lines(V))
+        V.Close()
+        DoubleClickRow(M.fgMain, 1)
+        Assert.Equal(1, Application.OpenForms.OfType(Of GeneralVoucher).Single().MyID)
+
+        Dim Xls = Path.Combine(AppDir, "moves.xls")
+        SaveAs(Xls)
+        M.cmdExport.PerformClick()
+        Dim Doc As New XmlDocument
+        Doc.Load(Xls)
+        Assert.Contains("2024/02/25", Doc.InnerText)
+        Assert.Empty(Boxes)
+    End Sub
+
+    Private Shared Function Moves(ByVal M As AccMoves) As String
+        Dim L As New List(Of String)
+        For I = 1 To M.fgMain.Rows.Count - 1
+            L.Add(M.fgMain(I, "Date") & ":" & Val(M.fgMain(I, "Debit")) & ":" & Val(M.fgMain(I, "Credit")) & ":" & Val(M.fgMain(I, "Balance")))
+        Next
+        Return String.Join(" ", L)
+    End Function
+
+    Private Shared Function Lines(ByVal V As GeneralVoucher) As String
+        Dim L As New List(Of String)
+        For I = 1 To V.fgMain.Rows.Count - 1
+            L.Add(V.fgMain(I, "AccSign") & ":" & Val(V.fgMain(I, "Debit")) & ":" & Val(V.fgMain(I, "Credit")))
+        Next
+        Return String.Join(" ", L)
+    End Function
 End Class

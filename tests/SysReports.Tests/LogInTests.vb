@@ -45,4 +45,20 @@ Public Class LogInTests
         Assert.Equal("Sara", F2.txtUserName.Text)
     End Sub
 
+    ' The name and password are taken trimmed; a user without the supervisor flag logs in as a plain user.
+    <Fact>
+    Public Sub LogIn_TrimmedInput_PlainUser()
+        Exec("Insert Into Users (ID, Name, Password, UserIsSupervisor) Values (@p0, @p1, @p2, @p3)", 8, "Huda", "pw8", False)
+        Dim F As New LogIn
+        F.Show()
+        F.txtUserName.Text = " Huda  "
+        F.txtPassword.Text = "pw8 "
+        F.cmdOk.PerformClick()
+        Assert.Equal(1357, LogInSuccess)
+        Assert.Equal("Huda", MySysUser.UserName)
+        Assert.False(MySysUser.IsAdmin)
+        Assert.Equal(MySysUser.SysUserType.User, MySysUser.UserType)
+        Assert.Empty(Boxes)
+    End Sub
+
 End Class

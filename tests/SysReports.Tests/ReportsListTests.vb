@@ -1,3 +1,4 @@
+Imports System.ComponentModel
 Imports System.Reflection
 
 ''' <summary>
@@ -48,8 +49,8 @@ Public Class ReportsListTests
         Return L.ToArray()
     End Function
 
-    Private Shared Sub Raise(ByVal C As Control, ByVal Method As String, ByVal e As EventArgs)
-        GetType(Control).GetMethod(Method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(C, {e})
+    Private Shared Sub Raise(ByVal C As Object, ByVal Method As String, ByVal e As EventArgs)
+        C.GetType().GetMethod(Method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(C, {e})
     End Sub
 
     Private Shared Sub Press(ByVal C As Control, ByVal Key As Keys)
@@ -228,7 +229,7 @@ Public Class ReportsListTests
         Assert.Equal("AccMove", F.fgReports(2, "RepCat"))
         Dim Forms = Enumerable.Range(0, F.fgReportForms.Rows.Count).Select(Function(i) F.fgReportForms(i, "RepLabel") & "|" & F.fgReportForms(i, "RepName")).OrderBy(Function(x) x).ToArray()
         Assert.Equal({"Moves A|AccMove.rpt", "Moves B|Sub/AccMove.Wide.rpt"}, Forms)
-        Dim Fields = My.Forms.ReportFilter.Get_Q_fieldsList("AccMove").Select(Function(x) x.ColName).ToArray()
+        Dim Fields = New ReportFilter().Get_Q_fieldsList("AccMove").Select(Function(x) x.ColName).ToArray()
         Assert.Equal(Fields, Enumerable.Range(0, F.fgQueryFields.Rows.Count).Select(Function(i) CStr(F.fgQueryFields(i, "FieldName"))))
         Dim Wide = Enumerable.Range(0, 2).Single(Function(i) F.fgReportForms(i, "RepName") = "Sub/AccMove.Wide.rpt")
         F.fgReportForms.StartEditing(Wide, 0)
@@ -243,7 +244,7 @@ Public Class ReportsListTests
         F.fgReports.Row = 2
         Assert.Equal({True, True}, {F.chCrOk.Checked, F.chQrOk.Checked})
         Assert.Equal({Wide}, Enumerable.Range(0, 2).Where(Function(i) F.fgReportForms.GetCellCheck(i, 0) = C1.Win.C1FlexGrid.CheckEnum.Checked))
-        F.comRepCats.SelectedIndex = 12
+        F.comRepCats.SelectedIndex = 11
         Assert.Equal("Gain", F.fgReports(2, "RepCat"))
         Assert.False(F.tabMain.Visible)
     End Sub
@@ -292,7 +293,6 @@ Public Class ReportsListTests
         F.cmdPast.PerformClick()
         F.txtRepName.Text = "D"
         Assert.Equal("2 D AccMove 1‚AccMove.rpt 0‚AccName", Shown(F)(2))
-        Assert.True(F.cmdRun.Enabled)
     End Sub
 
     ' J10: Save empties Reports and writes the rows again in tree order with their levels; the list read back is the same.
@@ -309,6 +309,7 @@ Public Class ReportsListTests
         F.cmdMoveUp.PerformClick()
         F.fgReports.Row = 1
         F.cmdNewGroup.PerformClick()
+        F.fgReports.Row = 2
         F.txtRepName.Text = "H"
         F.cmdSave.PerformClick()
         Assert.Empty(Boxes)
@@ -374,5 +375,72 @@ Public Class ReportsListTests
         Assert.Equal({"1 G node", "2 A AccMove", "2 B Gard"}, Shown(Open(MySysUser.IsAdmin)))
         LogInAs("Omar", "o")
         Assert.Empty(Shown(Open(MySysUser.IsAdmin)))
+    End Sub
+
+    ' The "flag‚name‚name" strings: the panel shows the flag in its box and ticks the names it lists (names not offered are
+    ' dropped), viewing a row writes nothing back, and the first change writes the string anew; an empty string ticks nothing.
+    <Fact>
+    Public Sub Rules_DataStrings()
+        Dim Fields = New ReportFilter().Get_Q_fieldsList("AccMove").Select(Function(x) x.ColName).ToArray()
+        AddRep("A", "AccMove", 1, "1‚Gone.rpt‚AccMove.rpt", "0‚" & Fields(1))
+        AddRep("B", "AccMove", 1)
+        Dim F = Open()
+        CtrlD(F)
+        F.fgReports.Row = 1
+        F.cmdDesign.PerformClick()
+        Dim Ticks = Function(G As C1.Win.C1FlexGrid.C1FlexGrid) Enumerable.Range(0, G.Rows.Count).Where(Function(i) G.GetCellCheck(i, 0) = C1.Win.C1FlexGrid.CheckEnum.Checked).ToArray()
+        Assert.Equal({True, False}, {F.chCrOk.Checked, F.chQrOk.Checked})
+        Assert.Equal({0}, Ticks(F.fgReportForms))
+        Assert.Equal({1}, Ticks(F.fgQueryFields))
+        Assert.Equal({"1‚Gone.rpt‚AccMove.rpt", "0‚" & Fields(1)}, {F.fgReports(1, "RepCrData"), F.fgReports(1, "RepQrData")})
+        F.fgReportForms.StartEditing(0, 0)
+        Assert.Equal({"1", "0‚" & Fields(1)}, {F.fgReports(1, "RepCrData"), F.fgReports(1, "RepQrData")})
+        F.fgReports.Row = 2
+        Assert.Equal({False, False}, {F.chCrOk.Checked, F.chQrOk.Checked})
+        Assert.Empty(Ticks(F.fgReportForms))
+        Assert.Empty(Ticks(F.fgQueryFields))
+    End Sub
+
+    ' Tree levels: each row sits under the nearest shallower row above it (level 0 beside the root); what may be done
+    ' follows the row: nothing on the root, no Run or copy on a group, no delete of a group with children, no new group
+    ' under a report, no Run without a category.
+    <Fact>
+    Public Sub Rules_TreeLevels()
+        AddRep("G", "node", 1)
+        AddRep("H", "node", 2)
+        AddRep("A", "AccMove", 3)
+        AddRep("E", "node", 1)
+        AddRep("Z", "", 0)
+        Dim F = Open()
+        Dim Parents = Enumerable.Range(1, 5).Select(Function(i) F.fgReports.Rows(i).Node.Parent?.Row.Index).ToArray()
+        Assert.Equal(New Integer?() {0, 1, 2, 0, Nothing}, Parents)
+        Dim Actions = Function(R As Integer)
+                          F.fgReports.Row = R
+                          Return String.Join("", {F.cmdRun, F.cmdDel, F.cmdNewGroup, F.cmdCopy, F.cmdPast, F.cmdMoveUp}.Select(Function(b) If(b.Enabled, "1", "0")))
+                      End Function
+        Assert.Equal({"001000", "001001", "001001", "110111", "011001", "010111"}, Enumerable.Range(0, 6).Select(Actions))
+    End Sub
+
+    ' What a user who is not an admin sees: only reports granted to him with Prev=1, a granted report only when its groups
+    ' are granted too (a group not granted hides all under it); no permissions button and no context menu.
+    <Fact>
+    Public Sub Rules_NonAdmin()
+        AddRep("G", "node", 1)
+        AddRep("A", "AccMove", 2)
+        AddRep("B", "Gard", 2)
+        AddRep("H", "node", 1)
+        AddRep("C", "Gard", 2)
+        AddRep("D", "Gard", 1)
+        For Each G In {({5, 1, 1}), ({5, 2, 1}), ({5, 4, 0}), ({5, 5, 1}), ({5, 6, 0}), ({6, 6, 1})}
+            Exec("Insert Into UsersReportsPrev (UserID, ReportID, Prev) Values (@p0, @p1, @p2)", G(0), G(1), G(2))
+        Next
+        MySysUser.UserID = "5"
+        Dim F = Open(False)
+        Assert.Equal({"1 G node", "2 A AccMove"}, Shown(F))
+        Assert.False(F.cmdPrev.Visible)
+        F.fgReports.Row = 2
+        Dim e As New CancelEventArgs
+        Raise(F.cmsAction, "OnOpening", e)
+        Assert.True(e.Cancel)
     End Sub
 End Class

@@ -118,4 +118,18 @@ Public Class StartTests
         Assert.Empty(Boxes)
     End Sub
 
+    ' Fewer than five currencies: the program says so and goes on; the slots past the last row stay empty and the
+    ' code lists are not read.
+    <Fact>
+    Public Sub Accounts_FewerThanFiveCurrencies()
+        Exec("Delete From Curency Where ID > @p0", 3)
+        Array.Clear(MySysAccounts.SysCurencies, 0, MySysAccounts.SysCurencies.Length)
+        MySysAccounts.CreditMainCodes = Nothing
+        MySysAccounts.Initialize()
+        Assert.Single(Boxes)
+        Assert.NotNull(MySysAccounts.SysCurencies(3))
+        Assert.Null(MySysAccounts.SysCurencies(4))
+        Assert.Null(MySysAccounts.CreditMainCodes)
+    End Sub
+
 End Class
