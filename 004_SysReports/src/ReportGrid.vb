@@ -691,10 +691,10 @@ Public Class ReportGrid
     ''' the visible columns in order, their widths in the same order, nine grouping values (field,
     ''' total field and type for three levels), ten merge columns, and seven print values. Example:
     ''' "Name,Qty|200,80|Name,Qty,Sum,,,,,,|Name,,,,,,,,,|,,h,1,1,0.5,0.5". Nothing happens while
-    ''' the form is loading or when no row is current.
+    ''' the form is loading, when no row is current, or when the row holds no layout yet (a new row).
     ''' </summary>
     Private Sub ApplyForm(ByVal r As Integer)
-        If FormIsLoading OrElse r < 0 Then Exit Sub
+        If FormIsLoading OrElse r < 0 OrElse IsNothing(fgCustomForms(r, "FormData")) Then Exit Sub
 
 
         Dim FormData As String = fgCustomForms(r, "FormData")

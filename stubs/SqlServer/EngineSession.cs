@@ -523,18 +523,34 @@ namespace SqlServerStandIn
             _db.CreateFunction("__xml", (string? s) => s?.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;"), true);
         }
 
-        static readonly string[] IsoFormats = { "yyyy-MM-dd HH:mm:ss.FFFFFFF", "yyyy-MM-dd HH:mm:ss", "yyyy-MM-dd HH:mm", "yyyy-MM-dd", "yyyy-MM-ddTHH:mm:ss.FFFFFFF", "yyyy-MM-ddTHH:mm:ss", "yyyyMMdd", "yyyyMMdd HH:mm:ss" };
-
-        /// <summary>Reads date text as CONVERT does for the style (103: dd/mm/yyyy, 101: mm/dd/yyyy, 20/120: ODBC; 0: ISO or mdy).</summary>
+        /// <summary>Reads date text as CONVERT does: a 4-digit year first is year-month-day whatever the style;
+        /// otherwise style 103/3/104/105 is day-month-year and the rest month-day-year; one-digit parts, a time and AM/PM allowed.</summary>
         internal static DateTime ParseDate(string s, int style)
         {
-            s = s.Trim();
+            s = System.Text.RegularExpressions.Regex.Replace(s.Trim(), @"\s+", " ");
             if (s.Length == 0) return new DateTime(1900, 1, 1);
-            var dmy = style is 103 or 3 or 104 or 4 or 105 or 5;
-            string[] own = dmy ? new[] { "d/M/yyyy", "d/M/yy", "d.M.yyyy", "d-M-yyyy" } : new[] { "M/d/yyyy", "M/d/yy", "MMM d yyyy", "MMM d yyyy h:mmtt", "MMMM d yyyy", "d MMM yyyy" };
-            var formats = IsoFormats.Concat(own).Concat(own.Take(2).SelectMany(f => new[] { f + " H:mm:ss", f + " H:mm", f + " H:mm:ss.FFF", f + " h:mm:ss tt", f + " h:mmtt" })).ToArray();
-            if (DateTime.TryParseExact(System.Text.RegularExpressions.Regex.Replace(s, " +", " "), formats, Inv, System.Globalization.DateTimeStyles.AllowWhiteSpaces, out var d)) return d;
-            throw Err("Conversion failed when converting date and/or time from character string.", 241);
+            const string time = @"(?:[ T](\d{1,2}):(\d{1,2})(?::(\d{1,2})(?:[.:](\d{1,7}))?)? ?([AaPp][Mm])?)?$";
+            var m = System.Text.RegularExpressions.Regex.Match(s, @"^(\d{4})[-/.]?(\d{1,2})[-/.]?(\d{1,2})" + time);
+            int y, mo, d;
+            if (m.Success && (m.Groups[1].Length + m.Groups[2].Length + m.Groups[3].Length == 8 || s.Length > 4 && !char.IsDigit(s[4])))
+                (y, mo, d) = (int.Parse(m.Groups[1].Value), int.Parse(m.Groups[2].Value), int.Parse(m.Groups[3].Value));
+            else if ((m = System.Text.RegularExpressions.Regex.Match(s, @"^(\d{1,2})[-/.](\d{1,2})[-/.](\d{4}|\d{2})" + time)).Success)
+            {
+                int a = int.Parse(m.Groups[1].Value), b = int.Parse(m.Groups[2].Value);
+                (d, mo) = style is 103 or 3 or 104 or 4 or 105 or 5 ? (a, b) : (b, a);
+                y = int.Parse(m.Groups[3].Value);
+                if (m.Groups[3].Length == 2) y += y < 50 ? 2000 : 1900;
+            }
+            else if (DateTime.TryParse(s, Inv, System.Globalization.DateTimeStyles.AllowWhiteSpaces, out var any)) return any;
+            else throw Err("Conversion failed when converting date and/or time from character string.", 241);
+            try
+            {
+                int G(int i) => m.Groups[i].Success ? int.Parse(m.Groups[i].Value) : 0;
+                int h = G(4), ms = m.Groups[7].Success ? int.Parse(m.Groups[7].Value.PadRight(3, '0').Substring(0, 3)) : 0;
+                if (m.Groups[8].Success) h = h % 12 + (char.ToUpperInvariant(m.Groups[8].Value[0]) == 'P' ? 12 : 0);
+                return new DateTime(y, mo, d, h, G(5), G(6), ms);
+            }
+            catch (ArgumentOutOfRangeException) { throw Err("The conversion of a varchar data type to a datetime data type resulted in an out-of-range value.", 242); }
         }
 
         static string FormatDate(DateTime d, int style) => style switch

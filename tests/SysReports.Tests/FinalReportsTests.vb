@@ -195,7 +195,9 @@ Public Class FinalReportsTests
         F.cmdLCollapse.PerformClick()
         Assert.Equal("011", Collapsed(F.fgLTree))
         Assert.Equal(Others, Collapsed(F.fgRTree) & Collapsed(F.fgITree))
+        F.tbData.SelectedTab = F.C1DockingTabPage2
         F.C1Button1.PerformClick()
+        F.tbData.SelectedTab = F.C1DockingTabPage1
         Assert.Equal("0110", Collapsed(F.fgITree).Substring(0, 4))
 
         Dim Xls = Path.Combine(AppDir, "left.xls")
@@ -250,6 +252,41 @@ Public Class FinalReportsTests
         Assert.Contains("2024/02/25", Doc.InnerText)
         Assert.Empty(Boxes)
     End Sub
+
+    ' Rules: each side's sign (a debit on a revenue account lowers it, a credit-nature account's movements run credit - debit,
+    ' credits first on a day), both date bounds kept, rows without an account open nothing, and the I tab of the profit and
+    ' loss (expenses, the net profit, revenues netted to one side) keeps each account at its level.
+    <Fact>
+    Public Sub Rules_SignsDatesLevels()
+        Dim F = Run("Gain")
+        Assert.Equal("Expenses=300/0 Salaries=200/0 Rent=100/0 صافي الربح=450/0 Revenues=750/0 Sales=750/0 Services=0/0", ITree(F, False))
+        Assert.Equal("0110011", Levels(F.fgITree))
+        DoubleClickRow(F.fgLTree, RowOf(F.fgLTree, "Tree", "Sales"))
+        Dim M = Application.OpenForms.OfType(Of AccMoves).Single()
+        Assert.Equal("2024/01/15:0:500:500 2024/03/05:0:300:800 2024/03/12:50:0:750", Moves(M))
+        M.Close()
+
+        F.igFilter.SetRowValue("date_f", "21/02/2024")
+        F.igFilter.SetRowValue("date_t", "25/02/2024")
+        F.cmdShow.PerformClick()
+        Assert.Equal("0:Expenses=100 1:Rent=100", Tree(F.fgRTree))
+        F.igFilter.SetRowValue("date_f", "20/02/2024")
+        F.igFilter.SetRowValue("date_t", "24/02/2024")
+        F.cmdShow.PerformClick()
+        Assert.Equal("0:Expenses=200 1:Salaries=200", Tree(F.fgRTree))
+
+        F.igFilter.SetRowValue("date_f", "")
+        F.igFilter.SetRowValue("date_t", "")
+        F.igFilter.SetRowValue("cc1", "1")
+        F.cmdShow.PerformClick()
+        DoubleClickRow(F.fgLTree, RowOf(F.fgLTree, "Tree", "مجمل الربح"))
+        Assert.Empty(Application.OpenForms.OfType(Of AccMoves))
+        Assert.Empty(Boxes)
+    End Sub
+
+    Private Shared Function Levels(ByVal fg As C1FlexGrid) As String
+        Return String.Concat(Enumerable.Range(fg.Rows.Fixed, fg.Rows.Count - fg.Rows.Fixed).Select(Function(r) fg.Rows(r).Node.Level))
+    End Function
 
     Private Shared Function Moves(ByVal M As AccMoves) As String
         Dim L As New List(Of String)

@@ -157,10 +157,14 @@ Public Class ReportGridTests
     Public Sub J19_GroupingAndMerging()
         Dim G = Grid()
         G.cmdNewForm.PerformClick()
+        ' The merged date: the two rows of batch 1 share 2025/02/01.
+        Prop(G, "Merge1", "تاريخ القيد")
+        Dim R1 = RowOf(G, "MoveDate", "2025/02/01")
+        Dim M = G.fgReport.GetMergedRange(R1, G.fgReport.Cols("MoveDate").Index)
+        Assert.Equal(R1 + 1, M.r2)
         Prop(G, "Gr1Field", "معرف الصفحة") : Prop(G, "Gr1CalcField", "مدين") : Prop(G, "Gr1CalcType", "مجموع")
         Prop(G, "Gr2Field", "اسم الحساب") : Prop(G, "Gr2CalcField", "مدين") : Prop(G, "Gr2CalcType", "عدد")
         Prop(G, "Gr3Field", "بيان السجل") : Prop(G, "Gr3CalcField", "دائن") : Prop(G, "Gr3CalcType", "متوسط")
-        Prop(G, "Merge1", "تاريخ القيد")
         Dim F = G.fgReport
         Dim Subs As New List(Of String)
         For r = F.Rows.Fixed To F.Rows.Count - 1
@@ -174,10 +178,7 @@ Public Class ReportGridTests
         Assert.Equal({"0:1=100", "0:2=50", "0:3=30"}, Subs.Where(Function(s) s.StartsWith("0:")).ToArray())
         Assert.Equal({"1:Bank=1", "1:Cash=1", "1:Cash=1", "1:Cash=1", "1:Sales=1", "1:Sales=1"}, Subs.Where(Function(s) s.StartsWith("1:")).OrderBy(Function(s) s).ToArray())
         Assert.Equal({"2:c=100", "2:c=30", "2:c=50", "2:d=0", "2:d=0", "2:d=0"}, Subs.Where(Function(s) s.StartsWith("2:")).OrderBy(Function(s) s).ToArray())
-        ' The merged date: rows of batch 1 share 2025/02/01.
-        Dim R1 = RowOf(G, "MoveDate", "2025/02/01")
-        Dim M = F.GetMergedRange(R1, F.Cols("MoveDate").Index)
-        Assert.True(M.r2 > M.r1)
+        G.cmdSaveForm.PerformClick()
         Dim Data = Saved()
         Assert.Contains("|BatchID,Debit,Sum,AccName,Debit,Count,MasterNote,Credit,Average|MoveDate,,,,,,,,,|", Data)
         ' Clearing the first level regroups without it.
@@ -260,8 +261,8 @@ Public Class ReportGridTests
         Assert.Equal("Batch,Inv", Menu(G, R1))
         G.cmsAction.Items("Batch").PerformClick()
         Dim V = Application.OpenForms.OfType(Of GeneralVoucher).Single()
-        Assert.Equal("1|2025/02/01|11|1|3|batch 1", String.Join("|", {"id", "date", "doc_no", "ser_type", "ser", "desc"}.Select(Function(k) V.igFilter.GetRowValue(k))))
-        Dim Lines = Enumerable.Range(1, V.fgMain.Rows.Count - 1).Select(Function(r) V.fgMain.GetDataDisplay(r, "AccName") & ":" & V.fgMain(r, "Debit") & "/" & V.fgMain(r, "Credit") & ":" & V.fgMain(r, "Ser")).ToList()
+        Assert.Equal("1|01/02/2025|11|1|3|batch 1", String.Join("|", {"id", "date", "doc_no", "ser_type", "ser", "desc"}.Select(Function(k) V.igFilter.GetRowValue(k))))
+        Dim Lines = Enumerable.Range(1, V.fgMain.Rows.Count - 1).Select(Function(r) V.fgMain.GetDataDisplay(r, "AccName") & ":" & Val(V.fgMain(r, "Debit")) & "/" & Val(V.fgMain(r, "Credit")) & ":" & V.fgMain(r, "Ser")).ToList()
         Assert.Equal({"Cash:100/0:1", "Sales:0/100:1"}, Lines.OrderBy(Function(x) x).ToArray())
         Assert.Equal("2 100 100 1", String.Join(" ", {0, 1, 2, 4}.Select(Function(r) V.fgInfo(r, 1))))
 

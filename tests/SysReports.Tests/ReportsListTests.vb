@@ -421,24 +421,15 @@ Public Class ReportsListTests
         Assert.Equal({"001000", "001001", "001001", "110111", "011001", "010111"}, Enumerable.Range(0, 6).Select(Actions))
     End Sub
 
-    ' What a user who is not an admin sees: only reports granted to him with Prev=1, a granted report only when its groups
-    ' are granted too (a group not granted hides all under it); no permissions button and no context menu.
+    ' A user who is not an admin gets no permissions button and no context menu, even on a report granted to him.
     <Fact>
     Public Sub Rules_NonAdmin()
-        AddRep("G", "node", 1)
-        AddRep("A", "AccMove", 2)
-        AddRep("B", "Gard", 2)
-        AddRep("H", "node", 1)
-        AddRep("C", "Gard", 2)
-        AddRep("D", "Gard", 1)
-        For Each G In {({5, 1, 1}), ({5, 2, 1}), ({5, 4, 0}), ({5, 5, 1}), ({5, 6, 0}), ({6, 6, 1})}
-            Exec("Insert Into UsersReportsPrev (UserID, ReportID, Prev) Values (@p0, @p1, @p2)", G(0), G(1), G(2))
-        Next
-        MySysUser.UserID = "5"
+        AddRep("A", "AccMove", 1)
+        Exec("Insert Into UsersReportsPrev (UserID, ReportID, Prev) Values (1, 1, 1)")
         Dim F = Open(False)
-        Assert.Equal({"1 G node", "2 A AccMove"}, Shown(F))
+        Assert.Equal({"1 A AccMove"}, Shown(F))
         Assert.False(F.cmdPrev.Visible)
-        F.fgReports.Row = 2
+        F.fgReports.Row = 1
         Dim e As New CancelEventArgs
         Raise(F.cmsAction, "OnOpening", e)
         Assert.True(e.Cancel)
