@@ -388,9 +388,11 @@ Public Class FinalReports
             fgITree(IRow, "ValueDb") = Math.Abs(GainVal)
             fgITree.Rows(IRow).StyleNew.ForeColor = Color.DarkRed
         End If
-        fgITree.Rows(IRow).IsNode = True
-        fgITree.Rows(IRow).Node.Level = 0
-        fgITree.Rows(IRow).Visible = True
+        If GainVal <> 0 Then
+            fgITree.Rows(IRow).IsNode = True
+            fgITree.Rows(IRow).Node.Level = 0
+            fgITree.Rows(IRow).Visible = True
+        End If
 
         If NetProfit > 0 Then
             ' This row is also inserted at FirstRevRow. When the loss row above was inserted there
@@ -409,9 +411,11 @@ Public Class FinalReports
             fgITree(IRow, "ValueDb") = Math.Abs(NetProfit)
             fgITree.Rows(IRow).StyleNew.ForeColor = Color.DarkRed
         End If
-        fgITree.Rows(IRow).IsNode = True
-        fgITree.Rows(IRow).Node.Level = 0
-        fgITree.Rows(IRow).Visible = True
+        If NetProfit <> 0 Then
+            fgITree.Rows(IRow).IsNode = True
+            fgITree.Rows(IRow).Node.Level = 0
+            fgITree.Rows(IRow).Visible = True
+        End If
         CalcITreeTotalsGain()
         ICollapse(True)
     End Sub

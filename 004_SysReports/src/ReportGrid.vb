@@ -275,7 +275,7 @@ Public Class ReportGrid
             bByName = StrPart(MyRepActions(i), 1, ";")
             bByField = StrPart(MyRepActions(i), 2, ";")
             If MyRepAllowedFields.Contains(bByField) Then
-                tFieldValue = fgReport(fgReport.Row, bByField).ToString
+                tFieldValue = "" & fgReport(fgReport.Row, bByField) ' a subtotal row holds Nothing
                 If tFieldValue = "" Or tFieldValue.Trim = "0" Then
                     cmsAction.Items(bByName).Enabled = False
                 Else
@@ -996,7 +996,8 @@ Public Class ReportGrid
             Case "b"
                 Dim fYes As Integer
                 For i As Integer = 2 To fgReport.Rows.Count - 1
-                    fYes += Val(fgReport(i, CIx))
+                    ' FillReportData shows a true value as "X".
+                    If fgReport(i, CIx) = "X" Then fYes += 1
                 Next
                 fgDataInfo.AddItem("عدد - نعم" & vbTab & fYes)
                 fgDataInfo.AddItem("عدد - لا" & vbTab & fIx - fYes)

@@ -225,9 +225,10 @@ Public Class St_Inv
         Dim Tax As Double = 0
         Dim NetVal As Double = 0
 
-        ' Starts at 1 to skip the header row. Val turns an empty or non-numeric cell into 0.
+        ' Starts at 1 to skip the header row. Val turns an empty or non-numeric cell into 0. The
+        ' total is taken before discount and tax (quantity × price), as the rows below subtract and add them.
         For J As Integer = 1 To fgMain.Rows.Count - 1
-            Total = Total + Val(fgMain(J, "Total"))
+            Total = Total + Val(fgMain(J, "Qty")) * Val(fgMain(J, "Price"))
             Disc = Disc + Val(fgMain(J, "DiscValue"))
             Tax = Tax + Val(fgMain(J, "TaxValue"))
         Next

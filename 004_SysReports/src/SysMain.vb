@@ -194,6 +194,7 @@ Module SysMain
     Public Sub AppStart()
         Application.EnableVisualStyles()
         MySysPaths.Initialize()
+        MySysOptions.Initialize()
         CheckSettingsItems()
     End Sub
 

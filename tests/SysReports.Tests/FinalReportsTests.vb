@@ -147,6 +147,16 @@ Public Class FinalReportsTests
         Assert.True(F.lLNet.Visible)
         Assert.Equal("1,450.00", F.lLTotal.Text)
         Assert.Equal("1,450.00", F.lRTotal.Text)
+        ' 20/02-25/02: only cash paid out, a loss of 300 beside the assets
+        F.igFilter.SetRowValue("date_f", "20/02/2024")
+        F.igFilter.SetRowValue("date_t", "25/02/2024")
+        F.cmdShow.PerformClick()
+        Assert.Equal("", Tree(F.fgLTree))
+        Assert.Equal("0:Assets=-300 1:Cash=-300 2:Cash box=-300", Tree(F.fgRTree))
+        Assert.True(F.lRNet.Visible)
+        Assert.False(F.lLNet.Visible)
+        Assert.Equal("صافي الخسارة : 300.00", F.lRNet.Text)
+        Assert.Equal("0.00", F.lRTotal.Text)
         Assert.Empty(Boxes)
     End Sub
 
@@ -218,6 +228,7 @@ Public Class FinalReportsTests
         F.fgLTree.Cols("Tree").Width = 234
         F.panRight.Width = 321
         F.Close()
+        Assert.Contains("cc2", SettingAtt(MySysPaths.DimsInfo, "//InputGrids/ig[@fname='FinalReports']", "items"))
         Dim F2 = Run("Gain")
         Assert.Equal(New Drawing.Size(900, 650), F2.Size)
         Assert.Equal(234, F2.fgLTree.Cols("Tree").Width)
@@ -238,8 +249,10 @@ Public Class FinalReportsTests
         M.cmdOpen.PerformClick()
         Dim V = Application.OpenForms.OfType(Of GeneralVoucher).Single()
         Assert.Equal(3, V.MyID)
+        Assert.Equal("20/02/2024", V.igFilter.GetRowValue("date"))
         Assert.Equal("Batch 3", V.igFilter.GetRowValue("desc"))
         Assert.Equal("S31:200:0 S111:0:200", Lines(V))
+        Assert.Equal("2:200:200", V.fgInfo(0, 1) & ":" & V.fgInfo(1, 1) & ":" & V.fgInfo(2, 1))
         V.Close()
         DoubleClickRow(M.fgMain, 1)
         Assert.Equal(1, Application.OpenForms.OfType(Of GeneralVoucher).Single().MyID)

@@ -8,8 +8,9 @@ Public Class PrintReportsTests
 
     Public Sub New(ByVal Db As StandIn)
         MyBase.New(Db)
-        ' The reports folder of this test: a copy of the shipped one, so a test may add files to it.
-        MySysPaths.ReportsPath = Path.Combine(AppDir, "Reports")
+        ' The reports folder of this test, named as MySysPaths.Initialize names it: a copy of the shipped one, so a
+        ' test may add files to it.
+        MySysPaths.ReportsPath = AppDir & "\Reports"
         Directory.CreateDirectory(MySysPaths.ReportsPath)
         For Each F In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Reports"))
             File.Copy(F, Path.Combine(MySysPaths.ReportsPath, Path.GetFileName(F)))
@@ -188,17 +189,23 @@ Public Class PrintReportsTests
 #End Region
 
 #Region "Rules"
-    ' A second Print while ReportShow is open hands the default instance the new document, but its Load does not run
-    ' again: the viewer keeps the first report. Closing releases the document it holds; the next Print opens anew.
+    ' ReportShow heads the report with Settings.xml's ReportsHeader (read at the start). A second Print while it is open
+    ' hands the default instance the new document, but its Load does not run again: the viewer keeps the first report.
+    ' Closing releases the document it holds; the next Print opens anew.
     <Fact>
-    Public Sub J17_SecondPrintAndClose()
+    Public Sub J17_HeadersSecondPrintAndClose()
+        Dim X As New XmlDocument
+        X.Load(MySysPaths.SysSettings)
+        X.SelectSingleNode("//Reports/ReportsHeader").Attributes("Header1").Value = "Acme"
+        X.Save(MySysPaths.SysSettings)
+        MySysOptions.Initialize()
         AccData()
         Dim F = Run("AccMove", "MasterID")
         Type(F, "move date f", "05/02/2025")
         F.cmdPrint.PerformClick()
         Dim V = Viewer(), First = V.MyRepDoc
         Assert.Equal("0|0|20|21|30|31", Shown("MasterID"))
-        Assert.Equal({"RepFilterText: ت القيد من : 05/02/2025", "RepHead1: ", "RepHead2: "}, V.CRV.ShownFormulas)
+        Assert.Equal({"RepFilterText: ت القيد من : 05/02/2025", "RepHead1: Acme", "RepHead2: "}, V.CRV.ShownFormulas)
         Type(F, "move date f", "01/03/2025")
         F.cmdPrint.PerformClick()
         Assert.Same(V, Viewer())

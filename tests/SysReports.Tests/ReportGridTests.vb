@@ -42,10 +42,10 @@ Public Class ReportGridTests
         Return DateTime.ParseExact(Text, "dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture)
     End Function
 
-    ''' <summary>An AccMove row in the reports list with these allowed fields, Run, then Grid: the result grid.</summary>
-    Private Function Grid(Optional ByVal Qr As String = AllFields) As ReportGrid
+    ''' <summary>A row of the category in the reports list with these allowed fields, Run, then Grid: the result grid.</summary>
+    Private Function Grid(Optional ByVal Qr As String = AllFields, Optional ByVal Cat As String = "AccMove") As ReportGrid
         Exec("Delete From Reports")
-        Exec("Insert Into Reports (RepName, RepCat, CrData, QrData, TreeLevel) Values ('R', 'AccMove', '0', @p0, 1)", Qr)
+        Exec("Insert Into Reports (RepName, RepCat, CrData, QrData, TreeLevel) Values ('R', @p1, '0', @p0, 1)", Qr, Cat)
         Dim L As New MainReportsList
         L.Show()
         L.fgReports.Row = L.fgReports.Rows.Count - 1
@@ -103,21 +103,33 @@ Public Class ReportGridTests
         Return -1
     End Function
 
-    ''' <summary>Answers a file dialog the program opens: types SaveAs into its name box and presses Save.</summary>
+    ''' <summary>
+    ''' Answers a file dialog the program opens (Mono's own form): types SaveAs into its name box and presses Save; a
+    ''' dialog still open at the next tick is closed, so that no test waits on it.
+    ''' </summary>
     Private Sub DialogWatch_Tick(sender As Object, e As EventArgs) Handles DialogWatch.Tick
         For Each F In Application.OpenForms.Cast(Of Form).Where(Function(x) x.GetType().Name = "DialogForm").ToList()
-            Dim Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-            Dim Dlg = F.GetType().GetField("owner", Flags).GetValue(F)
-            CType(GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(Dlg), ComboBox).Text = SaveAs
-            CType(GetType(FileDialog).GetField("openSaveButton", Flags).GetValue(Dlg), Button).PerformClick()
+            Try
+                If F.Tag Is Nothing Then
+                    F.Tag = "answered"
+                    Dim Flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                    Dim Dlg = F.GetType().GetField("owner", Flags).GetValue(F)
+                    CType(GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(Dlg), ComboBox).Text = SaveAs
+                    CType(GetType(FileDialog).GetField("openSaveButton", Flags).GetValue(Dlg), Button).PerformClick()
+                Else
+                    F.Close()
+                End If
+            Catch ex As Exception
+                F.Close()
+            End Try
         Next
     End Sub
 #End Region
 
 #Region "J19 result grid"
     ' Layouts: new (all fields), a field unticked then Save, a second new one (current visibility), the field ticked
-    ' again and saved, rename by editing the name, select the first (applies: the field hides), delete it; a grid
-    ' opened again lists what is left and applies it at load.
+    ' again and saved, rename by editing the name; selecting each applies it; delete the current one (the other one
+    ' is applied). A grid opened again lists only a layout whose fields are all allowed, and applies it at load.
     <Fact>
     Public Sub J19_SavedLayouts()
         Dim G = Grid()
@@ -137,22 +149,21 @@ Public Class ReportGridTests
         G.fgCustomForms.Row = 0
         Assert.Equal("MoveDate,BatchID,AccName,Debit,Credit,InvID,PurInvRef,HolderID", Visible(G))
         Assert.Equal(CheckEnum.Unchecked, G.fgFileldsList.GetCellCheck(3, G.fgFileldsList.Cols("FieldSelect").Index))
-        G.cmdDelForm.PerformClick()
-        Assert.StartsWith("Full=", Saved())
+        G.fgCustomForms.Row = 1
         Assert.True(G.fgReport.Cols("MasterNote").Visible)
+        G.cmdDelForm.PerformClick()
+        Assert.False(G.fgReport.Cols("MasterNote").Visible)
+        Assert.DoesNotContain("Full", Saved())
         G.Close()
-        ' Reopened with MasterNote not allowed: the layout that shows it is not offered.
-        Dim G2 = Grid("1‚BatchID‚MoveDate‚AccName‚Debit‚Credit‚InvID‚PurInvRef‚HolderID")
-        Assert.Equal(0, G2.fgCustomForms.Rows.Count)
-        G2.Close()
-        Tick(Grid(), "Debit")
-        Dim G3 = Application.OpenForms.OfType(Of ReportGrid).Last()
-        Assert.Equal("Full", G3.fgCustomForms(0, "FormName"))
-        Assert.True(G3.fgReport.Cols("Debit").Visible = False)
+        Assert.Equal(0, Grid("1‚BatchID‚MoveDate‚AccName‚MasterNote‚Debit‚Credit‚InvID‚PurInvRef").fgCustomForms.Rows.Count)
+        Dim G3 = Grid()
+        Assert.Equal("نموذج جديد", G3.fgCustomForms(0, "FormName"))
+        Assert.False(G3.fgReport.Cols("MasterNote").Visible)
     End Sub
 
     ' Grouping on three levels (batch: Sum of debit, account: Count, note: Average of credit) puts subtotal nodes
-    ' above each run; merging MoveDate joins the rows of one date; both go into the layout and come back on select.
+    ' above each run (clearing level 1 regroups without it); merging MoveDate joins the rows of one date; both are
+    ' saved with the layout.
     <Fact>
     Public Sub J19_GroupingAndMerging()
         Dim G = Grid()
@@ -181,7 +192,6 @@ Public Class ReportGridTests
         G.cmdSaveForm.PerformClick()
         Dim Data = Saved()
         Assert.Contains("|BatchID,Debit,Sum,AccName,Debit,Count,MasterNote,Credit,Average|MoveDate,,,,,,,,,|", Data)
-        ' Clearing the first level regroups without it.
         Prop(G, "Gr1Field", "")
         Dim Nodes = Enumerable.Range(F.Rows.Fixed, F.Rows.Count - F.Rows.Fixed).Where(Function(r) F.Rows(r).IsNode).ToList()
         Assert.Equal(12, Nodes.Count)
@@ -189,7 +199,7 @@ Public Class ReportGridTests
     End Sub
 
     ' Statistics of the current column on the data tab: count, sum, average, max, min for numbers; first, last and
-    ' range in days for dates.
+    ' range in days for dates; yes and no counts for ticks (customers' cash payment flag).
     <Fact>
     Public Sub J19_ColumnStatistics()
         Dim G = Grid()
@@ -199,6 +209,12 @@ Public Class ReportGridTests
         Assert.Equal("6 180 30 100 0", Stat())
         G.fgReport.Col = G.fgReport.Cols("MoveDate").Index
         Assert.Equal("6 2025/02/01 2025/03/20 47", Stat())
+        Exec("Update Customers Set PayCashFlag = 1")
+        Exec("Insert Into Customers (ID, Name) Values (2, 'Sara'), (3, 'Hana')")
+        Dim C = Grid("1‚CustID‚CustName‚PayCashFlag", "B_Customers")
+        CType(C.c1tpDataInfo.Parent, C1.Win.C1Command.C1DockingTab).SelectedTab = C.c1tpDataInfo
+        C.fgReport.Col = C.fgReport.Cols("PayCashFlag").Index
+        Assert.Equal("3 1 2", String.Join(" ", Enumerable.Range(0, C.fgDataInfo.Rows.Count).Select(Function(r) C.fgDataInfo(r, 1).ToString)))
     End Sub
 
     ' Print: the layout's orientation and margins go to the page settings; the preview shows the pages so set, with
@@ -270,9 +286,10 @@ Public Class ReportGridTests
         Dim S = Application.OpenForms.OfType(Of St_Inv).Single()
         Assert.Equal("5|D5|Ali|n5", String.Join("|", {"id", "doc no", "customer", "notes"}.Select(Function(k) S.igFilter.GetRowValue(k))))
         Assert.Equal("Sales  [7]", S.igFilter.GetRowValue("ser"))
+        Assert.Equal("مبيعات|01/02/2025|عملة 1  [1.0000]", S.Text & "|" & S.igFilter.GetRowValue("date") & "|" & S.igFilter.GetRowValue("cur"))
         Dim Inv = Enumerable.Range(1, S.fgMain.Rows.Count - 1).Select(Function(r) S.fgMain(r, "ItemName") & ":" & S.fgMain(r, "QtyText").ToString.Trim & ":" & S.fgMain(r, "Unit").ToString.Trim & ":" & S.fgMain(r, "Total")).ToList()
         Assert.Equal({"Ink:1:Bottle:20", "Pen:2 /5 /6:Box / Pack  / Piece:27.5"}, Inv.OrderBy(Function(x) x).ToArray())
-        ' Lines 25.5 + 20 gross, 0.5 discount, 2.5 tax: 47.5 - 0.5 + 2.5 = 49.5, less 5 off the invoice.
+        ' Lines 25.5 + 20 = 45.5 gross, less 0.5 discount 45, plus 2.5 tax 47.5, less 5 off the invoice 42.5.
         Assert.Equal("45.5 0.5 45 2.5 47.5 5 42.5", String.Join(" ", {0, 1, 2, 3, 4, 6, 7}.Select(Function(r) S.fgInfo(r, 1))))
         S.Close()
 
@@ -285,8 +302,8 @@ Public Class ReportGridTests
         Assert.Equal("9", Application.OpenForms.OfType(Of Ch_Holder).Single().lID.Text)
     End Sub
 
-    ' An action stays disabled where its key is 0 (batch 3 has no invoice, holder or purchase) or not among the
-    ' report's allowed fields (HolderID left out), and a disabled action opens nothing.
+    ' An action stays disabled where its key is 0 (batch 3 has no invoice, holder or purchase), not among the
+    ' report's allowed fields (HolderID left out) or empty (a subtotal row but its group's), and a disabled action opens nothing.
     <Fact>
     Public Sub RowActions_DisabledWithoutKey()
         Dim G = Grid("1‚BatchID‚MoveDate‚AccName‚Debit‚Credit‚InvID‚PurInvRef")
@@ -296,6 +313,11 @@ Public Class ReportGridTests
         Assert.Equal("Batch", Menu(G, If(R2 = RowOf(G, "BatchID", "2"), R2 + 1, R2 - 1)))
         G.cmsAction.Items("Ch").PerformClick()
         Assert.Empty(Application.OpenForms.OfType(Of Ch_Holder))
+        ' A batch's subtotal row holds its batch and no other key.
+        G.cmdNewForm.PerformClick()
+        Prop(G, "Gr1Field", "معرف الصفحة")
+        Assert.True(G.fgReport.Rows(G.fgReport.Rows.Fixed).IsNode)
+        Assert.Equal("Batch", Menu(G, G.fgReport.Rows.Fixed))
     End Sub
 #End Region
 
