@@ -3,5 +3,5 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 export MONO_IOMAP=all LANG=en_GB.UTF-8 DOTNET_CLI_TELEMETRY_OPTOUT=1
-dotnet build EnterpriseApplications.sln -nologo -v q
-xvfb-run -a dotnet test EnterpriseApplications.sln --no-build -nologo
+dotnet build EnterpriseApplications.sln -nologo -v q -clp:ErrorsOnly
+xvfb-run -a dotnet test EnterpriseApplications.sln --no-build -nologo --blame-hang-timeout 10m --blame-hang-dump-type none
