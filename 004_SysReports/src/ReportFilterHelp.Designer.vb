@@ -161,6 +161,7 @@ Partial Class ReportFilterHelp
         Me.ClientSize = New System.Drawing.Size(805, 472)
         Me.Controls.Add(Me.tabMain)
         Me.Controls.Add(Me.panControls)
+        Me.KeyPreview = True
         Me.Name = "ReportFilterHelp"
         Me.Text = "ReportFilterHelp"
         CType(Me.tabMain, System.ComponentModel.ISupportInitialize).EndInit()

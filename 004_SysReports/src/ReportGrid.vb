@@ -494,7 +494,7 @@ Public Class ReportGrid
                 End Select
             Next
 
-            If mStep < 0 Then
+            If mStep > 0 Then ' every mStep-th row: progress, and the loading window's cancel
                 If Rix Mod mStep = 0 Then
                     SysReports.Sys_Loading.lPercent.Text = Int((Rix - 1) / count * 100)
                     SysReports.Sys_Loading.pbLoading.Value = Rix - 1

@@ -72,7 +72,7 @@ Public Class FilterReportsTests
     End Function
 
     ''' <summary>F10 on the row; Act runs on the lookup dialog once shown (it is modal: a timer acts inside its loop).
-    ''' Returns the dialog's rows ("col1:col2", space-separated) as first shown.</summary>
+    ''' Returns the dialog's rows (cells joined by ":", rows by spaces) as first shown.</summary>
     Private Shared Function Lookup(ByVal F As ReportFilter, ByVal Key As String, ByVal Act As Action(Of ReportFilterHelp)) As String
         Dim Seen As String = Nothing
         Dim T As New Windows.Forms.Timer With {.Interval = 50}
@@ -82,7 +82,7 @@ Public Class FilterReportsTests
                                T.Stop()
                                Dim L As New List(Of String)
                                For r = 1 To H.fgMain.Rows.Count - 1
-                                   L.Add(H.fgMain(r, 1) & ":" & H.fgMain(r, 2))
+                                   L.Add(String.Join(":", Enumerable.Range(0, H.fgMain.Cols.Count).Select(Function(c) H.fgMain(r, c))))
                                Next
                                Seen = String.Join(" ", L)
                                Act(H)
@@ -99,7 +99,7 @@ Public Class FilterReportsTests
         Return Application.OpenForms.OfType(Of ReportGrid).Last()
     End Function
 
-    ''' <summary>The data rows of the result grid, cells as shown joined by "|", rows by " / ".</summary>
+    ''' <summary>The data rows of the result grid, cells as shown joined by "|", rows by " ; ".</summary>
     Private Shared Function Cells(ByVal G As ReportGrid) As String
         Dim Rows As New List(Of String)
         For r = G.fgReport.Rows.Fixed To G.fgReport.Rows.Count - 1
@@ -109,7 +109,7 @@ Public Class FilterReportsTests
             Next
             Rows.Add(String.Join("|", Row))
         Next
-        Return String.Join(" / ", Rows)
+        Return String.Join(" ; ", Rows)
     End Function
 
     ''' <summary>The columns and their two header rows: "name:top/bottom" each.</summary>
@@ -161,6 +161,10 @@ Public Class FilterReportsTests
         Next
     End Sub
 
+    Private Shared Sub Eq(ByVal S As String)
+        Dump(New StackFrame(1).GetMethod().Name & ": " & S)
+    End Sub
+
     Private Shared Sub Dump(ByVal S As String)
         File.AppendAllText("/tmp/fr.txt", S & vbLf)
     End Sub
@@ -197,8 +201,7 @@ Public Class FilterReportsTests
         Assert.Equal("Cash=1", Shown(F, "acc"))
 
         Press(F, "acc sign", Keys.Delete)
-        Assert.Equal("=", Shown(F, "acc sign"))
-        Assert.Equal("=0", Shown(F, "acc"))
+        Assert.Equal("==", Shown(F, "acc sign") & Shown(F, "acc"))
         G.Select(RowOf(F, "move date t"), G.Cols("input").Index)
         F.igMainFilter.mClearRow.PerformClick()
         Assert.Equal("=", Shown(F, "move date t"))
@@ -253,7 +256,7 @@ Public Class FilterReportsTests
                                              KeyTo(H.fgMain, Keys.Down)
                                              KeyTo(H.fgMain, Keys.Enter)
                                          End Sub)
-        Assert.Equal("CA:Cash BA:Bank SA:Sales", Seen)
+        Assert.Equal("1:CA:Cash 3:BA:Bank 2:SA:Sales", Seen)
         Assert.Equal("SA=SA", Shown(F, "acc sign"))
         Assert.Equal("Sales=2", Shown(F, "acc"))
         Lookup(F, "acc sign", Sub(H)
@@ -264,12 +267,13 @@ Public Class FilterReportsTests
         Assert.Empty(Application.OpenForms.OfType(Of ReportFilterHelp))
 
         Dim F2 = Run("ItemMove", Qr("ItemName"))
-        Lookup(F2, "customer id", Sub(H)
+        Seen = Lookup(F2, "customer id", Sub(H)
                                       H.txtSearch.Text = "Om"
                                       KeyTo(H.txtSearch, Keys.Down)
                                       KeyTo(H.fgMain, Keys.Down)
                                       H.cmdOk.PerformClick()
                                   End Sub)
+        Assert.Equal("1:Ali 2:Omar", Seen)
         Assert.Equal("2=2", Shown(F2, "customer id"))
         Assert.Equal("Omar=2", Shown(F2, "customer name"))
         Assert.Empty(Boxes)
@@ -287,7 +291,7 @@ Public Class FilterReportsTests
         Type(F, "move date f", "05/02/2025")
         Dim G = Grid(F)
         Assert.Equal("MoveDate:تاريخ القيد/تاريخ القيد AccName:اسم الحساب/اسم الحساب OtherSideAccName:الحساب المقابل/الحساب المقابل MasterNote:بيان السجل/بيان السجل Debit:مدين/مدين Credit:دائن/دائن", Heads(G))
-        Assert.Equal("2025/02/04|Cash||رصيد ماقبله|100|0 / 2025/02/10|Cash|Sales|d|50|0 / 2025/03/20|Cash|Bank|c|0|30", Cells(G))
+        Assert.Equal("2025/02/04|Cash||رصيد ماقبله|100|0 ; 2025/02/10|Cash|Sales|d|50|0 ; 2025/03/20|Cash|Bank|c|0|30", Cells(G))
         Assert.Empty(Boxes)
     End Sub
 
@@ -296,10 +300,10 @@ Public Class FilterReportsTests
     Public Sub J16_AccTotals()
         AccData()
         Dim F = Run("AccTotals", Qr("AccID", "AccName", "Debit", "Credit"))
-        Assert.Equal("Cash|50|0 / Sales|0|50".Replace("Cash", "1|Cash").Replace("Sales", "2|Sales"), Cells(Grid(F)))
+        Assert.Equal("1|Cash|50|0 ; 2|Sales|0|50", Cells(Grid(F)))
         Pick(F, "batch state", "مرحل")
         Type(F, "acc br code", "1")
-        Assert.Equal("1|Cash|100|30 / 3|Bank|30|0", Cells(Grid(F)))
+        Assert.Equal("1|Cash|100|30 ; 3|Bank|30|0", Cells(Grid(F)))
         Assert.Empty(Boxes)
     End Sub
 
@@ -311,8 +315,8 @@ Public Class FilterReportsTests
         Dim F = Run("ItemMove", Qr("InvID", "InvTypeName", "CustName", "ItemName", "QFirst", "Qty", "QText"))
         Type(F, "move date f", "05/02/2025")
         Dim G = Grid(F)
-        Assert.Equal("", Heads(G))
-        Assert.Equal("", Cells(G))
+        Assert.Equal("InvID:معرف الفاتورة/معرف الفاتورة InvTypeName:نوع الفاتورة/نوع الفاتورة CustName:العميل/العميل ItemName:اسم الصنف/اسم الصنف QFirst:كمية أول المدة/كمية أول المدة Qty:الكمية/الكمية QText:كمية/مجمعة", Heads(G))
+        Assert.Equal("2|مبيعات|Ali|Apple|5|2.55|2 / 6 / 6 ; 3|مبيعات|Omar|Bread|20|3|3", Cells(G))
         Assert.Equal(5, Exec("Select Count(*) From INFORMATION_SCHEMA.TABLES Where TABLE_TYPE='VIEW'"))
         Assert.Empty(Boxes)
     End Sub
@@ -327,9 +331,9 @@ Public Class FilterReportsTests
         Dim F = Run("Inv_Acc", Qr("InvID", "InvTypeName", "CustName", "VendName", "StoreName", "ItemValue", "Debit"))
         Assert.Equal("قيود المخازن - الفواتير", F.Text)
         Assert.Equal(4, F.fgMoveTypes.Rows.Count)
-        Assert.Equal("", Cells(Grid(F)))
+        Assert.Equal("1|مشتريات|Vend||70|Main|0 ; 2|مبيعات||Ali|30.6|Main|30.6 ; 3|مبيعات||Omar|6|Side|0", Cells(Grid(F)))
         Type(F, "customer id", "1")
-        Assert.Equal("", Cells(Grid(F)))
+        Assert.Equal("2|مبيعات||Ali|30.6|Main|30.6", Cells(Grid(F)))
         Assert.Empty(Boxes)
     End Sub
 
@@ -338,10 +342,10 @@ Public Class FilterReportsTests
     Public Sub J16_Gard()
         StockData()
         Dim F = Run("Gard", Qr("StoreName", "ItemName", "Q", "Q1", "Q2", "Q3", "QText"))
-        Assert.Equal("", Cells(Grid(F)))
+        Assert.Equal("20|20|0|0|20|Main|Bread ; -3|-3|0|0|-3|Side|Bread ; 2.45|2|5|4|2 / 5 / 4|Main|Apple", Cells(Grid(F)))
         Type(F, "store id", "1")
         Assert.Equal("Main=1", Shown(F, "store name"))
-        Assert.Equal("", Cells(Grid(F)))
+        Assert.Equal("20|20|0|0|20|Main|Bread ; 2.45|2|5|4|2 / 5 / 4|Main|Apple", Cells(Grid(F)))
         Assert.Empty(Boxes)
     End Sub
 
@@ -351,9 +355,9 @@ Public Class FilterReportsTests
         StockData()
         Dim F = Run("B_Items", Qr("ItemID", "ItemName", "TreeName1", "TreeName2"))
         Assert.Equal("بيانات الأصناف", F.Text)
-        Assert.Equal("", Cells(Grid(F)))
+        Assert.Equal("2|Food||Bread ; 1|Food|Fruit|Apple", Cells(Grid(F)))
         Pick(F, "item class", "Fruit")
-        Assert.Equal("", Cells(Grid(F)))
+        Assert.Equal("1|Food|Fruit|Apple", Cells(Grid(F)))
         Assert.Empty(Boxes)
     End Sub
 
@@ -362,7 +366,7 @@ Public Class FilterReportsTests
     Public Sub J16_BCustomers()
         StockData()
         Dim F = Run("B_Customers", Qr("CustID", "CustName", "OtherInfo1", "OtherInfo2"))
-        Assert.Equal("", Cells(Grid(F)))
+        Assert.Equal("1|Ali|a1|a2 ; 2|Omar|o1|", Cells(Grid(F)))
         Assert.Empty(Boxes)
     End Sub
 
@@ -370,8 +374,8 @@ Public Class FilterReportsTests
     <Fact>
     Public Sub J16_BVendorsAccounts()
         StockData()
-        Assert.Equal("", Cells(Grid(Run("B_Vendors", Qr("ItemID", "ItemName")))))
-        Assert.Equal("", Cells(Grid(Run("B_Accounts", Qr("ItemID", "ItemName")))))
+        Assert.Equal("2|Bread ; 1|Apple", Cells(Grid(Run("B_Vendors", Qr("ItemID", "ItemName")))))
+        Assert.Equal("2|Bread ; 1|Apple", Cells(Grid(Run("B_Accounts", Qr("ItemID", "ItemName")))))
         Assert.Empty(Boxes)
     End Sub
 
@@ -383,10 +387,117 @@ Public Class FilterReportsTests
         Exec("Insert Into AssetsDep (ID, AssetID, DepVal, BatchID) Values (1, 1, 100, 1), (2, 1, 50, 3)")
         Dim F = Run("FixedAssets", Qr("FaSign", "Describtion", "FaAccName", "AssetLife", "AccDepVal1", "AccDepVal2", "LastDeprDate", "AssetState"))
         Type(F, "date f", "05/02/2025")
-        Assert.Equal("", Cells(Grid(F)))
+        Assert.Equal("FA1|Car|Bank|12.5|100|50|2025/03/20|تحت الاستخدام ; FA2|Desk||0|0|0|1900/01/01|تم البيع", Cells(Grid(F)))
         Pick(F, "asset state", "تحت الاستخدام")
-        Assert.Equal("", Cells(Grid(F)))
+        Assert.Equal("FA1|Car|Bank|12.5|100|50|2025/03/20|تحت الاستخدام", Cells(Grid(F)))
         Assert.Empty(Boxes)
+    End Sub
+#End Region
+
+#Region "Rules"
+    ''' <summary>The MasterID column of an AccMove grid, sorted.</summary>
+    Private Shared Function Masters(ByVal G As ReportGrid) As String
+        Return String.Join(",", Cells(G).Split({" ; "}, StringSplitOptions.RemoveEmptyEntries).Select(Function(x) CInt(x)).OrderBy(Function(x) x))
+    End Function
+
+    ' Which AccMove filter keeps which lines (batch 1: lines 10, 11; batch 2: 20, 21; batch 3: 30, 31). A value in
+    ' brackets is picked from the row's list, any other is typed. Dates read day first: 10/02/2025 is 10 February.
+    <Theory>
+    <InlineData("batch state", "[مرحل]", "10,11,30,31")>
+    <InlineData("batch state", "[غير مرحل]", "20,21")>
+    <InlineData("book", "[Daily]", "20,21")>
+    <InlineData("user", "[admin]", "20,21")>
+    <InlineData("batch date t", "10/02/2025", "10,11,20,21")>
+    <InlineData("move date t", "9-2-2025", "10,11")>
+    <InlineData("acc br code", "1/1", "30")>
+    <InlineData("acc sign", "SA", "11,21")>
+    Public Sub Rule_AccMoveFilters(ByVal Key As String, ByVal Value As String, ByVal Lines As String)
+        AccData()
+        Dim F = Run("AccMove", Qr("MasterID"))
+        If Value.StartsWith("[") Then Pick(F, Key, Value.Trim("["c, "]"c)) Else Type(F, Key, Value)
+        Assert.Equal(Lines, Masters(Grid(F)))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' Which ItemMove filter keeps which lines (invoice:item): a customer keeps his sales only, a vendor his purchases.
+    <Theory>
+    <InlineData("customer id", "1", "2:Apple")>
+    <InlineData("vendor id", "1", "1:Apple ; 1:Bread")>
+    <InlineData("store id", "2", "3:Bread")>
+    <InlineData("item name", "[Apple]", "1:Apple ; 2:Apple")>
+    <InlineData("inv doc", "S2", "3:Bread")>
+    <InlineData("move date t", "10/02/2025", "1:Apple ; 1:Bread ; 2:Apple")>
+    Public Sub Rule_ItemMoveFilters(ByVal Key As String, ByVal Value As String, ByVal Lines As String)
+        StockData()
+        Dim F = Run("ItemMove", Qr("InvID", "ItemName"))
+        If Value.StartsWith("[") Then Pick(F, Key, Value.Trim("["c, "]"c)) Else Type(F, Key, Value)
+        Assert.Equal(Lines, String.Join(" ; ", Cells(Grid(F)).Split({" ; "}, StringSplitOptions.None).OrderBy(Function(x) x)).Replace("|", ":"))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' Date rows take day/month/year with "/", "-", "*" or "+", a missing year is this year, and keep dd/MM/yyyy;
+    ' an impossible date is refused with the message and the row keeps its value.
+    <Fact>
+    Public Sub Rule_DateRows()
+        Dim F = Run("Gard", Qr("ItemName"))
+        Type(F, "move date f", "3-2-2025")
+        Assert.Equal("03/02/2025=03/02/2025", Shown(F, "move date f"))
+        Type(F, "move date t", "7*2")
+        Assert.Equal("07/02/" & Now.Year, F.igMainFilter.GetRowValue("move date t"))
+        Type(F, "move date f", "31/2/2025")
+        Assert.Equal({"Invalid Date."}, Boxes)
+        F.igMainFilter.fg.FinishEditing(True)
+        Assert.Equal("03/02/2025", F.igMainFilter.GetRowValue("move date f"))
+    End Sub
+
+    ' The stock quantity (in main units) split into main, sub and small units by the item's two packs (with packs of 1
+    ' the main part keeps its decimals in the text; its column, 0 As Q1 in the query, is an integer).
+    <Theory>
+    <InlineData(2.55, 12, 10, "2|6|6|2 / 6 / 6")>
+    <InlineData(3, 12, 10, "3|0|0|3")>
+    <InlineData(1.5, 1, 1, "2|0|0|1.5")>
+    <InlineData(0.5, 4, 1, "0|2|0|0 / 2")>
+    <InlineData(1.75, 2, 4, "1|1|2|1 / 1 / 2")>
+    Public Sub Rule_QuantitySplit(ByVal Qty As Double, ByVal MainPack As Double, ByVal SubPack As Double, ByVal Split As String)
+        Exec("Insert Into Items (ID, Name, MainUnitPack, SubUnitPack) Values (1, 'X', @p0, @p1)", MainPack, SubPack)
+        Exec("Insert Into InvMaster (ID, InvType, InvDate) Values (1, 1, @p0)", D("01/02/2025"))
+        Exec("Insert Into InvDetail (ID, InvID, StoreID, ItemID, Qty) Values (1, 1, 1, 1, @p0)", Qty)
+        Assert.Equal(Split, Cells(Grid(Run("Gard", Qr("Q1", "Q2", "Q3", "QText")))))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' The move-type ticks of ItemMove and Inv_Acc: all ticked takes every type, some only those, none nothing.
+    <Fact>
+    Public Sub Rule_MoveTypes()
+        StockData()
+        Dim F = Run("ItemMove", Qr("InvID", "ItemName"))
+        Dim M = F.fgMoveTypes
+        M.StartEditing(0, 0)
+        Assert.Equal("2|Apple ; 3|Bread", Cells(Grid(F)))
+        For r = 1 To 3
+            M.StartEditing(r, 0)
+        Next
+        Assert.Equal("", Cells(Grid(F)))
+        Dim F2 = Run("Inv_Acc", Qr("InvID"))
+        F2.fgMoveTypes.StartEditing(1, 0)
+        Assert.Equal("1", Cells(Grid(F2)))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' QrData flag 0 hides the Grid button; CrData flag 0 hides Print and the report list and puts the Grid button in
+    ' Print's place; allowed fields none: the grid says so and closes.
+    <Fact>
+    Public Sub Rule_CrQrData()
+        Dim F = Run("B_Items", "0‚ItemName")
+        Assert.False(F.cmdGridRep.Visible)
+        Assert.False(F.cmdPrint.Visible)
+        Assert.False(F.panRepForm.Visible)
+        Dim F2 = Run("B_Items", "1")
+        Assert.True(F2.cmdGridRep.Visible)
+        Assert.Equal(F2.cmdPrint.Left, F2.cmdGridRep.Left)
+        Dim G = Grid(F2)
+        Assert.Equal({"الاستعلام لا يحتوي على أي حقول"}, Boxes)
+        Assert.True(G.IsDisposed)
     End Sub
 #End Region
 

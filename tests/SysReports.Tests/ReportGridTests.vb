@@ -265,6 +265,16 @@ Public Class ReportGridTests
         Assert.StartsWith("|2025/02/01|1|", Rows(2))
         Assert.Equal("Number", Doc.SelectNodes("//s:Row", Ns)(2).SelectSingleNode("s:Cell[3]/s:Data/@s:Type", Ns).Value)
     End Sub
+
+    ' Loading many rows shows the progress; the loading window's cancel stops the filling where it is.
+    <Fact>
+    Public Sub J19_LoadingCancel()
+        Exec("Insert Into AccMoveMaster (ID, MoveInfoID, AccID, Debit) Values " & String.Join(", ", Enumerable.Range(1000, 250).Select(Function(i) "(" & i & ", 3, 1, 1)")))
+        Dim L = Global.SysReports.My.MyProject.Forms.Sys_Loading
+        AddHandler L.lPercent.TextChanged, Sub() L.cmdExit.PerformClick()
+        Dim G = Grid()
+        Assert.InRange(G.fgReport.Rows.Count - G.fgReport.Rows.Fixed, 1, 10)
+    End Sub
 #End Region
 
 #Region "J21-J23 drill-down"
