@@ -74,18 +74,24 @@ Public Class FilterReportsTests
     ''' <summary>F10 on the row; Act runs on the lookup dialog once shown (it is modal: a timer acts inside its loop).
     ''' Returns the dialog's rows (cells joined by ":", rows by spaces) as first shown.</summary>
     Private Shared Function Lookup(ByVal F As ReportFilter, ByVal Key As String, ByVal Act As Action(Of ReportFilterHelp)) As String
-        Dim Seen As String = Nothing
+        Dim Seen As String = Nothing, Ticks = 0
         Dim T As New Windows.Forms.Timer With {.Interval = 50}
         AddHandler T.Tick, Sub()
                                Dim H = Application.OpenForms.OfType(Of ReportFilterHelp).FirstOrDefault()
                                If H Is Nothing OrElse Not H.Visible Then Exit Sub
-                               T.Stop()
-                               Dim L As New List(Of String)
-                               For r = 1 To H.fgMain.Rows.Count - 1
-                                   L.Add(String.Join(":", Enumerable.Range(0, H.fgMain.Cols.Count).Select(Function(c) H.fgMain(r, c))))
-                               Next
-                               Seen = String.Join(" ", L)
-                               Act(H)
+                               Ticks += 1
+                               If Ticks = 1 Then
+                                   Dim L As New List(Of String)
+                                   For r = 1 To H.fgMain.Rows.Count - 1
+                                       L.Add(String.Join(":", Enumerable.Range(0, H.fgMain.Cols.Count).Select(Function(c) H.fgMain(r, c))))
+                                   Next
+                                   Seen = String.Join(" ", L)
+                                   Act(H)
+                               ElseIf Ticks > 20 Then
+                                   ' Still open a second after the keys: closed here so that the test fails instead of waiting.
+                                   Seen &= " (left open)"
+                                   H.Close()
+                               End If
                            End Sub
         T.Start()
         Press(F, Key, Keys.F10)
@@ -160,14 +166,6 @@ Public Class FilterReportsTests
             Exec("Insert Into InvDetail (ID, InvID, StoreID, ItemID, Qty, Price) Values (@p0, @p1, @p2, @p3, @p4, @p5)", x)
         Next
     End Sub
-
-    Private Shared Sub Eq(ByVal S As String)
-        Dump(New StackFrame(1).GetMethod().Name & ": " & S)
-    End Sub
-
-    Private Shared Sub Dump(ByVal S As String)
-        File.AppendAllText("/tmp/fr.txt", S & vbLf)
-    End Sub
 #End Region
 
 #Region "J14 filter screen, J15 lookup"
@@ -213,6 +211,7 @@ Public Class FilterReportsTests
         Assert.Equal("=", Shown(F, "shift"))
 
         ' Show all rows with their ticks, untick one, show the ticked only: that row is hidden.
+        Assert.False(G.Cols("show").Visible)
         F.igMainFilter.mShowAll.PerformClick()
         Assert.True(G.Cols("show").Visible)
         G(RowOf(F, "shift"), "show") = False
@@ -259,10 +258,11 @@ Public Class FilterReportsTests
         Assert.Equal("1:CA:Cash 3:BA:Bank 2:SA:Sales", Seen)
         Assert.Equal("SA=SA", Shown(F, "acc sign"))
         Assert.Equal("Sales=2", Shown(F, "acc"))
-        Lookup(F, "acc sign", Sub(H)
-                                  KeyTo(H.fgMain, Keys.Down)
-                                  KeyTo(H.txtSearch, Keys.Escape)
-                              End Sub)
+        Seen = Lookup(F, "acc sign", Sub(H)
+                                         KeyTo(H.fgMain, Keys.Down)
+                                         KeyTo(H.txtSearch, Keys.Escape)
+                                     End Sub)
+        Assert.Equal("1:CA:Cash 3:BA:Bank 2:SA:Sales", Seen)
         Assert.Equal("SA=SA", Shown(F, "acc sign"))
         Assert.Empty(Application.OpenForms.OfType(Of ReportFilterHelp))
 
@@ -501,4 +501,12 @@ Public Class FilterReportsTests
     End Sub
 #End Region
 
+    <Fact>
+    Public Sub ZZDump()
+        For Each c In {"AccMove", "AccTotals", "ItemMove", "Inv_Acc", "Gard", "B_Items", "B_Customers", "B_Vendors", "B_Accounts", "FixedAssets", "Other"}
+            Dim F = Run(c, Qr("X"))
+            Dim G = F.igMainFilter.fg
+            File.AppendAllText("/tmp/fr.txt", c & "|" & F.Text & "|" & String.Join("", F.tabMain.TabPages.Cast(Of C1.Win.C1Command.C1DockingTabPage).Select(Function(p) If(p.TabVisible, "1", "0"))) & "|" & G.Rows.Count & "|" & String.Join(",", Enumerable.Range(0, G.Rows.Count).Select(Function(r) G(r, "key"))) & vbLf)
+        Next
+    End Sub
 End Class

@@ -120,7 +120,7 @@ Public Class FinalReportsTests
     <Fact>
     Public Sub J18_Gain()
         Dim F = Run("Gain")
-        Assert.Equal("الأرباح والخسائر", F.Text)
+        Assert.Equal("الأرباح والخسائر|الإيرادات|المصروفات", F.Text & "|" & F.lLHeader.Text & "|" & F.lRHeader.Text)
         Assert.Equal("0:Revenues=750 1:Sales=750", Tree(F.fgLTree))
         Assert.Equal("0:Expenses=300 1:Salaries=200 1:Rent=100", Tree(F.fgRTree))
         Assert.Equal("750.00", F.lLTotal.Text)
@@ -141,6 +141,7 @@ Public Class FinalReportsTests
     <Fact>
     Public Sub J18_Balance()
         Dim F = Run("Balance")
+        Assert.Equal("الميزانية|الخصوم|الاصول", F.Text & "|" & F.lLHeader.Text & "|" & F.lRHeader.Text)
         Assert.Equal("0:Liabilities=1000 1:Capital=1000", Tree(F.fgLTree))
         Assert.Equal("0:Assets=1450 1:Cash=950 2:Cash box=650 2:Bank=300 1:Customers=500", Tree(F.fgRTree))
         Assert.Equal("صافي الربح : 450.00", F.lLNet.Text)
@@ -164,6 +165,7 @@ Public Class FinalReportsTests
     <Fact>
     Public Sub J18_TrialBalance()
         Dim F = Run("TrialBalance")
+        Assert.Equal("ميزان المراجعة|دائن|مدين", F.Text & "|" & F.lLHeader.Text & "|" & F.lRHeader.Text)
         Assert.Equal("0:Liabilities=1000 1:Capital=1000 0:Revenues=750 1:Sales=750", Tree(F.fgLTree))
         Assert.Equal("0:Assets=1450 1:Cash=950 2:Cash box=650 2:Bank=300 1:Customers=500 0:Expenses=300 1:Salaries=200 1:Rent=100", Tree(F.fgRTree))
         Assert.Equal("1,750.00", F.lLTotal.Text)
