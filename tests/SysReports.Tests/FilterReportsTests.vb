@@ -169,17 +169,34 @@ Public Class FilterReportsTests
 #End Region
 
 #Region "J14 filter screen, J15 lookup"
-    ' AccMove's screen: title, tab, rows; the account sign and name rows fill each other; the branch code finds its
+    ' Each job's screen as Form_Load builds it: the title, the tabs shown, the filter rows in order.
+    <Theory>
+    <InlineData("AccMove", "حركة حساب", "100", "batch date f,batch date t,move date f,move date t,book,acc sign,acc,curency,batch state,batch source,user,cc1 group,cc1 sign,cc1,cc2 group,cc2 sign,cc2,cc def sign,cc def,inv id,pur inv id,shift,acc br code,acc br")>
+    <InlineData("AccTotals", "اجماليات الحسابات", "100", "batch date f,batch date t,move date f,move date t,book,acc sign,acc,curency,batch state,batch source,user,cc1 group,cc1 sign,cc1,cc2 group,cc2 sign,cc2,cc def sign,cc def,inv id,pur inv id,shift,acc br code,acc br")>
+    <InlineData("ItemMove", "حركة صنف", "110", "move date f,move date t,customer id,customer name,vendor id,vendor name,sales person group id,sales person group name,sales person id,sales person name,item class,item sign,item name,store group,store id,store name,inv id,inv doc,inv ezn,po id,po sign,pur move date f,pur move date t,pur inv id,pur inv doc,pur inv ezn,pur customer id,pur customer name")>
+    <InlineData("Inv_Acc", "قيود المخازن - الفواتير", "110", "move date f,move date t,customer id,customer name,vendor id,vendor name,sales person group id,sales person group name,sales person id,sales person name,store group,store id,store name,inv id,inv doc,inv ezn")>
+    <InlineData("Gard", "جرد", "100", "move date f,move date t,item class,item sign,item name,store group,store id,store name")>
+    <InlineData("B_Items", "بيانات الأصناف", "100", "item class,item sign,item name")>
+    <InlineData("B_Customers", "معاملات التصفية", "100", "customer id,customer name")>
+    <InlineData("B_Vendors", "معاملات التصفية", "111", "vendor id,vendor name")>
+    <InlineData("B_Accounts", "معاملات التصفية", "111", "acc sign,acc,acc br code,acc br")>
+    <InlineData("FixedAssets", "الاصول الثابتة", "100", "asset sign,asset name,asset type,asset place,asset state,date f,date t")>
+    Public Sub J14_Screens(ByVal Cat As String, ByVal Title As String, ByVal Tabs As String, ByVal Keys As String)
+        Dim F = Run(Cat, Qr("X"))
+        Dim G = F.igMainFilter.fg
+        Assert.Equal(Title, F.Text)
+        Assert.Equal(Tabs, String.Concat(F.tabMain.TabPages.Cast(Of C1.Win.C1Command.C1DockingTabPage).Select(Function(p) If(p.TabVisible, "1", "0"))))
+        Assert.Equal(Keys, String.Join(",", Enumerable.Range(0, G.Rows.Count).Select(Function(r) G(r, "key"))))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' AccMove's screen: the account sign and name rows fill each other; the branch code finds its
     ' account; F5-F8 dates; Delete, the context menu and the Clear button.
     <Fact>
     Public Sub J14_AccMoveFilter()
         AccData()
         Dim F = Run("AccMove", Qr("AccName"))
-        Assert.Equal("حركة حساب", F.Text)
-        Assert.Equal({True, False, False}, F.tabMain.TabPages.Cast(Of C1.Win.C1Command.C1DockingTabPage).Select(Function(p) p.TabVisible))
         Dim G = F.igMainFilter.fg
-        Assert.Equal("batch date f,batch date t,move date f,move date t,book,acc sign,acc,curency,batch state,batch source,user,cc1 group,cc1 sign,cc1,cc2 group,cc2 sign,cc2,cc def sign,cc def,inv id,pur inv id,shift,acc br code,acc br",
-                     String.Join(",", Enumerable.Range(0, G.Rows.Count).Select(Function(r) G(r, "key"))))
         Type(F, "acc sign", "SA")
         Assert.Equal("Sales=2", Shown(F, "acc"))
         Pick(F, "acc", "Cash")
@@ -222,14 +239,12 @@ Public Class FilterReportsTests
         Assert.Empty(Boxes)
     End Sub
 
-    ' ItemMove's screen: two tabs, the move types of group 101 all ticked; customer id and name fill each other and an
+    ' ItemMove's screen: the move types of group 101 all ticked; customer id and name fill each other and an
     ' unknown id is refused.
     <Fact>
     Public Sub J14_ItemMoveFilter()
         StockData()
         Dim F = Run("ItemMove", Qr("ItemName"))
-        Assert.Equal("حركة صنف", F.Text)
-        Assert.Equal({True, True, False}, F.tabMain.TabPages.Cast(Of C1.Win.C1Command.C1DockingTabPage).Select(Function(p) p.TabVisible))
         Dim M = F.fgMoveTypes
         Assert.Equal("1:مشتريات 2:مبيعات 3:مرتجع مشتريات 4:مرتجع مبيعات", String.Join(" ", Enumerable.Range(0, M.Rows.Count).Select(Function(r) M(r, 1) & ":" & M(r, 2))))
         Assert.True(Enumerable.Range(0, M.Rows.Count).All(Function(r) M.GetCellCheck(r, 0) = CheckEnum.Checked))
@@ -329,7 +344,6 @@ Public Class FilterReportsTests
         Exec("Insert Into AccMoveInfo (ID, BatchID, MoveDate) Values (9, 9, @p0)", D("10/02/2025"))
         Exec("Insert Into AccMoveMaster (ID, MoveInfoID, AccID, Debit, StID, CurRate) Values (90, 9, 1, 15.3, 1, 2)")
         Dim F = Run("Inv_Acc", Qr("InvID", "InvTypeName", "CustName", "VendName", "StoreName", "ItemValue", "Debit"))
-        Assert.Equal("قيود المخازن - الفواتير", F.Text)
         Assert.Equal(4, F.fgMoveTypes.Rows.Count)
         Assert.Equal("1|مشتريات|Vend||70|Main|0 ; 2|مبيعات||Ali|30.6|Main|30.6 ; 3|مبيعات||Omar|6|Side|0", Cells(Grid(F)))
         Type(F, "customer id", "1")
@@ -354,7 +368,6 @@ Public Class FilterReportsTests
     Public Sub J16_BItems()
         StockData()
         Dim F = Run("B_Items", Qr("ItemID", "ItemName", "TreeName1", "TreeName2"))
-        Assert.Equal("بيانات الأصناف", F.Text)
         Assert.Equal("2|Food||Bread ; 1|Food|Fruit|Apple", Cells(Grid(F)))
         Pick(F, "item class", "Fruit")
         Assert.Equal("1|Food|Fruit|Apple", Cells(Grid(F)))
@@ -501,12 +514,4 @@ Public Class FilterReportsTests
     End Sub
 #End Region
 
-    <Fact>
-    Public Sub ZZDump()
-        For Each c In {"AccMove", "AccTotals", "ItemMove", "Inv_Acc", "Gard", "B_Items", "B_Customers", "B_Vendors", "B_Accounts", "FixedAssets", "Other"}
-            Dim F = Run(c, Qr("X"))
-            Dim G = F.igMainFilter.fg
-            File.AppendAllText("/tmp/fr.txt", c & "|" & F.Text & "|" & String.Join("", F.tabMain.TabPages.Cast(Of C1.Win.C1Command.C1DockingTabPage).Select(Function(p) If(p.TabVisible, "1", "0"))) & "|" & G.Rows.Count & "|" & String.Join(",", Enumerable.Range(0, G.Rows.Count).Select(Function(r) G(r, "key"))) & vbLf)
-        Next
-    End Sub
 End Class
