@@ -293,6 +293,26 @@ Public Class FilterReportsTests
         Assert.Equal("Omar=2", Shown(F2, "customer name"))
         Assert.Empty(Boxes)
     End Sub
+    ' The other rows with a lookup: the search runs on the lookup's name column, OK writes the chosen row's value back
+    ' and the linked row follows.
+    <Theory>
+    <InlineData("ItemMove", "vendor id", "Ve", "vendor name", "1=1|Vend=1")>
+    <InlineData("ItemMove", "item sign", "Bre", "item name", "BR=BR|Bread=2")>
+    <InlineData("FixedAssets", "asset sign", "Des", "asset name", "FA2=FA2|Desk=2")>
+    Public Sub J15_LookupRows(ByVal Cat As String, ByVal Key As String, ByVal Search As String, ByVal Linked As String, ByVal Result As String)
+        StockData()
+        Exec("Insert Into FixedAssets (ID, FaSign, Describtion) Values (1, 'FA1', 'Car'), (2, 'FA2', 'Desk')")
+        Dim F = Run(Cat, Qr("X"))
+        Dim Seen = Lookup(F, Key, Sub(H)
+                                      H.txtSearch.Text = Search
+                                      KeyTo(H.txtSearch, Keys.Down)
+                                      KeyTo(H.fgMain, Keys.Down)
+                                      H.cmdOk.PerformClick()
+                                  End Sub)
+        Assert.DoesNotContain("(left open)", Seen)
+        Assert.Equal(Result, Shown(F, Key) & "|" & Shown(F, Linked))
+        Assert.Empty(Boxes)
+    End Sub
 #End Region
 
 #Region "J16 grid reports"
@@ -445,6 +465,38 @@ Public Class FilterReportsTests
         Dim F = Run("ItemMove", Qr("InvID", "ItemName"))
         If Value.StartsWith("[") Then Pick(F, Key, Value.Trim("["c, "]"c)) Else Type(F, Key, Value)
         Assert.Equal(Lines, String.Join(" ; ", Cells(Grid(F)).Split({" ; "}, StringSplitOptions.None).OrderBy(Function(x) x)).Replace("|", ":"))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' A named customer group adds its row to ItemMove (labelled with the group's name); a value picked there keeps the
+    ' lines of that group's customers.
+    <Fact>
+    Public Sub Rule_CustOtherInfo()
+        StockData()
+        Exec("Update FixedGroups Set Name='Region' Where ID=1001")
+        Exec("Insert Into FixedGroupsItems (ID, GroupID, Name) Values (5001, 1001, 'North'), (5002, 1001, 'South')")
+        Exec("Update Customers Set GroupID1=5000 + ID")
+        Dim F = Run("ItemMove", Qr("InvID", "CustName"))
+        Assert.Equal("بيانات العميل Region", F.igMainFilter.GetRowLabel("cust other info 1"))
+        Pick(F, "cust other info 1", "South")
+        Assert.Equal("3|Omar", Cells(Grid(F)))
+        Assert.Empty(Boxes)
+    End Sub
+
+    ' A named item spec (group type 11, by position) adds its row, captioned "name - unit", to Gard and B_Items; the
+    ' text typed there keeps the items of that spec.
+    <Fact>
+    Public Sub Rule_ItemSpec()
+        StockData()
+        Exec("Update FixedGroups Set Name='Colour', SpecUnit='std' Where ID=11002")
+        Exec("Update Items Set Spec2='Red' Where ID=1")
+        Dim F = Run("B_Items", Qr("ItemName"))
+        Assert.Equal("Colour - std", F.igMainFilter.GetRowLabel("item spec 2"))
+        Type(F, "item spec 2", "Red")
+        Assert.Equal("Apple", Cells(Grid(F)))
+        Dim F2 = Run("Gard", Qr("ItemName", "Q"))
+        Type(F2, "item spec 2", "Red")
+        Assert.Equal("2.45|Apple", Cells(Grid(F2)))
         Assert.Empty(Boxes)
     End Sub
 
