@@ -12,7 +12,7 @@ Public Class St_Inv
         SaveFormDims(Me)
         SaveGridDims(fgMain, Me.Name)
         SaveSplitDims(spltMain, Me.Name)
-        SaveIgDims(igFilter, Me.Name)
+        SaveIgDims(igFilter, Me.Name, CurInvType)
     End Sub
 
     Private Sub cmdExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdExit.Click
@@ -39,11 +39,11 @@ Public Class St_Inv
         InitHeader()
 
         ' Saved sizes are restored before the data is loaded. FormClosing saves the same four
-        ' layouts under Me.Name.
+        ' layouts under Me.Name, the header's rows per invoice type (a customer or a vendor row).
         LoadFormDims(Me)
         LoadGridDims(fgMain, Me.Name)
         LoadSplitDims(spltMain, Me.Name)
-        LoadIgDims(igFilter, Me.Name)
+        LoadIgDims(igFilter, Me.Name, CurInvType)
         LoadInv()
         FormIsLoading = False
         ShowCounts()

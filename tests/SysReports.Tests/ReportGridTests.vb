@@ -13,6 +13,7 @@ Public Class ReportGridTests
 
     Public Sub New(ByVal Db As StandIn)
         MyBase.New(Db)
+        CheckSettingsItems()
         UpdateDbFields()
         Exec("Insert Into Users (ID, Name, Password, UserIsSupervisor) Values (1, 'admin', '1', 1)")
         MySysUser.UserID = "1" : MySysUser.UserName = "admin" : MySysUser.IsAdmin = True
@@ -308,8 +309,11 @@ Public Class ReportGridTests
         G.cmsAction.Items("InvPur").PerformClick()
         Dim P = Application.OpenForms.OfType(Of St_Inv).Single()
         Assert.Equal("6|Omar", P.igFilter.GetRowValue("id") & "|" & P.igFilter.GetRowValue("vendor"))
+        ' The header rows a sales invoice was closed with do not hide the purchase invoice's vendor row.
+        Assert.Contains("vendor", P.igFilter.GetUsedRows().Split("‚"c))
         G.cmsAction.Items("Ch").PerformClick()
         Assert.Equal("9", Application.OpenForms.OfType(Of Ch_Holder).Single().lID.Text)
+        Assert.Empty(Boxes)
     End Sub
 
     ' An action stays disabled where its key is 0 (batch 3 has no invoice, holder or purchase), not among the
