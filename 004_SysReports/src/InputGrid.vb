@@ -1317,7 +1317,9 @@ Public Class InputGrid
             If CurrItem.ValueType = FieldName Then
                 Dim HSQL As String = CurrItem.Sql
                 HSQL = Replace(HSQL, "&FilterStr", GetAffectedFilter(FilterStr))
-                Dim frmHelp As New ReportFilterHelp With {.MyJob = FieldName, .MySQL = HSQL, .MyListInfo = CurrItem.ListInfo, .MyRetFlds = CurrItem.RetFlds, .MyDefaultCol = CurrItem.DefCol}
+                ' Disposed once its values are read, which frees its handle; destroying the handle inside the dialog
+                ' left it the modal window under Mono.
+                Using frmHelp As New ReportFilterHelp With {.MyJob = FieldName, .MySQL = HSQL, .MyListInfo = CurrItem.ListInfo, .MyRetFlds = CurrItem.RetFlds, .MyDefaultCol = CurrItem.DefCol}
                 frmHelp.ShowDialog()
                 If frmHelp.MyExitType = "Cancel" Then
                     Exit Sub
@@ -1349,6 +1351,7 @@ Public Class InputGrid
                         End If
                     Next
                 End If
+                End Using
                 Exit For
             End If
         Next

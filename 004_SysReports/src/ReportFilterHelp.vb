@@ -43,9 +43,7 @@ Public Class ReportFilterHelp
         SaveFormDims(Me, MyJob)
         SaveGridDims(fgMain, Me.Name, MyJob)
 
-        'Disposing a form is required if it contains a  newly created handle (by performing database process)
         MyExitType = "Cancel"
-        Me.DestroyHandle()
         Me.Close()
     End Sub
 
@@ -164,8 +162,6 @@ Public Class ReportFilterHelp
         'Save form layout
         SaveFormDims(Me, MyJob)
         SaveGridDims(fgMain, Me.Name, MyJob)
-        'Disposing a form is required if it contains a  newly created handle (by performing database process)
-        Me.DestroyHandle()
         Me.Close()
     End Sub
 

@@ -273,6 +273,8 @@ Public Class FilterReportsTests
         Assert.Equal("1:CA:Cash 3:BA:Bank 2:SA:Sales", Seen)
         Assert.Equal("SA=SA", Shown(F, "acc sign"))
         Assert.Equal("Sales=2", Shown(F, "acc"))
+        ' Once the lookup has closed the program's windows take input again, and F10 opens it again.
+        Assert.All(Application.OpenForms.Cast(Of Form), Sub(x) Assert.True(x.Enabled, x.Name))
         Seen = Lookup(F, "acc sign", Sub(H)
                                          KeyTo(H.fgMain, Keys.Down)
                                          KeyTo(H.txtSearch, Keys.Escape)
@@ -280,6 +282,7 @@ Public Class FilterReportsTests
         Assert.Equal("1:CA:Cash 3:BA:Bank 2:SA:Sales", Seen)
         Assert.Equal("SA=SA", Shown(F, "acc sign"))
         Assert.Empty(Application.OpenForms.OfType(Of ReportFilterHelp))
+        Assert.All(Application.OpenForms.Cast(Of Form), Sub(x) Assert.True(x.Enabled, x.Name))
 
         Dim F2 = Run("ItemMove", Qr("ItemName"))
         Seen = Lookup(F2, "customer id", Sub(H)
