@@ -1,7 +1,9 @@
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Linq;
+using System.Threading;
 using System.Windows.Forms;
 using C1.Win.C1SplitContainer;
 using Imaging.Framework;
@@ -153,6 +155,48 @@ namespace ImagingFramework.Tests
                 split.Width += 200;
                 Assert.Equal(478, panel1.Width);
             }
+        }
+
+        // The README's example under a user's mouse: the pointer moves over the left panel, the splitter and the right
+        // panel, and the window system's mouse messages reach the container (hover asks user32 for the foreground
+        // window, through the stand-in built with this library).
+        [Fact]
+        public void MovingTheMouseOverThePanelsAndSplitter_HoversTheSplitter()
+        {
+            var errors = new List<Exception>();
+            ThreadExceptionEventHandler onError = (s, e) => errors.Add(e.Exception);
+            Application.ThreadException += onError;
+            try
+            {
+                using (Form form = new Form { ClientSize = new Size(400, 300), StartPosition = FormStartPosition.Manual, Location = new Point(10, 10) })
+                {
+                    var split = new C1SplitContainer { Dock = DockStyle.Fill, HeaderHeight = 0, BorderWidth = 1 };
+                    var right = new C1SplitterPanel { Dock = PanelDockStyle.Right, SizeRatio = 40 };
+                    var left = new C1SplitterPanel { Dock = PanelDockStyle.Left };
+                    split.Panels.Add(right);
+                    split.Panels.Add(left);
+                    right.Controls.Add(new TreeView { Dock = DockStyle.Fill });
+                    form.Controls.Add(split);
+                    form.Show();
+                    Element handle = Find<VerticalSplitterHandle>(split.Element);
+                    Rectangle bar = split.c(handle);
+                    foreach (Point p in new[] { new Point(bar.X - 50, 150), new Point(bar.X + 1, 150), new Point(bar.Right + 50, 150), new Point(bar.X + 2, 160) })
+                    {
+                        Cursor.Position = split.PointToScreen(p);
+                        for (int i = 0; i < 20; i++)
+                        {
+                            Application.DoEvents();
+                            Thread.Sleep(10);
+                        }
+                    }
+                    Assert.Same(handle, split.HoveredElement);
+                }
+            }
+            finally
+            {
+                Application.ThreadException -= onError;
+            }
+            Assert.Empty(errors);
         }
     }
 }
