@@ -59,7 +59,30 @@ namespace C1.Win.C1List
         public C1Combo()
         {
             DropDownStyle = ComboBoxStyle.DropDownList;
+            DrawMode = DrawMode.OwnerDrawFixed;
             Splits = new[] { new Split(this) };
+        }
+
+        // Mono draws its own rows no taller than ItemHeight, leaving them blank where the font is taller, and not right
+        // to left: the rows are drawn here, at least as tall as the font, in the control's reading order.
+        public new int ItemHeight { get => base.ItemHeight; set => base.ItemHeight = Math.Max(value, Font.Height); }
+        protected override void OnFontChanged(EventArgs e)
+        {
+            base.OnFontChanged(e);
+            ItemHeight = base.ItemHeight;
+        }
+        protected override void OnDrawItem(DrawItemEventArgs e)
+        {
+            e.DrawBackground();
+            if (e.Index >= 0 && e.Index < Items.Count)
+                using (var format = new StringFormat(StringFormatFlags.NoWrap) { LineAlignment = StringAlignment.Center, Trimming = StringTrimming.EllipsisCharacter })
+                using (var brush = new SolidBrush(e.ForeColor))
+                {
+                    if (RightToLeft == RightToLeft.Yes) format.FormatFlags |= StringFormatFlags.DirectionRightToLeft;
+                    e.Graphics.DrawString(GetItemText(Items[e.Index]), e.Font, brush, e.Bounds, format);
+                }
+            e.DrawFocusRectangle();
+            base.OnDrawItem(e);
         }
 
         internal string Cell(int row, int col)
