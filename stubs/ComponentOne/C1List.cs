@@ -79,7 +79,7 @@ namespace C1.Win.C1List
                 using (var brush = new SolidBrush(e.ForeColor))
                 {
                     if (RightToLeft == RightToLeft.Yes) format.FormatFlags |= StringFormatFlags.DirectionRightToLeft;
-                    e.Graphics.DrawString(GetItemText(Items[e.Index]), e.Font, brush, e.Bounds, format);
+                    e.Graphics.DrawString(GetItemText(Items[e.Index]), e.Font, brush, Rectangle.Inflate(e.Bounds, -2, 0), format);
                 }
             e.DrawFocusRectangle();
             base.OnDrawItem(e);
