@@ -105,13 +105,13 @@ namespace Imaging.Framework
 		{
 			if (OwnerHost == null)
 				return null;
-			if (!this.IsShown && OwnerHost.SelectedStyle != null)
-			{
-				return OwnerHost.SelectedStyle;
-			}
-			if (this.IsSelected && this.IsPressed && OwnerHost.DisabledStyle != null)
+			if (!this.IsShown && OwnerHost.DisabledStyle != null)
 			{
 				return OwnerHost.DisabledStyle;
+			}
+			if (this.IsSelected && this.IsPressed && OwnerHost.SelectedStyle != null)
+			{
+				return OwnerHost.SelectedStyle;
 			}
 			if (this.IsPressed && OwnerHost.PressedStyle != null)
 			{
@@ -619,7 +619,7 @@ namespace Imaging.Framework
 				for (int i = 0; i < this.Children.Count; ++i)
 				{
 					Element e = this.Children.GetElement(i);
-					if (e.IsEnabled)
+					if (e != null && e.IsEnabled)
 					{
 						Rectangle renderBounds = e.Bounds;
 						// Child bounds are relative to this element, so they are shifted by the
