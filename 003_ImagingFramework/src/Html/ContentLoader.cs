@@ -56,8 +56,7 @@ namespace Imaging.Framework.Html
                 return text;
             }
 
-            url = url.ToLower();
-            if (url.StartsWith("res://"))
+            if (url.StartsWith("res://", StringComparison.OrdinalIgnoreCase))
             {
                 using (Stream stream = ResourceLoader.GetStream(url.Substring(6)))
                 {
@@ -67,11 +66,11 @@ namespace Imaging.Framework.Html
                     }
                 }
             }
-            if (url.StartsWith("www."))
+            if (url.StartsWith("www.", StringComparison.OrdinalIgnoreCase))
             {
                 url = "http://" + url;
             }
-            if (throwIfNotFound && url.StartsWith("http://"))
+            if (throwIfNotFound && url.StartsWith("http://", StringComparison.OrdinalIgnoreCase))
             {
                 WebRequest req = HttpWebRequest.Create(url);
                 using (WebResponse resp = req.GetResponse())
@@ -117,8 +116,10 @@ namespace Imaging.Framework.Html
                     using (Stream stream = resp.GetResponseStream())
                     {
                         image = Image.FromStream(stream);
-                        _cache[url] = image;
-                        return image;
+                        Bitmap bmp = new Bitmap(image);
+                        image.Dispose();
+                        _cache[url] = bmp;
+                        return bmp;
                     }
                 }
             }
