@@ -105,6 +105,7 @@ namespace Imaging.Framework.Html
 			private ImageElement element;
 			private string source;
 			private string baseUrl;
+			private System.Threading.SynchronizationContext context;
 
 			public AsyncImageLoader(ImageElement element, string source, string baseUrl)
 			{
@@ -115,6 +116,7 @@ namespace Imaging.Framework.Html
 
 			public void Start()
 			{
+				this.context = System.Threading.SynchronizationContext.Current;
 				System.Threading.Thread t = new System.Threading.Thread(new System.Threading.ThreadStart(this.Run));
 				t.Start();
 			}
@@ -123,7 +125,15 @@ namespace Imaging.Framework.Html
 			{
 				try
 				{
-					element.SetImage(ContentLoader.LoadImageFrom(this.baseUrl, source, true));
+					System.Drawing.Image image = ContentLoader.LoadImageFrom(this.baseUrl, source, true);
+					if (this.context != null)
+					{
+						this.context.Post(new System.Threading.SendOrPostCallback(delegate(object state) { element.SetImage(image); }), null);
+					}
+					else
+					{
+						element.SetImage(image);
+					}
 				}
 				catch (System.Exception)
 				{
