@@ -15,6 +15,7 @@ namespace Imaging.Framework.Html
 
         private ListType _type = ListType.Square;
         private int _startNumber = 1;
+        private ListType? _builtType;
         
         public ListBlock(ListType listType)
         {
@@ -159,8 +160,9 @@ namespace Imaging.Framework.Html
                     ++count;
                 }
             }
-            if (countStales != count)
+            if (countStales != count || _builtType != _type)
             {
+                _builtType = _type;
                 // removes all of the previously added bullet items
                 for (int i = 0; i < Children.Count && countStales > 0; i++)
                 {
