@@ -183,7 +183,7 @@ namespace Imaging.Framework.Html
 			{
 				BlockElement previousBlock = previous as BlockElement;
 				BlockElement nextBlock = next as BlockElement;
-				if(previousBlock != null || nextBlock != null)
+				if(previousBlock != null && nextBlock != null)
 				{
 					int bottom;
 					int top;
