@@ -38,11 +38,12 @@ namespace Imaging.Framework
 			set
 			{
 				// Minimum is capped at Maximum and Maximum floored at Minimum, so the range never
-				// inverts; Value is not clamped again when the range moves.
+				// inverts; Value is clamped again when the range moves.
 				value = Math.Min(value, _maximum);
 				if (value != _minimum)
 				{
 					_minimum = value;
+					_value = Math.Max(_value, _minimum);
 					RequestLayout();
 					Invalidate2();
 				}
@@ -60,6 +61,7 @@ namespace Imaging.Framework
 				if (value != _maximum)
 				{
 					_maximum = value;
+					_value = Math.Min(_value, _maximum);
 					RequestLayout();
 					Invalidate2();
 				}
