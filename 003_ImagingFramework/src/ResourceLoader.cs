@@ -199,13 +199,10 @@ namespace Imaging.Framework
         {
             // Throws FormatException when data is not valid base-64.
             byte[] bytes = Convert.FromBase64String(data);
-            using (MemoryStream ms = new MemoryStream(bytes))
-            {
-                // The image is created inside the using block, which disposes the stream that GDI+
-                // images may keep reading; this relies on the decoder having already loaded the
-                // data.
-                return Image.FromStream(ms);
-            }
+            // The stream is left open because GDI+ images may keep reading it for as long as the
+            // image lives; a memory stream holds no unmanaged resources.
+            MemoryStream ms = new MemoryStream(bytes);
+            return Image.FromStream(ms);
         }
     }
 }
