@@ -124,10 +124,10 @@ namespace Imaging.Framework
 			if (IsArranged)
 			{
 				RenderChildren(graphics);
-				if (HasFixedSize)
+				if (HasFixedSize && Content != null)
 				{
-					// Content is dereferenced here, so a fixed-size area with no child would
-					// throw.
+					// Content is dereferenced here, so a fixed-size area with no child skips
+					// this step.
 					base.SetContentSize(Content.Size);
 				}
 				Point maxPt = Point.Empty;
