@@ -257,11 +257,10 @@ namespace Imaging.Framework
 				}
 
 				// display overflow children to the top-left corner
-				if (backgroundRect.Width < 0)
+				if (left < backgroundRect.X)
 				{
-					// With a negative width the right edge lies left of X, so delta is always
-					// positive here, and every enabled child shifts right until the leftmost one
-					// starts at X.
+					// When the children reach left of X, delta is positive here, and every
+					// enabled child shifts right until the leftmost one starts at X.
 					int delta = backgroundRect.X - left;
 					if (delta > 0)
 					{
