@@ -848,11 +848,14 @@ namespace Imaging.Framework
 				{
 					_renderMode = value;
 
-					// GDI+ modes set both right-to-left and vertical direction, and GDI mode
-					// clears both. Either way this overrides the RightToLeft flag in the
-					// StringFormat.
+					// Right-to-left direction follows the RightToLeft setting in every mode; only the
+					// rotated GDI+ mode sets vertical direction.
 					StringFormatFlags flags = StringFormatFlags.DirectionRightToLeft | StringFormatFlags.DirectionVertical;
-					_sf.FormatFlags = value == TextRenderMode.Gdi ? _sf.FormatFlags & ~flags : _sf.FormatFlags | flags;
+					_sf.FormatFlags = _sf.FormatFlags & ~flags;
+					if (_rtl)
+						_sf.FormatFlags |= StringFormatFlags.DirectionRightToLeft;
+					if (value == TextRenderMode.GdiPlusRotated)
+						_sf.FormatFlags |= StringFormatFlags.DirectionVertical;
 
 					NotifyChanged();
 				}
@@ -1540,7 +1543,9 @@ namespace Imaging.Framework
 
 				if (img != null)
 				{
-					return img.Size;
+					Size imgSize = img.Size;
+					img.Dispose();
+					return imgSize;
 				}
 			}
 
@@ -1790,6 +1795,7 @@ namespace Imaging.Framework
 			}
 
 			Image img = value as Image;
+			bool ownsImage = false;
 
 			if (img == null)
 			{
@@ -1798,6 +1804,7 @@ namespace Imaging.Framework
 				if (bytes != null)
 				{
 					img = _ImageFromRawFormat(bytes);
+					ownsImage = img != null;
 				}
 			}
 
@@ -1806,10 +1813,24 @@ namespace Imaging.Framework
 				// Images for hidden elements are drawn through a grayed copy.
 				if (!element.IsShown)
 				{
-					img = _Disabled(img);
+					Image disabled = _Disabled(img);
+
+					if (ownsImage)
+					{
+						img.Dispose();
+					}
+
+					img = disabled;
+					ownsImage = true;
 				}
 
 				DrawImage(g, img, r, TextImageLayout, TextImageAlignment, false);
+
+				if (ownsImage)
+				{
+					img.Dispose();
+				}
+
 				return;
 			}
 
@@ -2073,15 +2094,16 @@ namespace Imaging.Framework
 		/// <param name="onlyDefault"></param>
 		private void Assign(TextStyle source, bool onlyDefault)
 		{
-			// Copies every public read-write property except those hidden from designer
-			// serialization. In default-only mode, a value equal to its DefaultValue attribute is
-			// skipped, and a property without that attribute is skipped only when its value is
-			// null. Cloneable reference values are cloned before assignment.
+			// Copies every public read-write property except Locked, the color forms of the
+			// brushes and those hidden from designer serialization. In default-only mode, a value
+			// equal to its DefaultValue attribute is skipped, and a property without that
+			// attribute is skipped only when its value is null. Cloneable reference values are
+			// cloned before assignment.
 			object[] args = new object[] { };
 
 			foreach (PropertyInfo pi in typeof(TextStyle).GetProperties(BindingFlags.Public | BindingFlags.Instance))
 			{
-				if (pi.Name == "Name")
+				if (pi.Name == "Name" || pi.Name == "Locked" || pi.Name == "ForegroundColor" || pi.Name == "BackgroundColor")
 				{
 					continue;
 				}
