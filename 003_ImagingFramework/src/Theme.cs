@@ -378,6 +378,7 @@ namespace Imaging.Framework
 
 			TypeConverter converter;
 			string output;
+			List<PropertyInfo> nested = new List<PropertyInfo>();
 
 			foreach (PropertyInfo pi in props)
 			{
@@ -413,11 +414,8 @@ namespace Imaging.Framework
 				{
 					if (compareTo == null)
 					{
-						writer.WriteStartElement(pi.Name);
-
-						WriteStyle(writer, (TextStyle)val, images, dis);
-
-						writer.WriteEndElement();
+						// nested styles are written after the other properties, in the order they are read back
+						nested.Add(pi);
 					}
 				}
 				else
@@ -428,6 +426,15 @@ namespace Imaging.Framework
 
 					writer.WriteElementString(pi.Name, output);
 				}
+			}
+
+			foreach (PropertyInfo pi in nested)
+			{
+				writer.WriteStartElement(pi.Name);
+
+				WriteStyle(writer, (TextStyle)pi.GetValue(dis, _emptyArr), images, dis);
+
+				writer.WriteEndElement();
 			}
 		}
 
