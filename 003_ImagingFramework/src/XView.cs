@@ -1057,8 +1057,8 @@ namespace Imaging.Framework
           // Shift+Tab entering the view.
           bool forward = (Control.ModifierKeys & Keys.Shift) == 0;
           ElementCollection list = Element.Children;
-          Element element = forward ? list[0] : list[list.Count - 1];
-          element = GetNextElement(element, forward, true, true, false);
+          Element element = forward ? GetForwardResult(list, 0, list.Count - 1, true, true)
+            : GetReverseResult(list, list.Count - 1, 0, true, true);
           if (element != null)
           {
             FocusElement(element);
@@ -1654,7 +1654,7 @@ namespace Imaging.Framework
     /// True while the mouse is inside the view. Hover is tracked only while it is set.
     /// </summary>
     private bool _capturedMouse = false;
-    private bool _handleElementFocus;
+    private bool _handleElementFocus = true;
     private AutoSizeMode _autoSizeElement;
     private bool _showFocusRectangle;
     private bool _showToolTips = false;
