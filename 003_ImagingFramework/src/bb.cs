@@ -438,7 +438,7 @@ namespace Imaging.Framework
 				{
 					// Content is only ever added here, never removed, and each element is added
 					// once.
-					if(!content.Contains(item.Content))
+					if(item.Content != null && !content.Contains(item.Content))
 					{
 						content.Add(item.Content);
 					}
@@ -522,7 +522,7 @@ namespace Imaging.Framework
 			TabItem box = (TabItem)base.Clone();
 
             // The copy gets its own content element instead of sharing this tab's.
-            Element cloneTarget = this.Content.Clone();
+            Element cloneTarget = (this.Content != null) ? this.Content.Clone() : null;
 			box.Content = cloneTarget;
 			return box;
 		}
