@@ -112,6 +112,34 @@ namespace ImagingFramework.Tests
         }
 
         [Fact]
+        public void TabArea_SyncsAndClonesATabWithoutContent()
+        {
+            var tabs = new TabArea();
+            var empty = new TabItem("empty");
+            var withContent = new TabItem("full") { Content = Box(10, 10) };
+            tabs.Tabs.Add(empty);
+            tabs.Tabs.Add(withContent);
+            tabs.SelectedTab = withContent;
+            tabs.SyncContentPanel();
+
+            Assert.Equal(new[] { withContent.Content }, tabs.ContentPanel.Children.Cast<Element>());
+            Assert.True(withContent.Content.IsEnabled);
+            Assert.Null(((TabItem)empty.Clone()).Content);
+        }
+
+        [Fact]
+        public void ProgressBarItem_KeepsTheValueInsideAMovedRange()
+        {
+            var bar = new ProgressBarItem { Value = 80 };
+            bar.Maximum = 50;
+            Assert.Equal(50, bar.Value);
+            bar.Minimum = 20;
+            bar.Value = 30;
+            bar.Minimum = 40;
+            Assert.Equal(40, bar.Value);
+        }
+
+        [Fact]
         public void DockLayout_DocksEdgesInOrderAndFillsTheRest()
         {
             var dock = new DockLayout();
@@ -180,12 +208,21 @@ namespace ImagingFramework.Tests
             Assert.Same(TextStyle.RootStyle.Font, TextStyle.ResolveFont(new TextElement("z")));
             styled.SetVisible(false);
             Assert.Same(SystemBrushes.GrayText, TextStyle.ResolveForegroundBrush(styled));
+            var states = new TextStyle { DisabledStyle = new TextStyle(), SelectedStyle = new TextStyle() };
+            var hidden = new TextElement(states, "h");
+            hidden.SetVisible(false);
+            Assert.Same(states.DisabledStyle, hidden.Container);
 
             Assert.True(TextStyle.ResolveFontHeight(child) > TextStyle.ResolveFontHeight(new TextElement("z")));
             // the root style is locked: a change is refused (the setter keeps the value before it refuses, so set it back the same way)
             var rootFont = TextStyle.RootStyle.Font;
             Assert.Throws<Exception>(() => TextStyle.RootStyle.Font = font);
             Assert.Throws<Exception>(() => TextStyle.RootStyle.Font = rootFont);
+            // a copy of the locked root style can still be changed
+            var copy = new TextStyle();
+            copy.CopyFrom(TextStyle.RootStyle);
+            copy.Font = font;
+            Assert.Same(font, copy.Font);
 
             var alignedLeft = Layout(new StackLayout(new TextStyle { Font = font }), 300, 40, new TextElement("x"));
             var alignedRight = Layout(new StackLayout(new TextStyle { Font = font, HorizontalAlignment = SpacingMode.Far }), 300, 40, new TextElement("x"));
