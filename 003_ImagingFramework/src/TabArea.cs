@@ -34,8 +34,8 @@ namespace Imaging.Framework
 		private bool m_scrollPad = true;
 
 		// constructors
-		public TabScroller(TextStyle A_0)
-			: base(A_0)
+		public TabScroller(TextStyle style)
+			: base(style)
 		{	// create something default...
 
 			this.Children.Add(new AutoRepeatItem(s_panelstyle, new object[] { "prev" }));
@@ -325,8 +325,8 @@ namespace Imaging.Framework
 	#region TabControl
 	internal class TabArea : DockLayout
 	{
-		public TabArea(TextStyle A_0)
-			: base(A_0)
+		public TabArea(TextStyle style)
+			: base(style)
 		{
 			// tab headers are docked at the top
 			HorizontalStackLayout tabArea = new HorizontalStackLayout();
@@ -408,7 +408,7 @@ namespace Imaging.Framework
 			this.Tabs.Clear();
 		}
 
-		public TabItem FindTabByContent(Element A_0)
+		public TabItem FindTabByContent(Element container)
 		{	
 			foreach(Element c in this.TabStrip.Children)
 			{
@@ -417,7 +417,7 @@ namespace Imaging.Framework
 				{
 					// Matches the first tab whose content lies within the given element; null when
 					// none matches.
-					if(A_0.Contains(item.Content))
+					if(container.Contains(item.Content))
 					{
 						return item;
 					}
@@ -468,13 +468,13 @@ namespace Imaging.Framework
 		private Element m_content;
 
 
-		public TabItem(TextStyle A_0, string A_1)
-			: base(A_0, new object[] { A_1 })
+		public TabItem(TextStyle style, string text)
+			: base(style, new object[] { text })
 		{
 		}
 
-		public TabItem(string A_0)
-			: this(null, A_0)
+		public TabItem(string text)
+			: this(null, text)
 		{			
 		}
 
