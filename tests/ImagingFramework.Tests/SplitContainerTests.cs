@@ -123,7 +123,7 @@ namespace ImagingFramework.Tests
                 // The splitter lies between x 548 and 552. XView hands the handle the mouse events
                 // of the control (client coordinates); they are given to it directly here.
                 Element handle = Find<VerticalSplitterHandle>(split.Element);
-                Assert.Equal(new Rectangle(548, 1, 4, 706), split.c(handle));
+                Assert.Equal(new Rectangle(548, 1, 4, 706), split.GetClientBounds(handle));
                 handle.OnMouseDown2(new MouseEventArgs(MouseButtons.Left, 1, 550, 300, 0));
                 handle.OnMouseMove2(new MouseEventArgs(MouseButtons.Left, 0, 575, 300, 0));
                 Assert.Equal(forms + 1, Application.OpenForms.Count);
@@ -133,7 +133,7 @@ namespace ImagingFramework.Tests
                 Assert.Equal(forms, Application.OpenForms.Count);
                 Assert.Equal(new Rectangle(1, 1, 597, 706), panel1.Bounds);
                 Assert.Equal(new Rectangle(602, 1, 429, 706), panel3.Bounds);
-                Assert.Equal(new Rectangle(598, 1, 4, 706), split.c(handle));
+                Assert.Equal(new Rectangle(598, 1, 4, 706), split.GetClientBounds(handle));
             }
         }
 
@@ -179,7 +179,7 @@ namespace ImagingFramework.Tests
                     form.Controls.Add(split);
                     form.Show();
                     Element handle = Find<VerticalSplitterHandle>(split.Element);
-                    Rectangle bar = split.c(handle);
+                    Rectangle bar = split.GetClientBounds(handle);
                     foreach (Point p in new[] { new Point(bar.X - 50, 150), new Point(bar.X + 1, 150), new Point(bar.Right + 50, 150), new Point(bar.X + 2, 160) })
                     {
                         Cursor.Position = split.PointToScreen(p);

@@ -199,7 +199,7 @@ namespace C1.Win.C1SplitContainer
             get { return (this.container != null) ? this.container.InDesignMode : this.DesignMode; }
         }
 
-        internal void a(DrawHeaderEventArgs e)
+        internal void OnDrawHeader(DrawHeaderEventArgs e)
         {
             if (this.DrawHeader != null)
             {
@@ -207,7 +207,7 @@ namespace C1.Win.C1SplitContainer
             }
         }
 
-        internal void a(DrawSplitterEventArgs e)
+        internal void OnDrawSplitter(DrawSplitterEventArgs e)
         {
             if (this.DrawSplitter != null)
             {
@@ -216,42 +216,42 @@ namespace C1.Win.C1SplitContainer
         }
 
         /// <summary>Header text colour; empty: the container's ForeColor.</summary>
-        internal Color h()
+        internal Color GetHeaderForeColor()
         {
             return Color.Empty;
         }
 
         /// <summary>Header back colour; empty: transparent.</summary>
-        internal Color s()
+        internal Color GetHeaderBackColor()
         {
             return Color.Empty;
         }
 
         /// <summary>Colour of the line below the header.</summary>
-        internal Color d()
+        internal Color GetFixedLineColor()
         {
             return this.container.FixedLineColor;
         }
 
         /// <summary>Colour of the panel's frame.</summary>
-        internal Color i()
+        internal Color GetFrameColor()
         {
             return this.container.FixedLineColor;
         }
 
         /// <summary>Whether a splitter follows the panel (every visible panel but the last).</summary>
-        internal bool p()
+        internal bool HasSplitter()
         {
             return this.hasSplitter;
         }
 
         /// <summary>A click on the header is a click on the panel.</summary>
-        internal void e()
+        internal void PerformHeaderClick()
         {
             this.OnClick(EventArgs.Empty);
         }
 
-        internal void u()
+        internal void PerformHeaderDoubleClick()
         {
             this.OnDoubleClick(EventArgs.Empty);
         }

@@ -31,7 +31,7 @@ namespace C1.Win.C1SplitContainer
         internal void PaintFixedLine(StyleSet styles)
         {
             C1SplitContainer splitContainer = this.panel.SplitContainer;
-            TextStyle style = styles.a(ScStyles.FixedLine).Clone();
+            TextStyle style = styles.GetStyle(ScStyles.FixedLine).Clone();
             style.FillColor = splitContainer.FixedLineColor;
             if (this.isVertical)
             {
@@ -45,7 +45,7 @@ namespace C1.Win.C1SplitContainer
         }
     }
 
-    internal class PanelHeaderLayer : VerticalStackLayout, r, IToolTipProvider
+    internal class PanelHeaderLayer : VerticalStackLayout, IEllipsisTextOwner, IToolTipProvider
     {
         private C1SplitterPanel panel;
         private EllipsisTextPainter textPainter;
@@ -70,7 +70,7 @@ namespace C1.Win.C1SplitContainer
         internal void LayoutHeader(StyleSet styles)
         {
             this.textPainter.LoadBitmap(this.panel.Text);
-            this.SetHost(styles.a(ScStyles.PanelHeader));
+            this.SetHost(styles.GetStyle(ScStyles.PanelHeader));
             TextStyle style = this.textPainter.Host;
             // The bold font built on an earlier layout belongs to this style, so it is disposed
             // and cleared before a new one is made, which keeps GDI fonts from leaking.
@@ -84,7 +84,7 @@ namespace C1.Win.C1SplitContainer
                 }
             }
             PanelTextAlign headerTextAlign = this.panel.HeaderTextAlign;
-            style = styles.a(ScStyles.PanelHeaderText).Clone();
+            style = styles.GetStyle(ScStyles.PanelHeaderText).Clone();
             // Under right-to-left, Left and Right alignment are swapped so the text keeps to the
             // leading edge.
             if (this.panel.Rtl)
@@ -114,7 +114,7 @@ namespace C1.Win.C1SplitContainer
                     break;
             }
             C1SplitContainer splitContainer = this.panel.SplitContainer;
-            Color color = this.panel.h();
+            Color color = this.panel.GetHeaderForeColor();
             if (color.IsEmpty)
             {
                 color = splitContainer.ForeColor;
@@ -126,7 +126,7 @@ namespace C1.Win.C1SplitContainer
                 style.SelectedStyle.Font = style.Font;
             }
             this.textPainter.SetHost(style);
-            style = styles.a(ScStyles.PanelTextCell).Clone();
+            style = styles.GetStyle(ScStyles.PanelTextCell).Clone();
             switch (headerTextAlign)
             {
                 case PanelTextAlign.Left:
@@ -143,7 +143,7 @@ namespace C1.Win.C1SplitContainer
                     style.Padding = new Thickness(3, 0, 3, 0);
                     break;
             }
-            color = this.panel.s();
+            color = this.panel.GetHeaderBackColor();
             if (color.IsEmpty)
             {
                 color = Color.Transparent;
@@ -161,8 +161,8 @@ namespace C1.Win.C1SplitContainer
                     lineWidth = splitContainer.FixedLineWidth;
                 }
                 this.headerPainter.SetHeight(Math.Max(0, splitContainer.HeaderHeight - lineWidth));
-                style = styles.a(ScStyles.FixedLine).Clone();
-                style.FillColor = this.panel.d();
+                style = styles.GetStyle(ScStyles.FixedLine).Clone();
+                style.FillColor = this.panel.GetFixedLineColor();
                 this.fixedLine.SetHeight(lineWidth);
                 this.fixedLine.SetHost(style);
                 // The line is added or removed only when its parent state differs, so repeated
@@ -202,7 +202,7 @@ namespace C1.Win.C1SplitContainer
             }
             else if (this.panel.Enabled)
             {
-                this.panel.e();
+                this.panel.PerformHeaderClick();
             }
         }
 
@@ -215,19 +215,19 @@ namespace C1.Win.C1SplitContainer
             }
             if (this.panel.Enabled)
             {
-                this.panel.u();
+                this.panel.PerformHeaderDoubleClick();
             }
         }
 
         /// <summary>
         /// Always asks the text painter to shorten header text to fit.
         /// </summary>
-        bool r.a()
+        bool IEllipsisTextOwner.ShortensText()
         {
             return true;
         }
 
-        void r.a(string text)
+        void IEllipsisTextOwner.SetFullText(string text)
         {
             this.toolTipText = text;
         }
@@ -262,7 +262,7 @@ namespace C1.Win.C1SplitContainer
                 Region clip = g.Clip;
                 g.IntersectClip(bounds);
                 DrawHeaderEventArgs e = new DrawHeaderEventArgs(g, bounds);
-                this.panel.a(e);
+                this.panel.OnDrawHeader(e);
                 this.finished = e.Finished;
                 g.Clip = clip;
             }
@@ -281,14 +281,14 @@ namespace C1.Win.C1SplitContainer
     {
         private C1SplitterPanel panel;
         private DockLayout outerLayout;
-        private s splitterArea;
+        private SplitterArea splitterArea;
         private PanelHeaderLayer header;
 
         internal PanelHostLayer(C1SplitterPanel panel)
         {
             this.panel = panel;
             this.outerLayout = new DockLayout();
-            this.splitterArea = new s(panel);
+            this.splitterArea = new SplitterArea(panel);
             this.header = new PanelHeaderLayer(panel);
         }
 
@@ -306,10 +306,10 @@ namespace C1.Win.C1SplitContainer
         {
             this.Children.Clear();
             this.outerLayout.Children.Clear();
-            this.SetHost(styles.a(ScStyles.PanelHost));
-            if (this.panel.p())
+            this.SetHost(styles.GetStyle(ScStyles.PanelHost));
+            if (this.panel.HasSplitter())
             {
-                this.splitterArea.a(styles);
+                this.splitterArea.LayoutArea(styles);
                 switch (this.panel.EffectiveDock)
                 {
                     case PanelDockStyle.Top:
@@ -331,14 +331,14 @@ namespace C1.Win.C1SplitContainer
             }
             if (this.panel.Visible)
             {
-                TextStyle outerPanel = styles.a(ScStyles.OuterPanel);
+                TextStyle outerPanel = styles.GetStyle(ScStyles.OuterPanel);
                 // The shared OuterPanel style is cloned before a border is added, so other panels'
                 // frames are not changed.
                 if (this.panel.BorderWidth > 0)
                 {
                     outerPanel = outerPanel.Clone();
                     outerPanel.Border = new Thickness(this.panel.BorderWidth);
-                    outerPanel.BackgroundColor = this.panel.i();
+                    outerPanel.BackgroundColor = this.panel.GetFrameColor();
                 }
                 this.outerLayout.SetHost(outerPanel);
                 this.AddElement(this.outerLayout, DockStyle.Fill);
@@ -382,7 +382,7 @@ namespace C1.Win.C1SplitContainer
             base.PaintSelf(g, bounds);
             Region clip = g.Clip;
             g.IntersectClip(bounds);
-            this.panel.a(new DrawSplitterEventArgs(g, bounds, this.panel.LeftRightDocked));
+            this.panel.OnDrawSplitter(new DrawSplitterEventArgs(g, bounds, this.panel.LeftRightDocked));
             g.Clip = clip;
         }
 
@@ -439,7 +439,7 @@ namespace C1.Win.C1SplitContainer
             if (!this.panel.ResizeWhileDragging)
             {
                 C1SplitContainer splitContainer = this.OwnerContainer();
-                this.dragBounds = splitContainer.c(this);
+                this.dragBounds = splitContainer.GetClientBounds(this);
                 this.dragBounds = splitContainer.RectangleToScreen(this.dragBounds);
                 this.overlay = new ColorOverlay(splitContainer.SplitterMovingColor, splitContainer.SplitterMovingOpacity);
                 this.overlay.Bounds = this.dragBounds;
@@ -513,7 +513,7 @@ namespace C1.Win.C1SplitContainer
         internal override void ApplyStyles(StyleSet styles)
         {
             C1SplitContainer splitContainer = this.OwnerContainer();
-            TextStyle style = styles.a(ScStyles.Splitter).Clone();
+            TextStyle style = styles.GetStyle(ScStyles.Splitter).Clone();
             if (splitContainer.UseSizingCursor)
             {
                 style.Cursor = Cursors.SizeNS;
@@ -850,7 +850,7 @@ namespace C1.Win.C1SplitContainer
         internal override void ApplyStyles(StyleSet styles)
         {
             C1SplitContainer splitContainer = this.OwnerContainer();
-            TextStyle style = styles.a(ScStyles.Splitter).Clone();
+            TextStyle style = styles.GetStyle(ScStyles.Splitter).Clone();
             if (splitContainer.UseSizingCursor)
             {
                 style.Cursor = Cursors.SizeWE;
@@ -1142,9 +1142,9 @@ namespace C1.Win.C1SplitContainer
     /// </summary>
     internal class EllipsisTextPainter : TextElement
     {
-        private r owner;
+        private IEllipsisTextOwner owner;
 
-        internal EllipsisTextPainter(r owner)
+        internal EllipsisTextPainter(IEllipsisTextOwner owner)
         {
             this.owner = owner;
         }
@@ -1156,7 +1156,7 @@ namespace C1.Win.C1SplitContainer
             bool truncated = false;
             // Shortening only happens when the owner asks for it; otherwise the text is painted in
             // full.
-            if (this.owner.a())
+            if (this.owner.ShortensText())
             {
                 StringBuilder builder = new StringBuilder(text);
                 int length = text.Length;
@@ -1176,7 +1176,7 @@ namespace C1.Win.C1SplitContainer
                         // shortening, so it can show it as a tooltip.
                         if (!truncated)
                         {
-                            this.owner.a(text);
+                            this.owner.SetFullText(text);
                             truncated = true;
                         }
                         length--;
@@ -1209,7 +1209,7 @@ namespace C1.Win.C1SplitContainer
             // earlier no longer shows a stale tooltip after a resize.
             if (!truncated)
             {
-                this.owner.a(string.Empty);
+                this.owner.SetFullText(string.Empty);
             }
             style.Paint(g, this, text, bounds);
         }

@@ -96,7 +96,7 @@ namespace C1.Win.C1SplitContainer
             text.SelectedStyle = new TextStyle();
         }
 
-        internal TextStyle a(ScStyles style)
+        internal TextStyle GetStyle(ScStyles style)
         {
             return this.styles[style];
         }
@@ -176,29 +176,29 @@ namespace C1.Win.C1SplitContainer
     /// Owner of an ellipsis text painter: whether text is shortened to fit, and the full text of a
     /// shortened one (empty when it fits).
     /// </summary>
-    internal interface r
+    internal interface IEllipsisTextOwner
     {
-        bool a();
+        bool ShortensText();
 
-        void a(string fullText);
+        void SetFullText(string fullText);
     }
 
     /// <summary>
     /// The strip on a panel's far side: a splitter handle the user drags when the panel is
     /// resizable, a fixed line otherwise. Between side-by-side panels it is a vertical strip.
     /// </summary>
-    internal class s : DockLayout
+    internal class SplitterArea : DockLayout
     {
         private C1SplitterPanel panel;
         private SplitterHandle handle;
         private FixedLinePainter line;
 
-        internal s(C1SplitterPanel panel)
+        internal SplitterArea(C1SplitterPanel panel)
         {
             this.panel = panel;
         }
 
-        internal void a(StyleSet styles)
+        internal void LayoutArea(StyleSet styles)
         {
             C1SplitContainer container = this.panel.SplitContainer;
             bool vertical = this.panel.LeftRightDocked;
