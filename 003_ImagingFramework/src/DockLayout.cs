@@ -211,9 +211,9 @@ namespace Imaging.Framework
                     DockStyle dock = GetElementDock(child);
 
                     // rtl.
-                    if (this.IsLayoutPending)
+                    if (this.IsRightToLeft)
                     {
-                        // When IsLayoutPending is set, Left and Right swap sides; Top, Bottom and
+                        // When IsRightToLeft is set, Left and Right swap sides; Top, Bottom and
                         // Fill stay the same.
                         if (dock == DockStyle.Left)
                             dock = DockStyle.Right;

@@ -88,7 +88,7 @@ namespace Imaging.Framework
 				TextStyle style = this.ResolveHost();
 				if (style == null)
 				{
-					if (!this.IsLayoutPending)
+					if (!this.IsRightToLeft)
 						return TextStyle.RootStyle;
 					return TextStyle.DefaultStyle;
 				}
@@ -217,12 +217,12 @@ namespace Imaging.Framework
 			}
 		}
 
-		public virtual bool IsLayoutPending
+		public virtual bool IsRightToLeft
 		{
 			get { return this.HasFlag(ElementFlags.LayoutPending); }
 		}
 
-		public virtual void SetLayoutPending(bool value)
+		public virtual void SetRightToLeft(bool value)
 		{
 			if (this.SetFlag(ElementFlags.LayoutPending, value))
 				this.RequestLayout();

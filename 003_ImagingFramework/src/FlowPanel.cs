@@ -90,11 +90,11 @@ namespace Imaging.Framework
 				// tiles along Y.
 				width      = _container.FixedSize.Width;
 				height     = _container.FixedSize.Height;
-				fSplitted  = IsLayoutPending;
+				fSplitted  = IsRightToLeft;
 				maxWidth   = 0;
 				firstInCell= true;
 
-				// When IsLayoutPending is set, lines start at the right edge and grow leftward. A
+				// When IsRightToLeft is set, lines start at the right edge and grow leftward. A
 				// vertical flow gets a huge width so columns never run out of room, and the pass
 				// after the loop moves them back.
 				if (fSplitted)
@@ -282,7 +282,7 @@ namespace Imaging.Framework
 
 						int _currentPriority = base.Children[i].X;
 
-						if (!this.IsLayoutPending)
+						if (!this.IsRightToLeft)
 						{
 							for (int j = i + 1; j < base.Children.Count; j++)
 							{

@@ -127,8 +127,8 @@ namespace Imaging.Framework
 			// At 40 percent of a 96 px inner width the fill is 38 px, since Convert rounds 38.4 to
 			// the nearest integer.
 			int width = Convert.ToInt32(bounds.Width * GetProgressRatio());
-			// The layout-pending flag serves as right-to-left here, filling from the right edge.
-			if (IsLayoutPending)
+			// Right to left fills from the right edge.
+			if (IsRightToLeft)
 			{
 				bounds.X += bounds.Width - width;
 			}

@@ -44,11 +44,11 @@ namespace Imaging.Framework
 		/// <summary>
 		/// Determines if the scroll bars are on the right (default) or left side.
 		/// </summary>
-		public override bool IsLayoutPending
+		public override bool IsRightToLeft
 		{
 			get { return this.HasFlag(ElementFlags.LayoutPending); }
 		}
-		public override void SetLayoutPending(bool value)
+		public override void SetRightToLeft(bool value)
 		{
 			if (this.SetFlag(ElementFlags.LayoutPending, value))
 			{
@@ -150,9 +150,8 @@ namespace Imaging.Framework
 				vbar.HotIndex = this.ScrollBarSpacing;
 				hbar.HotIndex = vbar.HotIndex;
 
-				// The layout-pending flag is read here as the right-to-left switch, placing the
-				// vertical bar on the left.
-				bool rightToLeft = IsLayoutPending;
+				// Right to left places the vertical bar on the left.
+				bool rightToLeft = IsRightToLeft;
 
 				// Allow infinite bounds for arrange
 				this.ApplyFixedSize(200, 200);

@@ -116,7 +116,7 @@ namespace Imaging.Framework
 			bOverflowBack = true;
 			// While layout is pending, children fill from the right edge. In a vertical stack each
 			// child is right-aligned and rows still grow downward.
-			if (!this.IsLayoutPending)
+			if (!this.IsRightToLeft)
 			{
 				// forward direction
 				foreach (Element item in this.Children)
@@ -359,7 +359,7 @@ namespace Imaging.Framework
 		private void DrawBorder(Graphics graphics, bool stretchWidth)
 		{
 			Size s = this.GetVisibleBounds().Size;
-			bool reverse = this.IsLayoutPending;
+			bool reverse = this.IsRightToLeft;
 			foreach (Element item in this.Children)
 			{
 				if (!item.IsEnabled)

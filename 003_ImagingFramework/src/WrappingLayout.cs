@@ -4,7 +4,7 @@ namespace Imaging.Framework
 
     /// <summary>
     /// Splits text into runs at break points and lays them out left to right, or right to left when
-    /// IsLayoutPending is set, wrapping, aligning and baseline-aligning the resulting lines.
+    /// IsRightToLeft is set, wrapping, aligning and baseline-aligning the resulting lines.
     /// </summary>
     internal class WrappingLayout : PanelElement
     {
@@ -70,7 +70,7 @@ namespace Imaging.Framework
 
         protected virtual void AddRun(TextStyle spanStyle, string text)
         {
-            this.Children.Add(new TextRun(spanStyle, text, this.IsLayoutPending));
+            this.Children.Add(new TextRun(spanStyle, text, this.IsRightToLeft));
         }
 
         /// <summary>
@@ -215,7 +215,7 @@ namespace Imaging.Framework
             // blocks of nonzero width yet, so a block never wraps onto a fresh empty line.
             bool flag = false;
             bool flag2 = true;
-            if (!this.IsLayoutPending)
+            if (!this.IsRightToLeft)
             {
                 destination.X += this.Container.MaxLength;
                 int num5 = clientBounds.X;
@@ -471,7 +471,7 @@ namespace Imaging.Framework
                 // Distribute is not applied in right-to-left mode. Otherwise the last line is
                 // never distributed, and a line ended by a Vertical block is not either, so short
                 // closing lines are not stretched.
-                if ((textAlign != SpacingMode.Distribute) || !this.IsLayoutPending)
+                if ((textAlign != SpacingMode.Distribute) || !this.IsRightToLeft)
                 {
                     int num7 = (textAlign == SpacingMode.Distribute) ? (lineBreaks.Count - 1) : lineBreaks.Count;
                     for (int i = 0; i < num7; i++)
@@ -568,11 +568,11 @@ namespace Imaging.Framework
 
         internal class TextRun : TextElement
         {
-            public TextRun(TextStyle style, string text, bool layoutPending)
+            public TextRun(TextStyle style, string text, bool rightToLeft)
             {
                 this.SetHost(style);
                 this.LoadBitmap(text);
-                this.SetLayoutPending(layoutPending);
+                this.SetRightToLeft(rightToLeft);
             }
         }
 
@@ -582,7 +582,7 @@ namespace Imaging.Framework
             {
                 this.SetHost(style);
                 this.LoadBitmap(text);
-                this.SetLayoutPending(true);
+                this.SetRightToLeft(true);
             }
         }
     }

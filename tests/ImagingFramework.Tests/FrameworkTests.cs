@@ -106,7 +106,7 @@ namespace ImagingFramework.Tests
             Assert.Equal(100, stretched.Children[0].Width);
 
             var rtl = new HorizontalStackLayout();
-            rtl.SetLayoutPending(true);
+            rtl.SetRightToLeft(true);
             Layout(rtl, 100, 20, Box(20, 10), Box(30, 10));
             Assert.Equal(new[] { 80, 50 }, rtl.Children.Cast<Element>().Select(e => e.X));
         }
@@ -157,7 +157,7 @@ namespace ImagingFramework.Tests
             Assert.Equal(new Rectangle(30, 20, 45, 60), fill.Bounds);
             Assert.Throws<ArgumentException>(() => new DockLayout().SetElementDock(Box(1, 1), DockStyle.Top));
 
-            dock.SetLayoutPending(true);
+            dock.SetRightToLeft(true);
             dock.OnPaint2(G);
             Assert.Equal(70, left.X);
             Assert.Equal(0, right.X);

@@ -74,7 +74,7 @@ namespace Imaging.Framework.Html
 					if(!this.LoadBitmap(tag.GetTagName()))
 						break;
 					BlockElement child = LoadImage(tag.GetTagName());
-					child.SetLayoutPending(tag.GetCollapseWhitespace());
+					child.SetRightToLeft(tag.GetCollapseWhitespace());
 					Children.Add(child);
 					child.ParseContent(tag);
 				}
@@ -237,7 +237,7 @@ namespace Imaging.Framework.Html
 				return;
 			}
 
-			this.Children.Add(new IndentedBox(style,text,this.IsLayoutPending,depth));
+			this.Children.Add(new IndentedBox(style,text,this.IsRightToLeft,depth));
 		}
 
 		public override void PaintChildren(Graphics graphics, Rectangle bounds)
@@ -249,7 +249,7 @@ namespace Imaging.Framework.Html
 		{
 			private int indent;
 
-			public IndentedBox(TextStyle style,string text,bool layoutPending,int indent) : base(style,text,layoutPending)
+			public IndentedBox(TextStyle style,string text,bool rightToLeft,int indent) : base(style,text,rightToLeft)
 			{
 				this.indent = indent;
 			}
@@ -281,7 +281,7 @@ namespace Imaging.Framework.Html
 			{
 				this.SetHost(this.Host != null? this.Host.Clone() : HtmlHelper.CreateStyle() );
 				this.Host.HorizontalAlignment = ancestor.Host.HorizontalAlignment;
-				this.Host.RightToLeft = this.IsLayoutPending;
+				this.Host.RightToLeft = this.IsRightToLeft;
 				break;
 			}
 			this.SetHost(tag.ApplyPresentationAttributes(this.Host,this,this.InheritedAttributes()));
@@ -338,7 +338,7 @@ namespace Imaging.Framework.Html
 		public BodyElement(TextStyle style,string html,bool rightToLeft)
 		{
 			this.SetHost(style);
-			this.SetLayoutPending(rightToLeft);
+			this.SetRightToLeft(rightToLeft);
 			if(style != null)
 				defaultStyle = style;
 			else
@@ -525,7 +525,7 @@ namespace Imaging.Framework.Html
 				else if( tag.IsInlineTag || tag.IsBlockTag)
 				{
 					BlockElement block = BlockElement.LoadImage(tag.GetTagName());
-					block.SetLayoutPending(tag.GetCollapseWhitespace());
+					block.SetRightToLeft(tag.GetCollapseWhitespace());
 					this.Children.Add(block);
 					block.ParseContent(tag);
 
@@ -537,7 +537,7 @@ namespace Imaging.Framework.Html
 					if(tag.GetTagName().Length > 0 || tag.GetText().Trim().Length > 0)
 					{
 						BlockElement textBlock = BlockElement.LoadImage(tag.GetTagName());
-						textBlock.SetLayoutPending(tag.GetCollapseWhitespace());
+						textBlock.SetRightToLeft(tag.GetCollapseWhitespace());
 						this.Children.Add(textBlock);
 						textBlock.ParseContent(tag);
 						continue;
@@ -571,7 +571,7 @@ namespace Imaging.Framework.Html
 				if(element.Host == null)
 				{
 					element.SetHost(new TextStyle());
-					element.Host.RightToLeft = this.IsLayoutPending;
+					element.Host.RightToLeft = this.IsRightToLeft;
 				}
 				element.Host.HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.Show;
 

@@ -17,7 +17,7 @@ namespace Imaging.Framework.Html
         {
             _styleSheetInfo = new HtmlHelper(setter.Src(), setter.LoadImages());
             _textLexer = new HtmlTokenizer(setter.Html());
-            _inPre = setter.IsLayoutPending;
+            _inPre = setter.IsRightToLeft;
         }
         internal bool GetCollapseWhitespace()
         {

@@ -166,7 +166,7 @@ namespace Imaging.Framework.Html
 		public HorizontalRule(HtmlTag tag)
 		{
 			bool collapseWhitespace = tag != null && tag.GetCollapseWhitespace();
-			this.SetLayoutPending(collapseWhitespace);
+			this.SetRightToLeft(collapseWhitespace);
 			this.SetHost(HtmlHelper.CreateStyle());
 			this.Host.VerticalAlignment = SpacingMode.Center;
 			this.Host.HorizontalAlignment = SpacingMode.Center;

@@ -63,7 +63,7 @@ namespace Imaging.Framework.Html
 
                 bullet.OnPaint2(graphics);
 
-                if (this.IsLayoutPending)
+                if (this.IsRightToLeft)
                 {
                     bullet.SetX(item.X + item.Width + _myIndent);
                 }
@@ -353,7 +353,7 @@ namespace Imaging.Framework.Html
                     // adjust line height
                     SetHeight(TextStyle.ResolveFont(info).Height - 2);
 
-                    if (info.IsLayoutPending)
+                    if (info.IsRightToLeft)
                     {
                         SetHost(_bulletSet.Clone());
                         Host.RightToLeft = true;
@@ -365,7 +365,7 @@ namespace Imaging.Framework.Html
                 }
                 else
                 {
-                    if (info.IsLayoutPending)
+                    if (info.IsRightToLeft)
                     {
                         SetHost(_spanSet.Clone());
                         Host.RightToLeft = true;
