@@ -613,7 +613,7 @@ namespace Imaging.Framework
             if (_imageList != null) _box.Attributes(_imageList.ToHashtable());
             // Empty text is replaced with a non-breaking space so the document always has content
             // to lay out.
-            _box.LoadImage((this.GetText().Length > 0) ? this.GetText() : "&nbsp;");
+            _box.Html((this.GetText().Length > 0) ? this.GetText() : "&nbsp;");
 
             // need an animator?
             if (_box.HasAnimatedImages())

@@ -254,7 +254,7 @@ namespace Imaging.Framework
                 // changes.
                 if (text.GetText().IndexOf(what) > -1)
                 {
-                    text.LoadBitmap(text.GetText().Replace(what, with.ToString()));
+                    text.SetText(text.GetText().Replace(what, with.ToString()));
                     text.Arrange(true);
                     return;
                 }

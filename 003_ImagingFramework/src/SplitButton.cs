@@ -61,7 +61,7 @@ namespace Imaging.Framework
 		{
 			get { var t = this.FindOrAddTextItem(false); return t == null ? null : t.GetText(); }
 			// Setting text creates a text item when none exists.
-			set { var t = this.FindOrAddTextItem(true); t.LoadBitmap(value); }
+			set { var t = this.FindOrAddTextItem(true); t.SetText(value); }
 		}
 
 		// Gets or sets the image displayed in the button.

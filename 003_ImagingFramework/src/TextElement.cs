@@ -17,13 +17,13 @@ namespace Imaging.Framework
         #region Constructors
 
         /// <summary>
-        /// The text goes through LoadBitmap, so construction gets the same layout request or
+        /// The text goes through SetText, so construction gets the same layout request or
         /// invalidation as a later text change.
         /// </summary>
         public TextElement(TextStyle style, string text)
         {
             this.SetHost(style);
-            this.LoadBitmap(text);
+            this.SetText(text);
         }
         public TextElement(TextStyle style) : this(style, (string)null)
         {
@@ -54,7 +54,7 @@ namespace Imaging.Framework
         /// <summary>
         /// Sets the text of the element.
         /// </summary>
-        public new void LoadBitmap(string text)
+        public void SetText(string text)
         {
             // Setting the same string again is a no-op, so nothing is laid out or repainted.
             if (_text != text)

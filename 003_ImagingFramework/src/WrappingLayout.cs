@@ -571,7 +571,7 @@ namespace Imaging.Framework
             public TextRun(TextStyle style, string text, bool rightToLeft)
             {
                 this.SetHost(style);
-                this.LoadBitmap(text);
+                this.SetText(text);
                 this.SetRightToLeft(rightToLeft);
             }
         }
@@ -581,7 +581,7 @@ namespace Imaging.Framework
             public MergedTextRun(TextStyle style, string text)
             {
                 this.SetHost(style);
-                this.LoadBitmap(text);
+                this.SetText(text);
                 this.SetRightToLeft(true);
             }
         }

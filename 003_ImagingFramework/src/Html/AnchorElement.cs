@@ -9,19 +9,19 @@ namespace Imaging.Framework.Html
 
 		public override void ParseInline(HtmlTag context)
 		{
-			// A marker with IsOwnProcessForeground(true) is added before the link content and a
+			// A marker with IsActive(true) is added before the link content and a
 			// clone with false after it, so the two bracket that content.
 			ElementInfo lc = new ElementInfo();
-			lc.IsOwnProcessForeground(true);
+			lc.IsActive(true);
 			lc.Name((string)context.GetAttributes()["name"]);
-			lc.LoadBitmap((string)context.GetAttributes()["href"]);
-			lc.LoadImage((string)context.GetAttributes()["target"]);
+			lc.Href((string)context.GetAttributes()["href"]);
+			lc.Target((string)context.GetAttributes()["target"]);
 			this.owner.Children.Add(lc);
 			int i = this.owner.Children.Count;
 			base.ParseInline(context);
 			int j = this.owner.Children.Count;
 			lc = (ElementInfo)lc.Clone();
-			lc.IsOwnProcessForeground(false);
+			lc.IsActive(false);
 			this.owner.Children.Add(lc);
 			// i and j are child counts taken before and after the content, so the inclusive loop
 			// also reaches the closing clone added at index j.

@@ -20,7 +20,7 @@ namespace Imaging.Framework.Html
 		/// any tag not named here, including the empty name used for bare text, falls back to a
 		/// paragraph.
 		/// </summary>
-		public static BlockElement LoadImage(string tagName)
+		public static BlockElement Create(string tagName)
 		{
 			string name = tagName;
 			switch(name)
@@ -43,7 +43,7 @@ namespace Imaging.Framework.Html
 		}
 
 		/// <summary>
-		/// Reads children until the stream ends, a child is refused by LoadBitmap, or a matching
+		/// Reads children until the stream ends, a child is refused by CanContain, or a matching
 		/// end tag is consumed. Each nested block recurses through this method, so the tree depth
 		/// follows the markup nesting.
 		/// </summary>
@@ -71,9 +71,9 @@ namespace Imaging.Framework.Html
 				{
 					// A refused child ends this block without consuming the tag, so the enclosing
 					// block sees the same tag again and can open it as a sibling.
-					if(!this.LoadBitmap(tag.GetTagName()))
+					if(!this.CanContain(tag.GetTagName()))
 						break;
-					BlockElement child = LoadImage(tag.GetTagName());
+					BlockElement child = Create(tag.GetTagName());
 					child.SetRightToLeft(tag.GetCollapseWhitespace());
 					Children.Add(child);
 					child.ParseContent(tag);
@@ -101,7 +101,7 @@ namespace Imaging.Framework.Html
 		/// Siblings that may not nest are refused here, so the caller closes this block first. A dd
 		/// or dt inside another dd or dt is refused, and so is any tr or td.
 		/// </summary>
-		public virtual bool LoadBitmap(string childTag)
+		public virtual bool CanContain(string childTag)
 		{
 			if(this.TagName == "dd" || this.TagName == "dt" )
 				if(childTag == "dd" || childTag == "dt")
@@ -345,7 +345,7 @@ namespace Imaging.Framework.Html
 				defaultStyle = rightToLeft?rightToLeftStyle.Clone():leftToRightStyle.Clone();
 
 			animatedImages = new ArrayList();
-			this.LoadImage(html);
+			this.Html(html);
 		}
 
 		public BodyElement(string html,bool rightToLeft) : this(null,html,rightToLeft)
@@ -372,7 +372,7 @@ namespace Imaging.Framework.Html
 			if(this.src != value)
 			{
 				this.src = value;
-				this.LoadImage(ContentLoader.ReadText(value,loadImages));
+				this.Html(ContentLoader.ReadText(value,loadImages));
 			}
 		}
 
@@ -385,7 +385,7 @@ namespace Imaging.Framework.Html
 		/// Setting the same string again does nothing. Toggles that must force a rebuild clear the
 		/// cached html first.
 		/// </summary>
-		public void LoadImage(string value)
+		public void Html(string value)
 		{
 			if(value != this.html)
 			{
@@ -433,7 +433,7 @@ namespace Imaging.Framework.Html
 				{
 					string current = this.html;
 					this.html = null;
-					this.LoadImage(current);
+					this.Html(current);
 				}
 			}
 		}
@@ -443,7 +443,7 @@ namespace Imaging.Framework.Html
 			return loadImages;
 		}
 
-		public void IsOwnProcessForeground(bool value)
+		public void LoadImages(bool value)
 		{
 			loadImages = value;
 		}
@@ -454,7 +454,7 @@ namespace Imaging.Framework.Html
 		}
 
 		/// <summary>
-		/// The content is cleared before the attributes are swapped and reloaded, because LoadImage
+		/// The content is cleared before the attributes are swapped and reloaded, because Html
 		/// skips unchanged html.
 		/// </summary>
 		public void Attributes(IDictionary value)
@@ -462,9 +462,9 @@ namespace Imaging.Framework.Html
 			if(this.attributes != value)
 			{
 				string current = this.Html();
-				this.LoadImage(string.Empty);
+				this.Html(string.Empty);
 				this.attributes = value;
-				this.LoadImage(current);
+				this.Html(current);
 			}
 		}
 
@@ -524,7 +524,7 @@ namespace Imaging.Framework.Html
 				}
 				else if( tag.IsInlineTag || tag.IsBlockTag)
 				{
-					BlockElement block = BlockElement.LoadImage(tag.GetTagName());
+					BlockElement block = BlockElement.Create(tag.GetTagName());
 					block.SetRightToLeft(tag.GetCollapseWhitespace());
 					this.Children.Add(block);
 					block.ParseContent(tag);
@@ -536,7 +536,7 @@ namespace Imaging.Framework.Html
 					// anonymous paragraph.
 					if(tag.GetTagName().Length > 0 || tag.GetText().Trim().Length > 0)
 					{
-						BlockElement textBlock = BlockElement.LoadImage(tag.GetTagName());
+						BlockElement textBlock = BlockElement.Create(tag.GetTagName());
 						textBlock.SetRightToLeft(tag.GetCollapseWhitespace());
 						this.Children.Add(textBlock);
 						textBlock.ParseContent(tag);

@@ -23,7 +23,7 @@ namespace Imaging.Framework.Html
 			return this.href;
 		}
 
-		public void LoadBitmap(string value)
+		public void Href(string value)
 		{
 			this.href = value;
 		}
@@ -35,7 +35,7 @@ namespace Imaging.Framework.Html
 			return this.target;
 		}
 
-		public void LoadImage(string value)
+		public void Target(string value)
 		{
 			this.target = value;
 		}
@@ -57,7 +57,7 @@ namespace Imaging.Framework.Html
 			return this.active;
 		}
 
-		public void IsOwnProcessForeground(bool value)
+		public void IsActive(bool value)
 		{
 			active = value;
 		}

@@ -317,34 +317,34 @@ namespace Imaging.Framework.Html
                 switch (info.GetMarkerStyle())
                 {
                     case ListType.None:
-                        LoadBitmap(null);
+                        SetText(null);
                         break;
                     case ListType.Square:
                         symbol = true;
-                        LoadBitmap(_squareString);
+                        SetText(_squareString);
                         break;
                     case ListType.Circle:
                         symbol = true;
-                        LoadBitmap(_circleString);
+                        SetText(_circleString);
                         break;
                     case ListType.Disc:
                         symbol = true;
-                        LoadBitmap(_discString);
+                        SetText(_discString);
                         break;
                     case ListType.Decimal:
-                        LoadBitmap(aItemNumber.ToString() + ".");
+                        SetText(aItemNumber.ToString() + ".");
                         break;
                     case ListType.Alphabetic:
-                        LoadBitmap(((char)(aItemNumber + 'a' - 1)).ToString() + ".");
+                        SetText(((char)(aItemNumber + 'a' - 1)).ToString() + ".");
                         break;
                     case ListType.AlphabeticCapital:
-                        LoadBitmap(((char)(aItemNumber + 'A' - 1)).ToString() + ".");
+                        SetText(((char)(aItemNumber + 'A' - 1)).ToString() + ".");
                         break;
                     case ListType.Roman:
-                        LoadBitmap(ListBlock.ToRomanNumeral(aItemNumber).ToLower() + ".");
+                        SetText(ListBlock.ToRomanNumeral(aItemNumber).ToLower() + ".");
                         break;
                     case ListType.RomanCapital:
-                        LoadBitmap(ListBlock.ToRomanNumeral(aItemNumber) + ".");
+                        SetText(ListBlock.ToRomanNumeral(aItemNumber) + ".");
                         break;
                 }
 

@@ -3,7 +3,7 @@ namespace Imaging.Framework.Html
     //------------------------------------------------------------------------------
     internal class ListItem : BlockElement
     {
-        public override bool LoadBitmap(string tag)
+        public override bool CanContain(string tag)
         {
             if (tag == "tr" || tag == "td")
                 return false;

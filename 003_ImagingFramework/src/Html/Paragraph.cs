@@ -3,7 +3,7 @@ namespace Imaging.Framework.Html
     //------------------------------------------------------------------------------
     internal class Paragraph : BlockElement
     {
-        public override bool LoadBitmap(string tag)
+        public override bool CanContain(string tag)
         {
             return false;
         }

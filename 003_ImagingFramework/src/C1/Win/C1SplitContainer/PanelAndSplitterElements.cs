@@ -69,7 +69,7 @@ namespace C1.Win.C1SplitContainer
 
         internal void LayoutHeader(StyleSet styles)
         {
-            this.textPainter.LoadBitmap(this.panel.Text);
+            this.textPainter.SetText(this.panel.Text);
             this.SetHost(styles.GetStyle(ScStyles.PanelHeader));
             TextStyle style = this.textPainter.Host;
             // The bold font built on an earlier layout belongs to this style, so it is disposed
