@@ -18,7 +18,7 @@ namespace Imaging.Framework
 		private float _width = -1;
 
 		/// <summary>Gets or sets whether the document reads right to left.</summary>
-		public bool WrapText { get; set; }
+		public bool RightToLeft { get; set; }
 
 		/// <summary>Gets the number of top-level blocks of the measured document.</summary>
 		public int Count
@@ -38,8 +38,8 @@ namespace Imaging.Framework
 			TextStyle style = new TextStyle();
 			style.Font = font;
 			style.ForegroundBrush = brush;
-			style.RightToLeft = this.WrapText;
-			_body = new BodyElement(style, html, this.WrapText);
+			style.RightToLeft = this.RightToLeft;
+			_body = new BodyElement(style, html, this.RightToLeft);
 			using (Bitmap bmp = new Bitmap(1, 1))
 			using (Graphics g = Graphics.FromImage(bmp))
 			{

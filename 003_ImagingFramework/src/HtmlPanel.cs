@@ -26,7 +26,7 @@ namespace Imaging.Framework
         private Cursor _defaultCursor;
         private Timer _animator;
         private int _frameNumber = 0;
-        private bool _wrapText = false;
+        private bool _rightToLeft = false;
         private LinkClickHandler _linkClick;
         private HtmlPaginator _paginator;
         private bool _animationEnabled = true;
@@ -217,16 +217,16 @@ namespace Imaging.Framework
             }
         }
 
-        internal bool GetWrapText()
+        internal bool GetRightToLeft()
         {
-            return _wrapText;
+            return _rightToLeft;
         }
 
-        internal void SetWrapText(bool value)
+        internal void SetRightToLeft(bool value)
         {
-            if (_wrapText != value)
+            if (_rightToLeft != value)
             {
-                _wrapText = value;
+                _rightToLeft = value;
                 this.Initialize();
             }
         }
@@ -545,9 +545,8 @@ namespace Imaging.Framework
             style.ForegroundBrush = new SolidBrush(this.ForeColor);
             style.Font = this.Font;
             style.Padding = new Thickness(3);
-            // The wrap flag is passed into the style's RightToLeft and into the body, so it
-            // affects layout direction as well as wrapping.
-            style.RightToLeft = _wrapText;
+            // The right-to-left flag goes into the style and into the body.
+            style.RightToLeft = _rightToLeft;
 
             if (this.GetBackgroundImage() != null)
             {
@@ -581,7 +580,7 @@ namespace Imaging.Framework
                 }
             }
 
-            _box = new Imaging.Framework.Html.BodyElement(style, _wrapText);
+            _box = new Imaging.Framework.Html.BodyElement(style, _rightToLeft);
             _box.ApplyRecursively(_animationEnabled);
             // The paginator is dropped so that the next page draw builds one with the current wrap
             // setting.
@@ -598,7 +597,7 @@ namespace Imaging.Framework
                 if (_paginator == null)
                 {
                     _paginator = new HtmlPaginator();
-                    _paginator.WrapText = GetWrapText();
+                    _paginator.RightToLeft = GetRightToLeft();
                 }
                 return _paginator;
             }

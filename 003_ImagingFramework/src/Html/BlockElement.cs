@@ -74,7 +74,7 @@ namespace Imaging.Framework.Html
 					if(!this.CanContain(tag.GetTagName()))
 						break;
 					BlockElement child = Create(tag.GetTagName());
-					child.SetRightToLeft(tag.GetCollapseWhitespace());
+					child.SetRightToLeft(tag.IsRightToLeft());
 					Children.Add(child);
 					child.ParseContent(tag);
 				}
@@ -525,7 +525,7 @@ namespace Imaging.Framework.Html
 				else if( tag.IsInlineTag || tag.IsBlockTag)
 				{
 					BlockElement block = BlockElement.Create(tag.GetTagName());
-					block.SetRightToLeft(tag.GetCollapseWhitespace());
+					block.SetRightToLeft(tag.IsRightToLeft());
 					this.Children.Add(block);
 					block.ParseContent(tag);
 
@@ -537,7 +537,7 @@ namespace Imaging.Framework.Html
 					if(tag.GetTagName().Length > 0 || tag.GetText().Trim().Length > 0)
 					{
 						BlockElement textBlock = BlockElement.Create(tag.GetTagName());
-						textBlock.SetRightToLeft(tag.GetCollapseWhitespace());
+						textBlock.SetRightToLeft(tag.IsRightToLeft());
 						this.Children.Add(textBlock);
 						textBlock.ParseContent(tag);
 						continue;

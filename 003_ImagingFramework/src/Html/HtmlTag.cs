@@ -11,22 +11,22 @@ namespace Imaging.Framework.Html
     {
         private HtmlHelper _styleSheetInfo;
         private HtmlTokenizer _textLexer;
-        private bool _inPre;
+        private bool _rightToLeft;
 
         public HtmlTag(BodyElement setter)
         {
             _styleSheetInfo = new HtmlHelper(setter.Src(), setter.LoadImages());
             _textLexer = new HtmlTokenizer(setter.Html());
-            _inPre = setter.IsRightToLeft;
+            _rightToLeft = setter.IsRightToLeft;
         }
-        internal bool GetCollapseWhitespace()
+        internal bool IsRightToLeft()
         {
-            return _inPre;
+            return _rightToLeft;
         }
 
-        internal void SetCollapseWhitespace(bool value)
+        internal void SetRightToLeft(bool value)
         {
-            _inPre = value;
+            _rightToLeft = value;
         }
 
         public TextStyle ApplyPresentationAttributes(TextStyle oldFont, Element owner, string[] tagAttributes)
@@ -104,7 +104,7 @@ namespace Imaging.Framework.Html
 
             if (hash.Count > 0)
             {
-                return HtmlHelper.ApplyInfo(oldFont, owner, hash, _inPre);
+                return HtmlHelper.ApplyInfo(oldFont, owner, hash, _rightToLeft);
 
             }
             return oldFont;
@@ -153,7 +153,7 @@ namespace Imaging.Framework.Html
 
             if (hash != null && hash.Count > 0)
             {
-                return HtmlHelper.ApplyInfo(oldFont, owner, hash, _inPre);
+                return HtmlHelper.ApplyInfo(oldFont, owner, hash, _rightToLeft);
             }
             return oldFont;
         }
@@ -205,7 +205,7 @@ namespace Imaging.Framework.Html
                 }
             }
 
-            return HtmlHelper.ApplyInfo(oldFont, owner, ht, _inPre);
+            return HtmlHelper.ApplyInfo(oldFont, owner, ht, _rightToLeft);
         }
         //------------------------------------------------------------------------------
         //

@@ -32,7 +32,7 @@ namespace Imaging.Framework.Html
 			// Only the attributes listed above are read as presentation attributes here.
 			attr = context.ApplyPresentationAttributes(attr, this.owner, ImageElement.presentationAttributes);
 			attr = context.ApplyTagStyles(attr, this.owner);
-			attr.RightToLeft = context.GetCollapseWhitespace();
+			attr.RightToLeft = context.IsRightToLeft();
 			this.imageSource.SetHost(attr);
 			// Host StartIndex and EndIndex set the width and height only when positive; zero or
 			// less leaves the size as it was.

@@ -165,16 +165,16 @@ namespace Imaging.Framework.Html
 
 		public HorizontalRule(HtmlTag tag)
 		{
-			bool collapseWhitespace = tag != null && tag.GetCollapseWhitespace();
-			this.SetRightToLeft(collapseWhitespace);
+			bool rightToLeft = tag != null && tag.IsRightToLeft();
+			this.SetRightToLeft(rightToLeft);
 			this.SetHost(HtmlHelper.CreateStyle());
 			this.Host.VerticalAlignment = SpacingMode.Center;
 			this.Host.HorizontalAlignment = SpacingMode.Center;
-			this.Host.RightToLeft = collapseWhitespace;
+			this.Host.RightToLeft = rightToLeft;
 			TextStyle lineStyle = HtmlHelper.CreateStyle();
 			lineStyle.Image = edgeImage;
 			lineStyle.ImageLayout = BulletStyle.Stretch;
-			lineStyle.RightToLeft = collapseWhitespace;
+			lineStyle.RightToLeft = rightToLeft;
 			Element line = new Element(lineStyle);
 			line.SetHeight(2);
 			this.Children.Add(line);
