@@ -65,13 +65,13 @@ namespace Imaging.Framework
 						_control.Click += new EventHandler(OnControlClick);
 						_control.DoubleClick += new EventHandler(OnControlDoubleClick);
 						_control.TextChanged += new EventHandler(OnControlTextChanged);
-						// A fixed-size host adopts the control's size plus the container's insets.
-						if (HasFixedSize)
+						// An auto-sized host adopts the control's size plus the container's insets.
+						if (IsAutoSized)
 						{
 							Rectangle rect = GetVisibleBounds();
 							rect.Size = _control.Size;
 							rect = Container.GetInnerBounds(rect);
-							ApplyFixedSize(rect.Size);
+							ApplyAutoSize(rect.Size);
 						}
 					}
 				}

@@ -152,9 +152,9 @@ namespace Imaging.Framework
                 // check for visibility.
                 if (child.IsEnabled)
                 {
-                    // Fixed-size children are re-measured on every pass, so a text change shows up
+                    // Auto-sized children are re-measured on every pass, so a text change shows up
                     // in their Height and Width before they are summed.
-                    if (child.HasFixedSize)
+                    if (child.IsAutoSized)
                         child.RequestLayout();
 
                     if (child.IsArranged)

@@ -909,58 +909,58 @@ namespace Imaging.Framework
 			return false;
 		}
 
-		internal bool HasFixedSize
+		internal bool IsAutoSized
 		{
-			get { return this.IsWidthFixed || this.IsHeightFixed; }
+			get { return this.IsAutoWidth || this.IsAutoHeight; }
 		}
 
-		internal bool IsWidthFixed
+		internal bool IsAutoWidth
 		{
 			get { return HasFlag(ElementFlags.FixedWidth); }
 		}
 
-		internal bool IsHeightFixed
+		internal bool IsAutoHeight
 		{
 			get { return HasFlag(ElementFlags.FixedHeight); }
 		}
 
-		internal void ApplyFixedWidth(int value)
+		internal void ApplyAutoWidth(int value)
 		{
-			// Takes effect only for a width already marked fixed, and ignores negative values.
-			if (value > -1 && BoundsRect.Width != value && this.IsWidthFixed)
+			// Takes effect only for a width already marked auto, and ignores negative values.
+			if (value > -1 && BoundsRect.Width != value && this.IsAutoWidth)
 			{
 				BoundsRect.Width = value;
 				this.SetArranged(true, true);
 			}
 		}
 
-		internal void ApplyFixedHeight(int value)
+		internal void ApplyAutoHeight(int value)
 		{
-			if (value > -1 && BoundsRect.Height != value && this.IsHeightFixed)
+			if (value > -1 && BoundsRect.Height != value && this.IsAutoHeight)
 			{
 				BoundsRect.Height = value;
 				this.SetArranged(true, true);
 			}
 		}
 
-		internal void ApplyFixedSize(int width, int height)
+		internal void ApplyAutoSize(int width, int height)
 		{
-			this.ApplyFixedWidth(width);
-			this.ApplyFixedHeight(height);
+			this.ApplyAutoWidth(width);
+			this.ApplyAutoHeight(height);
 		}
 
-		internal void ApplyFixedSize(Size s)
+		internal void ApplyAutoSize(Size s)
 		{
-			this.ApplyFixedWidth(s.Width);
-			this.ApplyFixedHeight(s.Height);
+			this.ApplyAutoWidth(s.Width);
+			this.ApplyAutoHeight(s.Height);
 		}
 
 		internal void ApplyBounds(Graphics g, Rectangle bounds)
 		{
 			// SetWidth and SetHeight overwrite the fixed flags, so they are saved here and
 			// restored after OnPaint2 has seen the new bounds.
-			bool wasWidthFixed = this.IsWidthFixed;
-			bool wasHeightFixed = this.IsHeightFixed;
+			bool wasAutoWidth = this.IsAutoWidth;
+			bool wasAutoHeight = this.IsAutoHeight;
 
 			this.SetX(bounds.X);
 			this.SetY(bounds.Y);
@@ -969,8 +969,8 @@ namespace Imaging.Framework
 
 			this.OnPaint2(g);
 
-			this.SetFlag(ElementFlags.FixedHeight, wasHeightFixed);
-			this.SetFlag(ElementFlags.FixedWidth, wasWidthFixed);
+			this.SetFlag(ElementFlags.FixedHeight, wasAutoHeight);
+			this.SetFlag(ElementFlags.FixedWidth, wasAutoWidth);
 
 			this.Arrange(false);
 		}

@@ -26,8 +26,8 @@ namespace Imaging.Framework
 				if (_image == value)
 					return;
 				_image = value;
-				// As with text, a fixed-size element may change size with its image.
-				if (HasFixedSize)
+				// As with text, an auto-sized element may change size with its image.
+				if (IsAutoSized)
 					RequestLayout();
 				else if (AreAncestorsEnabled)
 					Invalidate2();

@@ -100,17 +100,17 @@ namespace Imaging.Framework
         /// </summary>
         protected virtual void ResizeToParent()
         {
-            // Runs only for fixed-size panels that have a parent. Each axis is copied from the
+            // Runs only for auto-sized panels that have a parent. Each axis is copied from the
             // parent's visible bounds on its own, so a panel can follow only the width or only the
             // height.
-            if (HasFixedSize && Parent != null)
+            if (IsAutoSized && Parent != null)
             {
                 Rectangle parentBounds = Parent.GetVisibleBounds();
-                if (IsWidthFixed)
+                if (IsAutoWidth)
                 {
                     BoundsRect.Width = parentBounds.Width;
                 }
-                if (IsHeightFixed)
+                if (IsAutoHeight)
                 {
                     BoundsRect.Height = parentBounds.Height;
                 }
@@ -137,11 +137,11 @@ namespace Imaging.Framework
         /// </summary>
         protected virtual void MeasureChildren()
         {
-            // Only fixed-size panels resize to their content. The size is the furthest Right and
+            // Only auto-sized panels resize to their content. The size is the furthest Right and
             // Bottom reached by any enabled child, less the panel's own visible origin. Example:
             // children reaching Right 120 and Bottom 40 inside an origin of (10, 5) give a content
             // size of 110 x 35.
-            if (HasFixedSize)
+            if (IsAutoSized)
             {
                 Size size = Size.Empty;
                 if (Children != null)
@@ -181,12 +181,12 @@ namespace Imaging.Framework
         protected void SetContentSize(Size size)
         {
             // The content size is placed at (0, 0) and passed through the container's
-            // GetInnerBounds before it is applied as the fixed size.
-            if (HasFixedSize)
+            // GetInnerBounds before it is applied as the auto size.
+            if (IsAutoSized)
             {
                 Rectangle rect = new Rectangle(Point.Empty, size);
                 rect = Container.GetInnerBounds(rect);
-                ApplyFixedSize(rect.Size);
+                ApplyAutoSize(rect.Size);
             }
         }
 

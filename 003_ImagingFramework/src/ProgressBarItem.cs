@@ -20,7 +20,7 @@ namespace Imaging.Framework
 			// Default range is 0 to 100, starting empty.
 			_value = _minimum = 0;
 			_maximum = 100;
-			ApplyFixedSize(100, 18);
+			ApplyAutoSize(100, 18);
 		}
 		public ProgressBarItem()
 			: this((TextStyle)null)

@@ -154,7 +154,7 @@ namespace Imaging.Framework
 				bool rightToLeft = IsRightToLeft;
 
 				// Allow infinite bounds for arrange
-				this.ApplyFixedSize(200, 200);
+				this.ApplyAutoSize(200, 200);
 
 				// The area is arranged first so the content size is known before bars are chosen.
 				sarea.OnPaint2(graphics);
@@ -164,17 +164,17 @@ namespace Imaging.Framework
 				if (this.ContentItem != null)
 				{
 					scrollBounds = this.ContentItem.Size;
-					if (this.HasFixedSize)
+					if (this.IsAutoSized)
 					{
 						Rectangle area = new Rectangle(Point.Empty, scrollBounds);
 						area = this.Container.GetInnerBounds(area);
-						ApplyFixedSize(area.Size);
+						ApplyAutoSize(area.Size);
 					}
 				}
 
 				// Position children.
-				vbar.ApplyFixedWidth(SystemInformation.VerticalScrollBarWidth);
-				hbar.ApplyFixedHeight(SystemInformation.HorizontalScrollBarHeight);
+				vbar.ApplyAutoWidth(SystemInformation.VerticalScrollBarWidth);
+				hbar.ApplyAutoHeight(SystemInformation.HorizontalScrollBarHeight);
 
 				Rectangle areabounds = this.GetVisibleBounds();
 				bool checkVScroll = false;

@@ -124,9 +124,9 @@ namespace Imaging.Framework
 			if (IsArranged)
 			{
 				RenderChildren(graphics);
-				if (HasFixedSize && Content != null)
+				if (IsAutoSized && Content != null)
 				{
-					// Content is dereferenced here, so a fixed-size area with no child skips
+					// Content is dereferenced here, so an auto-sized area with no child skips
 					// this step.
 					base.SetContentSize(Content.Size);
 				}

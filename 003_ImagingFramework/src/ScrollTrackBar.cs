@@ -326,7 +326,7 @@ namespace Imaging.Framework
 				bounds = this.Container.GetInnerBounds(bounds);
 				if (horizontal)
 				{
-					this.ApplyFixedSize(100, bounds.Height);
+					this.ApplyAutoSize(100, bounds.Height);
 					bounds = this.GetVisibleBounds();
 					int[] widths = this.CalculatePartSizes(bounds.Width, size);
 					for (int i = 0; i < 5; i++)
@@ -338,7 +338,7 @@ namespace Imaging.Framework
 				}
 				else
 				{
-					this.ApplyFixedSize(bounds.Width, 100);
+					this.ApplyAutoSize(bounds.Width, 100);
 					bounds = this.GetVisibleBounds();
 					int[] heights = this.CalculatePartSizes(bounds.Height, size);
 					for (int i = 0; i < 5; i++)

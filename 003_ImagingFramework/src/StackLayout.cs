@@ -98,14 +98,14 @@ namespace Imaging.Framework
 			int vSpacing = layout.FixedSize.Height;
 			bool hDirection = this.HasFlag(ElementFlags.Horizontal);
 			bool bOverflowBack;
-			// When the cross axis uses Distribute, fixed-size children are flagged Arranged, so
+			// When the cross axis uses Distribute, auto-sized children are flagged Arranged, so
 			// the loops below also call their OnPaint2.
 			if ((hDirection && layout.VerticalAlignment == SpacingMode.Distribute) ||
 				(!hDirection && layout.HorizontalAlignment == SpacingMode.Distribute))
 			{
 				foreach (Element item in this.Children)
 				{
-					if (item.HasFixedSize)
+					if (item.IsAutoSized)
 					{
 						item.SetFlag(ElementFlags.Arranged, true);
 					}

@@ -116,7 +116,7 @@ namespace Imaging.Framework
 			if (IsArranged)
 			{
 				// resize to text's size if needed
-				if (HasFixedSize)
+				if (IsAutoSized)
 				{
 	                int maxLength = Control.MaxLength;
 	                // A MaxLength outside 1..50 falls back to the current text length plus 2, with
@@ -128,11 +128,11 @@ namespace Imaging.Framework
 					// Measures a run of '0' characters two longer than maxLength as a width
 					// sample. For example, maxLength 8 measures ten zeros. rc is still empty here,
 					// so the width passed is either -1 or 0.
-					rc.Size = style.MeasureContent(this, g, new string('0', (maxLength + 2)), (IsWidthFixed ? -1 : rc.Width));
+					rc.Size = style.MeasureContent(this, g, new string('0', (maxLength + 2)), (IsAutoWidth ? -1 : rc.Width));
 	                rc = style.GetInnerBounds(rc);
-	                ApplyFixedSize(rc.Size);
+	                ApplyAutoSize(rc.Size);
 				}
-				// Arranged after the fixed size is applied, so the layout uses the new size. The
+				// Arranged after the auto size is applied, so the layout uses the new size. The
 				// control state and bounds below are refreshed even when the element is not
 				// arranged.
 				Arrange(false);

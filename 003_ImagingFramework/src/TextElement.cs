@@ -61,9 +61,9 @@ namespace Imaging.Framework
             {
                 _text = text;
 
-                // A fixed-size element may change size with its text, so it needs a new layout,
+                // An auto-sized element may change size with its text, so it needs a new layout,
                 // not just a repaint.
-                if (HasFixedSize)
+                if (IsAutoSized)
                 {
                     RequestLayout();
                     return;

@@ -32,25 +32,25 @@ namespace Imaging.Framework
         }
 
         /// <summary>
-        /// Only fixed-size elements re-measure here; others keep the size they were given and just
+        /// Only auto-sized elements re-measure here; others keep the size they were given and just
         /// clear the arranged flag.
         /// </summary>
         public override void OnPaint2(Graphics dc)
         {
             if (IsArranged)
             {
-                if (HasFixedSize)
+                if (IsAutoSized)
                 {
                     // measure the value.
                     TextStyle style = this.Container;
                     Rectangle bounds = GetVisibleBounds();
-                    // A fixed width measures without a wrap limit (-1); otherwise the content
+                    // An auto width measures without a wrap limit (-1); otherwise the content
                     // wraps to the current visible width.
-                    bounds.Size = style.MeasureContent(this, dc, this.GetValue(), IsWidthFixed ? -1 : bounds.Width);
+                    bounds.Size = style.MeasureContent(this, dc, this.GetValue(), IsAutoWidth ? -1 : bounds.Width);
                     // The measured content is turned into inner bounds before being applied as the
-                    // fixed size.
+                    // auto size.
                     bounds = style.GetInnerBounds(bounds);
-                    ApplyFixedSize(bounds.Size);
+                    ApplyAutoSize(bounds.Size);
                 }
 
                 Arrange(false);

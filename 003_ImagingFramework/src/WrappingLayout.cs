@@ -188,7 +188,7 @@ namespace Imaging.Framework
                     span.SetFlag(ElementFlags.Enabled, true);
                 }
             }
-            if (this.IsWidthFixed)
+            if (this.IsAutoWidth)
             {
                 int lineWidth = UnboundedWidth;
                 if ((this.Parent != null) && (this.Parent.Width != UnboundedWidth))
@@ -201,7 +201,7 @@ namespace Imaging.Framework
                         lineWidth = this.Parent.GetVisibleBounds().Width;
                     }
                 }
-                this.ApplyFixedWidth(lineWidth);
+                this.ApplyAutoWidth(lineWidth);
             }
             Rectangle clientBounds = this.GetVisibleBounds();
             Point destination = clientBounds.Location;

@@ -497,13 +497,13 @@ namespace Imaging.Framework.Html
 		}
 
 		/// <summary>
-		/// With a fixed width, the element is arranged and painted a second time with the flag
+		/// With an auto width, the element is arranged and painted a second time with the flag
 		/// cleared, then the flag is restored.
 		/// </summary>
 		public override void OnPaint2(Graphics graphics)
 		{
 			base.OnPaint2(graphics);
-			if(this.IsWidthFixed)
+			if(this.IsAutoWidth)
 			{
 				this.SetFlag(Element.ElementFlags.FixedWidth, false);
 				this.Arrange(true);
