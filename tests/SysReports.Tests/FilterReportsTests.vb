@@ -1,6 +1,6 @@
 Imports C1.Win.C1FlexGrid
 
-' Issue 8 items 1-3: the filter screen (J14), the F10 lookup (J15) and the grid report of each category (J16), each
+' The filter screen, the F10 lookup and the grid report of each category, each
 ' reached as a user reaches it: a Reports row of the category, the reports list, Run; then the rules they rest on.
 <Collection("Db")>
 Public Class FilterReportsTests
@@ -168,7 +168,7 @@ Public Class FilterReportsTests
     End Sub
 #End Region
 
-#Region "J14 filter screen, J15 lookup"
+#Region "filter screen, lookup"
     ' Each job's screen as Form_Load builds it: the title, the tabs shown, the filter rows in order.
     <Theory>
     <InlineData("AccMove", "حركة حساب", "100", "batch date f,batch date t,move date f,move date t,book,acc sign,acc,curency,batch state,batch source,user,cc1 group,cc1 sign,cc1,cc2 group,cc2 sign,cc2,cc def sign,cc def,inv id,pur inv id,shift,acc br code,acc br")>
@@ -181,7 +181,7 @@ Public Class FilterReportsTests
     <InlineData("B_Vendors", "معاملات التصفية", "111", "vendor id,vendor name")>
     <InlineData("B_Accounts", "معاملات التصفية", "111", "acc sign,acc,acc br code,acc br")>
     <InlineData("FixedAssets", "الاصول الثابتة", "100", "asset sign,asset name,asset type,asset place,asset state,date f,date t")>
-    Public Sub J14_Screens(ByVal Cat As String, ByVal Title As String, ByVal Tabs As String, ByVal Keys As String)
+    Public Sub FilterScreens(ByVal Cat As String, ByVal Title As String, ByVal Tabs As String, ByVal Keys As String)
         Dim F = Run(Cat, Qr("X"))
         Dim G = F.igMainFilter.fg
         Assert.Equal(Title, F.Text)
@@ -193,7 +193,7 @@ Public Class FilterReportsTests
     ' AccMove's screen: the account sign and name rows fill each other; the branch code finds its
     ' account; F5-F8 dates; Delete, the context menu and the Clear button.
     <Fact>
-    Public Sub J14_AccMoveFilter()
+    Public Sub AccMoveFilter()
         AccData()
         Dim F = Run("AccMove", Qr("AccName"))
         Dim G = F.igMainFilter.fg
@@ -242,7 +242,7 @@ Public Class FilterReportsTests
     ' ItemMove's screen: the move types of group 101 all ticked; customer id and name fill each other and an
     ' unknown id is refused.
     <Fact>
-    Public Sub J14_ItemMoveFilter()
+    Public Sub ItemMoveFilter()
         StockData()
         Dim F = Run("ItemMove", Qr("ItemName"))
         Dim M = F.fgMoveTypes
@@ -260,7 +260,7 @@ Public Class FilterReportsTests
     ' F10 on the account sign row: the lookup lists the accounts in code order, the search keeps Sales, Enter writes
     ' its sign back and the name row follows; Esc leaves the row as it was. F10 on the customer id row returns the id.
     <Fact>
-    Public Sub J15_Lookup()
+    Public Sub F10Lookup()
         AccData()
         StockData()
         Dim F = Run("AccMove", Qr("AccName"))
@@ -302,7 +302,7 @@ Public Class FilterReportsTests
     <InlineData("ItemMove", "vendor id", "Ve", "vendor name", "1=1|Vend=1")>
     <InlineData("ItemMove", "item sign", "Bre", "item name", "BR=BR|Bread=2")>
     <InlineData("FixedAssets", "asset sign", "Des", "asset name", "FA2=FA2|Desk=2")>
-    Public Sub J15_LookupRows(ByVal Cat As String, ByVal Key As String, ByVal Search As String, ByVal Linked As String, ByVal Result As String)
+    Public Sub LookupRows(ByVal Cat As String, ByVal Key As String, ByVal Search As String, ByVal Linked As String, ByVal Result As String)
         StockData()
         Exec("Insert Into FixedAssets (ID, FaSign, Describtion) Values (1, 'FA1', 'Car'), (2, 'FA2', 'Desk')")
         Dim F = Run(Cat, Qr("X"))
@@ -318,11 +318,11 @@ Public Class FilterReportsTests
     End Sub
 #End Region
 
-#Region "J16 grid reports"
+#Region "grid reports"
     ' AccMove: the account by its sign, moves from 05/02/2025: first one opening row with the balance before that date,
     ' dated the day before, then the moves, debit first for a debit-nature account, with the other side's account.
     <Fact>
-    Public Sub J16_AccMove()
+    Public Sub GridAccMove()
         AccData()
         Dim F = Run("AccMove", Qr("MoveDate", "AccName", "MasterNote", "OtherSideAccName", "Debit", "Credit"))
         Type(F, "acc sign", "CA")
@@ -335,7 +335,7 @@ Public Class FilterReportsTests
 
     ' AccTotals: one row per account, posted batches only when asked (not-posted by default), the branch 1 only.
     <Fact>
-    Public Sub J16_AccTotals()
+    Public Sub GridAccTotals()
         AccData()
         Dim F = Run("AccTotals", Qr("AccID", "AccName", "Debit", "Credit"))
         Assert.Equal("1|Cash|50|0 ; 2|Sales|0|50", Cells(Grid(F)))
@@ -348,7 +348,7 @@ Public Class FilterReportsTests
     ' ItemMove: lines from 05/02/2025 with the opening quantity of their item, the quantity split into box / bag /
     ' piece; its temporary views are gone afterwards.
     <Fact>
-    Public Sub J16_ItemMove()
+    Public Sub GridItemMove()
         StockData()
         Dim F = Run("ItemMove", Qr("InvID", "InvTypeName", "CustName", "ItemName", "QFirst", "Qty", "QText"))
         Type(F, "move date f", "05/02/2025")
@@ -361,7 +361,7 @@ Public Class FilterReportsTests
 
     ' Inv_Acc: one row per invoice and store with its value and the stock entry booked for it; a customer keeps his.
     <Fact>
-    Public Sub J16_InvAcc()
+    Public Sub GridInvAcc()
         StockData()
         Exec("Insert Into AccMoveBatch (ID, [Date], InvID) Values (9, @p0, 2)", D("10/02/2025"))
         Exec("Insert Into AccMoveInfo (ID, BatchID, MoveDate) Values (9, 9, @p0)", D("10/02/2025"))
@@ -376,7 +376,7 @@ Public Class FilterReportsTests
 
     ' Gard: the stock of each item in a store (purchases in, sales out), split into units; one store only.
     <Fact>
-    Public Sub J16_Gard()
+    Public Sub GridGard()
         StockData()
         Dim F = Run("Gard", Qr("StoreName", "ItemName", "Q", "Q1", "Q2", "Q3", "QText"))
         Assert.Equal("20|20|0|0|20|Main|Bread ; -3|-3|0|0|-3|Side|Bread ; 2.45|2|5|4|2 / 5 / 4|Main|Apple", Cells(Grid(F)))
@@ -388,7 +388,7 @@ Public Class FilterReportsTests
 
     ' B_Items: all items with their class tree; a class keeps its items.
     <Fact>
-    Public Sub J16_BItems()
+    Public Sub GridBItems()
         StockData()
         Dim F = Run("B_Items", Qr("ItemID", "ItemName", "TreeName1", "TreeName2"))
         Assert.Equal("2|Food||Bread ; 1|Food|Fruit|Apple", Cells(Grid(F)))
@@ -399,7 +399,7 @@ Public Class FilterReportsTests
 
     ' B_Customers: every customer with the parts of OtherInfo.
     <Fact>
-    Public Sub J16_BCustomers()
+    Public Sub GridBCustomers()
         StockData()
         Dim F = Run("B_Customers", Qr("CustID", "CustName", "OtherInfo1", "OtherInfo2"))
         Assert.Equal("1|Ali|a1|a2 ; 2|Omar|o1|", Cells(Grid(F)))
@@ -408,7 +408,7 @@ Public Class FilterReportsTests
 
     ' B_Vendors and B_Accounts: copies of the items report (they list Items with the B_Items fields).
     <Fact>
-    Public Sub J16_BVendorsAccounts()
+    Public Sub GridBVendorsAccounts()
         StockData()
         Assert.Equal("2|Bread ; 1|Apple", Cells(Grid(Run("B_Vendors", Qr("ItemID", "ItemName")))))
         Assert.Equal("2|Bread ; 1|Apple", Cells(Grid(Run("B_Accounts", Qr("ItemID", "ItemName")))))
@@ -417,7 +417,7 @@ Public Class FilterReportsTests
 
     ' FixedAssets: depreciation before and within the period, the yearly rate, the state text; one state only.
     <Fact>
-    Public Sub J16_FixedAssets()
+    Public Sub GridFixedAssets()
         AccData()
         Exec("Insert Into FixedAssets (ID, FaSign, Describtion, AssetLife, OriginalValue, AssetState, AssetAccID) Values (1, 'FA1', 'Car', 8, 1000, 1, 3), (2, 'FA2', 'Desk', 0, 200, 4, 0)")
         Exec("Insert Into AssetsDep (ID, AssetID, DepVal, BatchID) Values (1, 1, 100, 1), (2, 1, 50, 3)")

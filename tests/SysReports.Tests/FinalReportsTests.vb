@@ -1,6 +1,6 @@
 Imports C1.Win.C1FlexGrid
 
-' J18, J20, J21: the final accounts opened from the reports list, the account movements and the voucher.
+' The final accounts opened from the reports list, the account movements and the voucher.
 ' Accounts: 1 Assets (debit, balance) > 11 Cash > 111 Cash box, 112 Bank; 12 Customers. 2 Liabilities (credit, balance) >
 ' 21 Capital, 22 Suppliers (no moves). 3 Expenses (debit, P&L) > 31 Salaries, 32 Rent. 4 Revenues (credit, P&L) > 41 Sales,
 ' 42 Services (no moves). Cost centers 1 North (group 271), 2 South (group 272).
@@ -118,7 +118,7 @@ Public Class FinalReportsTests
     ' Job 1: revenues left, expenses right, the net profit label; cost center 1 leaves the customer line on the balance
     ' side (profit 500) against sales 500 and salaries 200, so a gross profit row of 200 + 500 - 500 balances the left.
     <Fact>
-    Public Sub J18_Gain()
+    Public Sub Gain()
         Dim F = Run("Gain")
         Assert.Equal("الأرباح والخسائر|الإيرادات|المصروفات", F.Text & "|" & F.lLHeader.Text & "|" & F.lRHeader.Text)
         Assert.Equal("0:Revenues=750 1:Sales=750", Tree(F.fgLTree))
@@ -139,7 +139,7 @@ Public Class FinalReportsTests
 
     ' Job 2: liabilities left, assets right (the tree rolled up by codes), the profit beside the liabilities.
     <Fact>
-    Public Sub J18_Balance()
+    Public Sub Balance()
         Dim F = Run("Balance")
         Assert.Equal("الميزانية|الخصوم|الاصول", F.Text & "|" & F.lLHeader.Text & "|" & F.lRHeader.Text)
         Assert.Equal("0:Liabilities=1000 1:Capital=1000", Tree(F.fgLTree))
@@ -163,7 +163,7 @@ Public Class FinalReportsTests
 
     ' Job 3: credit accounts left, debit right; the I tab's gross debit/credit, net columns and the totals row.
     <Fact>
-    Public Sub J18_TrialBalance()
+    Public Sub TrialBalance()
         Dim F = Run("TrialBalance")
         Assert.Equal("ميزان المراجعة|دائن|مدين", F.Text & "|" & F.lLHeader.Text & "|" & F.lRHeader.Text)
         Assert.Equal("0:Liabilities=1000 1:Capital=1000 0:Revenues=750 1:Sales=750", Tree(F.fgLTree))
@@ -181,7 +181,7 @@ Public Class FinalReportsTests
 
     ' Job 4: filters and Show, show zeros at once, collapse depth, export, print preview, window dims kept.
     <Fact>
-    Public Sub J18_FiltersExportPrintDims()
+    Public Sub FiltersExportPrintDims()
         Dim F = Run("Gain")
         F.igFilter.SetRowValue("date_f", "20/02/2024")
         F.igFilter.SetRowValue("date_t", "25/02/2024")
@@ -240,7 +240,7 @@ Public Class FinalReportsTests
 
     ' Job 5: the account's movements with a running balance (debit nature: debit - credit), a voucher from a movement, export.
     <Fact>
-    Public Sub J20_AccMovesAndVoucher()
+    Public Sub AccMovesAndVoucher()
         Dim F = Run("Balance")
         DoubleClickRow(F.fgRTree, RowOf(F.fgRTree, "Tree", "Cash box"))
         Dim M = Application.OpenForms.OfType(Of AccMoves).Single()

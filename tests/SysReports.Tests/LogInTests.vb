@@ -12,10 +12,10 @@ Public Class LogInTests
             .First(Function(x) x.Name.EndsWith("Loops")).GetValue(F)
     End Function
 
-    ' J1: a wrong password is refused with the message and counted; the right one sets the user, the admin flag and
+    ' A wrong password is refused with the message and counted; the right one sets the user, the admin flag and
     ' LogInSuccess, and keeps the name as LastUserName, which fills the name box at the next start.
     <Fact>
-    Public Sub J1_LogIn()
+    Public Sub LogIn()
         Exec("Insert Into Users (ID, Name, Password, UserIsSupervisor) Values (@p0, @p1, @p2, @p3)", 7, "Sara", "pw7", True)
         Dim F As New LogIn
         F.Show()

@@ -1,6 +1,6 @@
 Imports CrystalDecisions.CrystalReports.Engine
 
-' Issue 9: the printed report of each category (J17): reports list, a row of the category, Run, filter, Print;
+' The printed report of each category: reports list, a row of the category, Run, filter, Print;
 ' ReportShow's viewer gets the report's title, the filter text formula and the rows the Grid button gives.
 <Collection("Db")>
 Public Class PrintReportsTests
@@ -106,10 +106,10 @@ Public Class PrintReportsTests
     End Sub
 #End Region
 
-#Region "J17 print of each category"
+#Region "print of each category"
     ' AccMove from 05/02/2025: the opening rows (MasterID 0) and the moves after it, in the grid's order.
     <Fact>
-    Public Sub J17_AccMove()
+    Public Sub AccMove()
         AccData()
         Dim F = Run("AccMove", "MasterID‚AccName")
         Type(F, "move date f", "05/02/2025")
@@ -121,7 +121,7 @@ Public Class PrintReportsTests
     End Sub
 
     <Fact>
-    Public Sub J17_AccTotals()
+    Public Sub AccTotals()
         AccData()
         Dim F = Run("AccTotals", "AccID‚Debit")
         Type(F, "move date f", "05/02/2025")
@@ -137,7 +137,7 @@ Public Class PrintReportsTests
     <InlineData("ItemMove", "InvID", "2|3", "حركة صنف")>
     <InlineData("Inv_Acc", "InvID", "2|3", "قيود المخازن - الفواتير")>
     <InlineData("Gard", "ItemID", "1|3", "جرد")>
-    Public Sub J17_Stock(ByVal Cat As String, ByVal Key As String, ByVal Rows As String, ByVal Title As String)
+    Public Sub Stock(ByVal Cat As String, ByVal Key As String, ByVal Rows As String, ByVal Title As String)
         StockData()
         Dim F = Run(Cat, Key)
         Type(F, "move date f", "01/03/2025")
@@ -149,7 +149,7 @@ Public Class PrintReportsTests
     End Sub
 
     <Fact>
-    Public Sub J17_B_Items()
+    Public Sub B_Items()
         StockData()
         Dim F = Run("B_Items", "ItemID")
         Type(F, "item sign", "P2")
@@ -162,7 +162,7 @@ Public Class PrintReportsTests
 
     ' B_Customers reads no filter row (all customers) and heads the OtherInfo columns with the GroupType 15 names.
     <Fact>
-    Public Sub J17_B_Customers()
+    Public Sub B_Customers()
         Exec("Insert Into Customers (ID, Name, OtherInfo) Values (1, 'Ali', 'red‚tall'), (2, 'Sara', '')")
         Exec("Update FixedGroups Set Name = 'Colour' Where ID = 15001")
         Dim F = Run("B_Customers", "CustID")
@@ -177,7 +177,7 @@ Public Class PrintReportsTests
     End Sub
 
     <Fact>
-    Public Sub J17_FixedAssets()
+    Public Sub FixedAssets()
         Exec("Insert Into FixedAssets (ID, FaSign, Describtion, AssetState) Values (1, 'FA1', 'Car', 1), (2, 'FA2', 'Desk', 4), (3, 'FA3', 'Van', 1)")
         Dim F = Run("FixedAssets", "FaSign")
         Type(F, "asset sign", "FA3")
@@ -193,7 +193,7 @@ Public Class PrintReportsTests
     ' hands the default instance the new document, but its Load does not run again: the viewer keeps the first report.
     ' Closing releases the document it holds; the next Print opens anew.
     <Fact>
-    Public Sub J17_HeadersSecondPrintAndClose()
+    Public Sub HeadersSecondPrintAndClose()
         Dim X As New XmlDocument
         X.Load(MySysPaths.SysSettings)
         X.SelectSingleNode("//Reports/ReportsHeader").Attributes("Header1").Value = "Acme"

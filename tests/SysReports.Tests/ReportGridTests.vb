@@ -1,7 +1,7 @@
 Imports System.Drawing
 Imports C1.Win.C1FlexGrid
 
-' Issue 8 items 4 and 5: the result grid's tools (J19) and the drill-down from a grid row (J21-J23), reached as a user
+' The result grid's tools and the drill-down from a grid row, reached as a user
 ' reaches them: reports list, an AccMove row, Run, Grid.
 <Collection("Db")>
 Public Class ReportGridTests
@@ -127,12 +127,12 @@ Public Class ReportGridTests
     End Sub
 #End Region
 
-#Region "J19 result grid"
+#Region "result grid"
     ' Layouts: new (all fields), a field unticked then Save, a second new one (current visibility), the field ticked
     ' again and saved, rename by editing the name; selecting each applies it; delete the current one (the other one
     ' is applied). A grid opened again lists only a layout whose fields are all allowed, and applies it at load.
     <Fact>
-    Public Sub J19_SavedLayouts()
+    Public Sub SavedLayouts()
         Dim G = Grid()
         Assert.Equal(6, G.fgReport.Rows.Count - G.fgReport.Rows.Fixed)
         G.cmdNewForm.PerformClick()
@@ -166,7 +166,7 @@ Public Class ReportGridTests
     ' above each run (clearing level 1 regroups without it); merging MoveDate joins the rows of one date; both are
     ' saved with the layout.
     <Fact>
-    Public Sub J19_GroupingAndMerging()
+    Public Sub GroupingAndMerging()
         Dim G = Grid()
         G.cmdNewForm.PerformClick()
         ' The merged date: the two rows of batch 1 share 2025/02/01.
@@ -202,7 +202,7 @@ Public Class ReportGridTests
     ' Statistics of the current column on the data tab: count, sum, average, max, min for numbers; first, last and
     ' range in days for dates; yes and no counts for ticks (customers' cash payment flag).
     <Fact>
-    Public Sub J19_ColumnStatistics()
+    Public Sub ColumnStatistics()
         Dim G = Grid()
         CType(G.c1tpDataInfo.Parent, C1.Win.C1Command.C1DockingTab).SelectedTab = G.c1tpDataInfo
         G.fgReport.Col = G.fgReport.Cols("Debit").Index
@@ -221,7 +221,7 @@ Public Class ReportGridTests
     ' Print: the layout's orientation and margins go to the page settings; the preview shows the pages so set, with
     ' the layout's name in the header.
     <Fact>
-    Public Sub J19_PrintPreview()
+    Public Sub PrintPreview()
         Dim G = Grid()
         G.cmdNewForm.PerformClick()
         Prop(G, "PrintPageOrientaion", "أفقي")
@@ -249,7 +249,7 @@ Public Class ReportGridTests
     ' Export: the file chosen in the save dialog is a workbook a spreadsheet program opens: both header rows and
     ' the rows, visible columns only, numbers as numbers.
     <Fact>
-    Public Sub J19_Export()
+    Public Sub Export()
         Dim G = Grid()
         Tick(G, "MasterNote")
         SaveAs = Path.Combine(AppDir, "out.xls")
@@ -269,7 +269,7 @@ Public Class ReportGridTests
 
     ' Loading many rows shows the progress; the loading window's cancel stops the filling where it is.
     <Fact>
-    Public Sub J19_LoadingCancel()
+    Public Sub LoadingCancel()
         Exec("Insert Into AccMoveMaster (ID, MoveInfoID, AccID, Debit) Values " & String.Join(", ", Enumerable.Range(1000, 250).Select(Function(i) "(" & i & ", 3, 1, 1)")))
         Dim L = Global.SysReports.My.MyProject.Forms.Sys_Loading
         AddHandler L.lPercent.TextChanged, Sub() L.cmdExit.PerformClick()
@@ -278,11 +278,11 @@ Public Class ReportGridTests
     End Sub
 #End Region
 
-#Region "J21-J23 drill-down"
+#Region "drill-down"
     ' Batch: the voucher with its header and lines and totals; Inv: the invoice with its customer, lines (quantity
     ' split into boxes, packs and pieces) and totals; InvPur: the purchase invoice with its vendor; Ch: the holder.
     <Fact>
-    Public Sub J21_J23_DrillDown()
+    Public Sub DrillDown()
         Dim G = Grid()
         Dim R1 = RowOf(G, "BatchID", "1")
         Assert.Equal("Batch,Inv", Menu(G, R1))

@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Reflection
 
 ''' <summary>
-''' Issue 7: the reports list's jobs after it opens (jobs.md J5-J13), driven as a user does: buttons, keys and the
+''' The reports list's jobs after it opens, driven as a user does: buttons, keys and the
 ''' grid; the modal dialogs the list opens (GetPass, ReportPrev, the file dialogs) are filled from a timer.
 ''' </summary>
 <Collection("Db")>
@@ -124,10 +124,10 @@ Public Class ReportsListTests
         Return Application.OpenForms.Cast(Of Form)().Where(Function(x) TypeOf x Is ReportFilter OrElse TypeOf x Is FinalReports).ToArray()
     End Function
 
-    ' J5: Run, Enter and a double-click run the row's report: ReportFilter with the row's category and data strings, or
+    ' Run, Enter and a double-click run the row's report: ReportFilter with the row's category and data strings, or
     ' FinalReports for the special categories; a group row or a report without a category runs nothing.
     <Fact>
-    Public Sub J5_RunReport()
+    Public Sub RunReport()
         AddRep("G", "node", 1)
         AddRep("Moves", "AccMove", 2, "1" & Sep & "AccMove.rpt", "1" & Sep & "AccName")
         AddRep("Profit", "Gain", 2)
@@ -155,10 +155,10 @@ Public Class ReportsListTests
         Next
     End Sub
 
-    ' J6: expand and collapse all; Exit keeps the window size in DimsInfo.xml and the expand state in My.Settings, and the
+    ' Expand and collapse all; Exit keeps the window size in DimsInfo.xml and the expand state in My.Settings, and the
     ' next opening restores both.
     <Fact>
-    Public Sub J6_ExpandCollapseExit()
+    Public Sub ExpandCollapseExit()
         AddRep("G1", "node", 1)
         AddRep("A", "AccMove", 2)
         AddRep("G2", "node", 1)
@@ -180,10 +180,10 @@ Public Class ReportsListTests
         Assert.Equal({True, False, True, True, True}, States(F2))
     End Sub
 
-    ' J7: Ctrl+D asks an admin for the design key; the right key shows the design buttons and turns in-place renaming on
+    ' Ctrl+D asks an admin for the design key; the right key shows the design buttons and turns in-place renaming on
     ' (not on the root), a wrong key does nothing, Ctrl+D again leaves design mode without asking; a non-admin is not asked.
     <Fact>
-    Public Sub J7_DesignMode()
+    Public Sub DesignMode()
         AddRep("G", "node", 1)
         AddRep("A", "AccMove", 2)
         Dim F = Open()
@@ -206,10 +206,10 @@ Public Class ReportsListTests
         Assert.False(F2.cmdDesign.Visible)
     End Sub
 
-    ' J8: the design panel lists the categories, for the chosen one the report files "<category>.*" under ReportsPath (with
+    ' The design panel lists the categories, for the chosen one the report files "<category>.*" under ReportsPath (with
     ' their titles) and its field list; ticks and the two boxes write the row's CrData and QrData, and show again.
     <Fact>
-    Public Sub J8_DesignPanel()
+    Public Sub DesignPanel()
         Dim RepDir = Path.Combine(AppDir, "Reports")
         Directory.CreateDirectory(Path.Combine(RepDir, "Sub"))
         File.WriteAllText(Path.Combine(RepDir, "AccMove.rpt"), "Moves A" & vbLf & "SqlCat:AccMove")
@@ -249,10 +249,10 @@ Public Class ReportsListTests
         Assert.False(F.tabMain.Visible)
     End Sub
 
-    ' J9: new group (one level deeper), new report (child of a group, sibling of a report), delete (a group with children
+    ' New group (one level deeper), new report (child of a group, sibling of a report), delete (a group with children
     ' refused), move first/down/last/up among siblings, copy and paste a report's settings, rename.
     <Fact>
-    Public Sub J9_EditTree()
+    Public Sub EditTree()
         AddRep("G", "node", 1)
         AddRep("A", "AccMove", 2, "1‚AccMove.rpt", "0‚AccName")
         AddRep("B", "Gard", 2)
@@ -295,9 +295,9 @@ Public Class ReportsListTests
         Assert.Equal("2 D AccMove 1‚AccMove.rpt 0‚AccName", Shown(F)(2))
     End Sub
 
-    ' J10: Save empties Reports and writes the rows again in tree order with their levels; the list read back is the same.
+    ' Save empties Reports and writes the rows again in tree order with their levels; the list read back is the same.
     <Fact>
-    Public Sub J10_Save()
+    Public Sub Save()
         AddRep("G", "node", 1)
         AddRep("A", "AccMove", 2, "1‚AccMove.rpt", "1‚AccName")
         AddRep("B", "Gard", 2)
@@ -321,9 +321,9 @@ Public Class ReportsListTests
         Assert.Equal(OnScreen, Shown(Open()))
     End Sub
 
-    ' J11, J12: Export writes one line a Reports row, fields split by "–"; Import into an empty database gives the same tree.
+    ' Export writes one line a Reports row, fields split by "–"; Import into an empty database gives the same tree.
     <Fact>
-    Public Sub J11_J12_ExportImport()
+    Public Sub ExportImport()
         AddRep("G", "node", 1)
         AddRep("A", "AccMove", 2, "1‚AccMove.rpt", "1‚AccName‚Debit")
         AddRep("P", "Balance", 1)
@@ -345,10 +345,10 @@ Public Class ReportsListTests
         Assert.Equal(Before, Stored())
     End Sub
 
-    ' J13: an admin ticks users in ReportPrev, OK writes UsersReportsPrev, reopening shows the ticks; the context menu copies
+    ' An admin ticks users in ReportPrev, OK writes UsersReportsPrev, reopening shows the ticks; the context menu copies
     ' one report's users onto another and onto a group's direct children; a user who logs in then sees those reports.
     <Fact>
-    Public Sub J13_Permissions()
+    Public Sub Permissions()
         Exec("Insert Into Users (ID, Name, Password, UserIsSupervisor) Values (1, 'Admin', 'a', 1), (2, 'Sara', 's', 0), (3, 'Omar', 'o', 0)")
         AddRep("G", "node", 1)
         AddRep("A", "AccMove", 2)

@@ -28,10 +28,10 @@ Public Class ReportsTreeTests
         Return String.Join(" ", L)
     End Function
 
-    ' J4: the tree is built from the Reports rows by TreeLevel, with the saved expand state; a user who is not an
+    ' The tree is built from the Reports rows by TreeLevel, with the saved expand state; a user who is not an
     ' admin sees only the reports UsersReportsPrev gives them (Prev=1), a group they may not see gone with all under it.
     <Fact>
-    Public Sub J4_ReportsList()
+    Public Sub ReportsList()
         Dim G1 = AddRep("G1", "node", 1), R1 = AddRep("R1", "AccMove", 2), R2 = AddRep("R2", "Gain", 2)
         Dim G2 = AddRep("G2", "node", 1), R3 = AddRep("R3", "ItemMove", 2), R4 = AddRep("R4", "Gard", 1)
         Global.SysReports.My.MySettings.Default.ReportsTreeState = "101"

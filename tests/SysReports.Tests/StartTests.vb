@@ -45,12 +45,12 @@ Public Class StartTests
         End SyncLock
     End Function
 
-    ' J2: "SysReports.exe 1357,<db>,<connection>,<user id>/<admin>" skips the login, reads the user's name from Users,
+    ' "SysReports.exe 1357,<db>,<connection>,<user id>/<admin>" skips the login, reads the user's name from Users,
     ' runs the start-up updates on that database and opens the reports list; a first field other than 1357 ends the
     ' program. The connection field can carry no port (fields are split on commas), so this test starts a stand-in of
     ' its own on SQL Server's default port.
     <Fact>
-    Public Sub J2_StartFromParentProgram()
+    Public Sub StartFromParentProgram()
         Using Srv As New StandIn(1433)
             SysDbConnection = Srv.Connection(DbName)
             Exec("Insert Into Users (ID, Name, Password) Values (@p0, @p1, @p2)", 4, "Omar", "secret")
@@ -69,11 +69,11 @@ Public Class StartTests
         End Using
     End Sub
 
-    ' J3: CheckSettingsItems adds the Settings.xml and DimsInfo.xml nodes, UpdateDbFields creates Reports,
+    ' CheckSettingsItems adds the Settings.xml and DimsInfo.xml nodes, UpdateDbFields creates Reports,
     ' UsersReportsPrev and the five views on a new database; a second start changes nothing. MyMsgs and MySysAccounts
     ' load: currencies 1 to 5 and the main-code lists of level-1 accounts (FOR XML query).
     <Fact>
-    Public Sub J3_StartupUpdates()
+    Public Sub StartupUpdates()
         CheckSettingsItems()
         Assert.Equal("", SettingAtt(MySysPaths.SysSettings, "//DefAcc/BankAcc", "AccID"))
         Assert.Equal("", SettingAtt(MySysPaths.SysSettings, "//DefAcc/BankComAcc", "AccID"))
