@@ -95,7 +95,7 @@ namespace Imaging.Framework
 			}
 			base.OnMouseUp2(e);
 		}
-		public override void OnActivated(EventArgs e)
+		public override void OnClick2(EventArgs e)
 		{
 			if (_pressDelay > 0)
 			{
@@ -103,12 +103,12 @@ namespace Imaging.Framework
 				_startTime = DateTime.UtcNow;
 				StartTimer();
 			}
-			base.OnActivated(e);
+			base.OnClick2(e);
 		}
-		public override void OnDeactivated(EventArgs e)
+		public override void OnDoubleClick2(EventArgs e)
 		{
 			StopTimer();
-			base.OnDeactivated(e);
+			base.OnDoubleClick2(e);
 		}
 		#endregion
 

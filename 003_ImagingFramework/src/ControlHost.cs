@@ -70,7 +70,7 @@ namespace Imaging.Framework
 						{
 							Rectangle rect = GetVisibleBounds();
 							rect.Size = _control.Size;
-							rect = Container.GetInnerBounds(rect);
+							rect = Container.GetOuterBounds(rect);
 							ApplyAutoSize(rect.Size);
 						}
 					}
@@ -190,11 +190,11 @@ namespace Imaging.Framework
 
 		private void OnControlEnter(object sender, EventArgs e)
 		{
-			// When the host does not hold focus, IsInsideView is called instead of raising
+			// When the host does not hold focus, Focus is called instead of raising
 			// got-focus.
 			if (!ContainsFocus)
 			{
-				IsInsideView();
+				Focus();
 				return;
 			}
 			OnGotFocus2(e);
@@ -213,11 +213,11 @@ namespace Imaging.Framework
 		}
 		private void OnControlClick(object sender, EventArgs e)
 		{
-			OnActivated(e);
+			OnClick2(e);
 		}
 		private void OnControlDoubleClick(object sender, EventArgs e)
 		{
-			OnDeactivated(e);
+			OnDoubleClick2(e);
 		}
 		private void OnControlTextChanged(object sender, EventArgs e)
 		{

@@ -248,7 +248,7 @@ namespace Imaging.Framework
 			return null;
 		}
 
-		public bool IsInsideView()
+		public bool Focus()
 		{
 			XView view = this.GetControl() as XView;
 			if (view == null)
@@ -380,7 +380,7 @@ namespace Imaging.Framework
 			Rectangle rect = this.Bounds;
 
 			if (useOuterBounds)
-				rect = this.Container.GetOuterBounds(rect);
+				rect = this.Container.GetInnerBounds(rect);
 
 			Element current = this;
 			// Each step adds the next ancestor's location, because child bounds are relative to
@@ -391,7 +391,7 @@ namespace Imaging.Framework
 				rect.Offset(current.Bounds.Location);
 				if (clip)
 				{
-					Rectangle clipRect = current.Container.GetOuterBounds(current.Bounds);
+					Rectangle clipRect = current.Container.GetInnerBounds(current.Bounds);
 					rect.Intersect(clipRect);
 				}
 			}
@@ -403,7 +403,7 @@ namespace Imaging.Framework
 		public Rectangle GetVisibleBounds()
 		{
 			Rectangle rect = new Rectangle(Point.Empty, BoundsRect.Size);
-			return this.Container.GetOuterBounds(rect);
+			return this.Container.GetInnerBounds(rect);
 		}
 
 		public int Width
@@ -614,7 +614,7 @@ namespace Imaging.Framework
 				// leak into sibling painting.
 				Region oldClip = g.Clip;
 				if (this.Container.Clipping)
-					g.IntersectClip(this.Container.GetOuterBounds(bounds));
+					g.IntersectClip(this.Container.GetInnerBounds(bounds));
 
 				for (int i = 0; i < this.Children.Count; ++i)
 				{
@@ -801,11 +801,11 @@ namespace Imaging.Framework
 		{
 		}
 
-		public virtual void OnActivated(EventArgs e)
+		public virtual void OnClick2(EventArgs e)
 		{
 		}
 
-		public virtual void OnDeactivated(EventArgs e)
+		public virtual void OnDoubleClick2(EventArgs e)
 		{
 		}
 

@@ -181,11 +181,11 @@ namespace Imaging.Framework
         protected void SetContentSize(Size size)
         {
             // The content size is placed at (0, 0) and passed through the container's
-            // GetInnerBounds before it is applied as the auto size.
+            // GetOuterBounds before it is applied as the auto size.
             if (IsAutoSized)
             {
                 Rectangle rect = new Rectangle(Point.Empty, size);
-                rect = Container.GetInnerBounds(rect);
+                rect = Container.GetOuterBounds(rect);
                 ApplyAutoSize(rect.Size);
             }
         }

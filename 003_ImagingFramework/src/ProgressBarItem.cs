@@ -108,9 +108,9 @@ namespace Imaging.Framework
 			if (Host != null)
 			{
 				Host.Paint(graphics, this, null, bounds);
-				// With a host style, the bar fills the host's outer bounds; otherwise it sits 2 px
+				// With a host style, the bar fills the host's inner bounds; otherwise it sits 2 px
 				// inside the frame.
-				bounds = Host.GetOuterBounds(bounds);
+				bounds = Host.GetInnerBounds(bounds);
 			}
 			else
 			{

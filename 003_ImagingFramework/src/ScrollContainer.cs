@@ -167,7 +167,7 @@ namespace Imaging.Framework
 					if (this.IsAutoSized)
 					{
 						Rectangle area = new Rectangle(Point.Empty, scrollBounds);
-						area = this.Container.GetInnerBounds(area);
+						area = this.Container.GetOuterBounds(area);
 						ApplyAutoSize(area.Size);
 					}
 				}

@@ -323,7 +323,7 @@ namespace Imaging.Framework
 				// orientation.
 				int size = horizontal ? SystemInformation.HorizontalScrollBarHeight : SystemInformation.VerticalScrollBarWidth;
 				Rectangle bounds = new Rectangle(0, 0, size, size);
-				bounds = this.Container.GetInnerBounds(bounds);
+				bounds = this.Container.GetOuterBounds(bounds);
 				if (horizontal)
 				{
 					this.ApplyAutoSize(100, bounds.Height);

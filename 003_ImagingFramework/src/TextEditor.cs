@@ -129,7 +129,7 @@ namespace Imaging.Framework
 					// sample. For example, maxLength 8 measures ten zeros. rc is still empty here,
 					// so the width passed is either -1 or 0.
 					rc.Size = style.MeasureContent(this, g, new string('0', (maxLength + 2)), (IsAutoWidth ? -1 : rc.Width));
-	                rc = style.GetInnerBounds(rc);
+	                rc = style.GetOuterBounds(rc);
 	                ApplyAutoSize(rc.Size);
 				}
 				// Arranged after the auto size is applied, so the layout uses the new size. The

@@ -1144,7 +1144,7 @@ namespace Imaging.Framework
 		/// <summary>
 		/// Applies padding, border and margin to a rectangle.
 		/// </summary>
-		public Rectangle GetInnerBounds(Rectangle r)
+		public Rectangle GetOuterBounds(Rectangle r)
 		{
 			if (!_rtl)
 			{
@@ -1172,7 +1172,7 @@ namespace Imaging.Framework
 		/// <summary>
 		/// Removes padding, border and margin from a rectangle.
 		/// </summary>
-		public Rectangle GetOuterBounds(Rectangle r)
+		public Rectangle GetInnerBounds(Rectangle r)
 		{
 			if (!_rtl)
 			{

@@ -47,9 +47,9 @@ namespace Imaging.Framework
                     // An auto width measures without a wrap limit (-1); otherwise the content
                     // wraps to the current visible width.
                     bounds.Size = style.MeasureContent(this, dc, this.GetValue(), IsAutoWidth ? -1 : bounds.Width);
-                    // The measured content is turned into inner bounds before being applied as the
+                    // The measured content is turned into outer bounds before being applied as the
                     // auto size.
-                    bounds = style.GetInnerBounds(bounds);
+                    bounds = style.GetOuterBounds(bounds);
                     ApplyAutoSize(bounds.Size);
                 }
 

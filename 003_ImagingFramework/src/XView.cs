@@ -1014,7 +1014,7 @@ namespace Imaging.Framework
         Element elementNext = GetNextElement(FocusedElement, forward, true, false, false);
         if (elementNext != null)
         {
-          elementNext.IsInsideView();
+          elementNext.Focus();
           return true;
         }
 
@@ -1030,7 +1030,7 @@ namespace Imaging.Framework
         elementNext = GetNextElement(FocusedElement, forward, true, false, true);
         if (elementNext != null)
         {
-          elementNext.IsInsideView();
+          elementNext.Focus();
           return true;
         }
       }
@@ -1250,7 +1250,7 @@ namespace Imaging.Framework
         // the mouse down.
         if (element == _elementCapture && element.IsShown)
         {
-          element.OnActivated(e);
+          element.OnClick2(e);
           if (IsDisposed) return;
 
           if (Element.IsArranged)
@@ -1272,7 +1272,7 @@ namespace Imaging.Framework
       Element element = GetElementAtMouse();
       if (element != null && element.IsShown)
       {
-        element.OnDeactivated(e);
+        element.OnDoubleClick2(e);
         if (IsDisposed) return;
 
         if (Element.IsArranged)

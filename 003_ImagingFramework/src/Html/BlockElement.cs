@@ -51,23 +51,23 @@ namespace Imaging.Framework.Html
 		{
 			tag.OnText("div");
 			this.tagName = tag.GetTagName();
-			if(tag.IsInlineTag)
+			if(tag.IsBlockTag)
 			{
 				this.ApplyAttributes(tag);
 				tag.ReadNextElement();
 			}
-			else if(tag.GetTagName() == string.Empty || tag.IsBlockTag)
+			else if(tag.GetTagName() == string.Empty || tag.IsInlineTag)
 				this.ApplyAttributes(tag,"p");
 			while(!tag.IsAtEnd())
 			{
 				tag.SkipWhitespace();
-				if(tag.IsVoidElement || tag.IsBlockTag)
+				if(tag.IsVoidElement || tag.IsInlineTag)
 				{
 					InlineElement inline = InlineElement.Create(tag.GetTagName(),this,null);
 					inline.ParseInline(tag);
 
 				}
-				else if( tag.IsInlineTag)
+				else if( tag.IsBlockTag)
 				{
 					// A refused child ends this block without consuming the tag, so the enclosing
 					// block sees the same tag again and can open it as a sibling.
@@ -78,7 +78,7 @@ namespace Imaging.Framework.Html
 					Children.Add(child);
 					child.ParseContent(tag);
 				}
-				else if( tag.IsInlineEndTag)
+				else if( tag.IsBlockEndTag)
 				{
 					// The compare starts at index 1 of the end tag's name, so the stored name is
 					// expected to carry one leading character before the tag text. The match
@@ -522,7 +522,7 @@ namespace Imaging.Framework.Html
 					this.ApplyAttributes(tag);
 					tag.ReadNextElement();
 				}
-				else if( tag.IsInlineTag || tag.IsBlockTag)
+				else if( tag.IsBlockTag || tag.IsInlineTag)
 				{
 					BlockElement block = BlockElement.Create(tag.GetTagName());
 					block.SetRightToLeft(tag.IsRightToLeft());

@@ -221,21 +221,21 @@ namespace Imaging.Framework.Html
             }
         }
 
-        public bool IsBlockTag
+        public bool IsInlineTag
         {
             get
             {
                 return ((IList)InlineElement.InlineTags).IndexOf(this.GetTagName()) >-1;
             }
         }
-        internal bool IsInlineTag
+        internal bool IsBlockTag
         {
             get
             {
                 return ((IList)BlockElement.BlockTags).IndexOf(this.GetTagName()) > -1;
             }
         }
-        internal bool IsBlockEndTag
+        internal bool IsInlineEndTag
         {
             get
             {
@@ -243,7 +243,7 @@ namespace Imaging.Framework.Html
             }
         }
 
-        public bool IsInlineEndTag
+        public bool IsBlockEndTag
         {
             get
             {

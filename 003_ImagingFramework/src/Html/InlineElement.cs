@@ -80,7 +80,7 @@ namespace Imaging.Framework.Html
 			tag.OnText("span");
 			tag.GetTagName();
 			int depth =  this.owner.Depth;
-			if(tag.IsBlockTag)
+			if(tag.IsInlineTag)
 			{
 				this.ResolveStyle(tag);
 				tag.ReadNextElement();
@@ -110,17 +110,17 @@ namespace Imaging.Framework.Html
 					tag.SkipWhitespace();
 					tag.ReadNextElement();
 				}
-				else if(tag.IsBlockTag)
+				else if(tag.IsInlineTag)
 				{
 					InlineElement inline = InlineElement.Create(tag.GetTagName(),this.owner,this.style);
 					inline.ParseInline(tag);
 				}
-				else if(tag.IsBlockEndTag)
+				else if(tag.IsInlineEndTag)
 				{
 					tag.ReadNextElement();
 					break;
 				}
-				else if(tag.IsInlineTag || tag.IsInlineEndTag)
+				else if(tag.IsBlockTag || tag.IsBlockEndTag)
 					break;	
 				else
 				{

@@ -186,9 +186,9 @@ namespace C1.Win.C1SplitContainer
         /// In the designer, clicking the header selects the panel; at run time it only reacts when
         /// the panel is enabled.
         /// </summary>
-        public override void OnActivated(EventArgs e)
+        public override void OnClick2(EventArgs e)
         {
-            base.OnActivated(e);
+            base.OnClick2(e);
             if (this.panel.InDesignMode)
             {
                 if (this.panel.Site != null)
@@ -206,9 +206,9 @@ namespace C1.Win.C1SplitContainer
             }
         }
 
-        public override void OnDeactivated(EventArgs e)
+        public override void OnDoubleClick2(EventArgs e)
         {
-            base.OnDeactivated(e);
+            base.OnDoubleClick2(e);
             if (this.panel.InDesignMode)
             {
                 return;
@@ -1168,7 +1168,7 @@ namespace C1.Win.C1SplitContainer
                 {
                     Rectangle needed = Rectangle.Empty;
                     needed.Size = style.MeasureContent(this, g, text, -1);
-                    needed = style.GetInnerBounds(needed);
+                    needed = style.GetOuterBounds(needed);
                     fits = true;
                     if ((needed.Width > this.Width) || (needed.Height > this.Height))
                     {
