@@ -171,7 +171,7 @@ namespace Imaging.Framework.Html
             if (url.StartsWith("file:///"))
             {
                 url = url.Substring(8);
-                url = Humanizer.GetFullPath(url);
+                url = Path.GetFullPath(url);
                 if (url.Length > 2 && url[1] == ':')
                 {
                     return url;
@@ -185,7 +185,7 @@ namespace Imaging.Framework.Html
             }
 
             url = url.Replace('/', '\\');
-            return Humanizer.GetFullPath(url);
+            return Path.GetFullPath(url);
         }
     }
 

@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Net;
 using System.Text;
 using System.Text.RegularExpressions;
 
@@ -161,7 +162,7 @@ namespace Imaging.Framework.Html
                     // replace tabs with spaces
                     text = ProcessTabs(text, 8);
                 }
-                text = Humanizer.Parse(text);
+                text = WebUtility.HtmlDecode(text);
             }
 
             return text;
@@ -180,7 +181,7 @@ namespace Imaging.Framework.Html
 
             if (text.IndexOf(TAB) > -1)
             {
-                text = Humanizer.Parse(text);
+                text = WebUtility.HtmlDecode(text);
                 StringBuilder sb = new StringBuilder();
                 int lineWidth = 0;
                 foreach (char c in text)
