@@ -25,13 +25,13 @@ namespace Imaging.Framework
             this.SetHost(style);
             this.SetText(text);
         }
-        public TextElement(TextStyle style) : this(style, (string)null)
+        public TextElement(TextStyle style) : this(style, null)
         {
         }
-        public TextElement(string text) : this((TextStyle)null, text)
+        public TextElement(string text) : this(null, text)
         {
         }
-        public TextElement() : this((TextStyle)null, (string)null)
+        public TextElement() : this(null, null)
         {
         }
 

@@ -77,10 +77,10 @@ namespace C1.Win.C1SplitContainer
             if ((style != null) && (style.Font != null))
             {
                 style.Font.Dispose();
-                style.Font = (Font) null;
+                style.Font = null;
                 if (style.SelectedStyle != null)
                 {
-                    style.SelectedStyle.Font = (Font) null;
+                    style.SelectedStyle.Font = null;
                 }
             }
             PanelTextAlign headerTextAlign = this.panel.HeaderTextAlign;
