@@ -205,20 +205,20 @@ namespace Imaging.Framework
             }
             Rectangle clientBounds = this.GetVisibleBounds();
             Point destination = clientBounds.Location;
-            int top = 0;
+            int descent = 0;
             int lineAscent = 0;
             Size size = new Size(clientBounds.Width, 0);
             System.Collections.Generic.List<int> lineBreaks = new System.Collections.Generic.List<int>();
             // lineBreaks holds the child index where each line starts. The first line starts at 0.
             lineBreaks.Add(0);
-            // flag means the previous block ended the line. flag2 means the current line has no
-            // blocks of nonzero width yet, so a block never wraps onto a fresh empty line.
-            bool flag = false;
-            bool flag2 = true;
+            // lineEnded means the previous block ended the line. lineEmpty means the current line
+            // has no blocks of nonzero width yet, so a block never wraps onto a fresh empty line.
+            bool lineEnded = false;
+            bool lineEmpty = true;
             if (!this.IsRightToLeft)
             {
                 destination.X += this.Container.MaxLength;
-                int num5 = clientBounds.X;
+                int rightmost = clientBounds.X;
                 int index = 0;
                 while (index < blocks.Count)
                 {
@@ -231,44 +231,44 @@ namespace Imaging.Framework
                             // current before it is placed.
                             block.OnPaint2(g);
                         }
-                        if (flag || (!flag2 && this.ExceedsRightEdge(block, destination.X, clientBounds.Right)))
+                        if (lineEnded || (!lineEmpty && this.ExceedsRightEdge(block, destination.X, clientBounds.Right)))
                         {
                             destination.X = clientBounds.Left;
-                            destination.Y += top + lineAscent;
+                            destination.Y += descent + lineAscent;
                             destination.Y += this.GetGapBetween(this.GetPreviousVisibleElement(index), block);
-                            flag2 = true;
-                            top = lineAscent = 0;
+                            lineEmpty = true;
+                            descent = lineAscent = 0;
                             lineBreaks.Add(index);
                         }
                         // Zero-width blocks take no position and do not count toward line height.
                         // They still end the line if EndsLine says so.
                         if (block.Width > 0)
                         {
-                            flag2 = false;
+                            lineEmpty = false;
                             block.SetLocation(destination);
                             destination.X += block.Width;
-                            num5 = System.Math.Max(num5, destination.X);
-                            int num6 = block.GetPreferredWidth();
-                            // GetPreferredWidth serves as the block's ascent here: top tracks the
+                            rightmost = System.Math.Max(rightmost, destination.X);
+                            int ascent = block.GetPreferredWidth();
+                            // GetPreferredWidth serves as the block's ascent here: descent tracks the
                             // deepest part below the baseline and lineAscent the tallest part
                             // above it, and the line height is their sum.
-                            top = System.Math.Max(top, block.Height - num6);
-                            lineAscent = System.Math.Max(lineAscent, num6);
+                            descent = System.Math.Max(descent, block.Height - ascent);
+                            lineAscent = System.Math.Max(lineAscent, ascent);
                         }
-                        flag = this.EndsLine(block);
+                        lineEnded = this.EndsLine(block);
                     }
                     index++;
                 }
                 // A line that was opened but got no visible block would be empty, so its start
                 // entry is dropped.
-                if (flag2)
+                if (lineEmpty)
                 {
                     lineBreaks.RemoveAt(lineBreaks.Count - 1);
                 }
                 if (this.Width == UnboundedWidth)
                 {
                     // With an unbounded width, the content shrinks to the widest line.
-                    size.Width = num5 - clientBounds.X;
+                    size.Width = rightmost - clientBounds.X;
                 }
             }
             else
@@ -276,64 +276,64 @@ namespace Imaging.Framework
                 // Right-to-left layout: placement starts at the right edge and each block is set
                 // at its left edge after stepping left by its width.
                 destination.X += clientBounds.Width - this.Container.MaxLength;
-                int num9 = clientBounds.Right;
+                int leftmost = clientBounds.Right;
                 Element lastRun = null;
-                int num10 = 0;
-                while (num10 < blocks.Count)
+                int index = 0;
+                while (index < blocks.Count)
                 {
-                    Element block3 = blocks.GetElement(num10);
-                    if (block3.IsEnabled)
+                    Element block = blocks.GetElement(index);
+                    if (block.IsEnabled)
                     {
-                        if (block3.IsArranged)
+                        if (block.IsArranged)
                         {
-                            block3.OnPaint2(g);
+                            block.OnPaint2(g);
                         }
-                        if (flag || (!flag2 && this.ExceedsLeftEdge(block3, destination.X, clientBounds.X)))
+                        if (lineEnded || (!lineEmpty && this.ExceedsLeftEdge(block, destination.X, clientBounds.X)))
                         {
                             destination.X = clientBounds.Right;
-                            destination.Y += top + lineAscent;
-                            destination.Y += this.GetGapBetween(this.GetPreviousVisibleElement(num10), block3);
-                            flag2 = true;
-                            top = lineAscent = 0;
-                            lineBreaks.Add(num10);
+                            destination.Y += descent + lineAscent;
+                            destination.Y += this.GetGapBetween(this.GetPreviousVisibleElement(index), block);
+                            lineEmpty = true;
+                            descent = lineAscent = 0;
+                            lineBreaks.Add(index);
                         }
-                        if (block3.Width > 0)
+                        if (block.Width > 0)
                         {
-                            flag2 = false;
-                            destination.X -= block3.Width;
-                            block3.SetLocation(destination);
-                            num9 = System.Math.Min(num9, destination.X);
-                            if (block3 is TextRun)
+                            lineEmpty = false;
+                            destination.X -= block.Width;
+                            block.SetLocation(destination);
+                            leftmost = System.Math.Min(leftmost, destination.X);
+                            if (block is TextRun)
                             {
-                                lastRun = block3;
+                                lastRun = block;
                             }
-                            int num11 = block3.GetPreferredWidth();
-                            top = System.Math.Max(top, block3.Height - num11);
-                            lineAscent = System.Math.Max(lineAscent, num11);
+                            int ascent = block.GetPreferredWidth();
+                            descent = System.Math.Max(descent, block.Height - ascent);
+                            lineAscent = System.Math.Max(lineAscent, ascent);
                         }
-                        flag = this.EndsLine(block3);
+                        lineEnded = this.EndsLine(block);
                     }
-                    num10++;
+                    index++;
                 }
-                if (flag2)
+                if (lineEmpty)
                 {
                     lineBreaks.RemoveAt(lineBreaks.Count - 1);
                 }
                 if (this.Width == UnboundedWidth)
                 {
-                    // With an unbounded width, num12 is how far the leftmost block sits from the
+                    // With an unbounded width, shift is how far the leftmost block sits from the
                     // left edge. Every block shifts left by it and the width shrinks by the same
                     // amount. For example, if the leftmost block is at X=40 and clientBounds.X is
                     // 10, everything moves 30 left.
-                    int num12 = (size.Width - clientBounds.Right) + num9;
-                    size.Width -= num12;
-                    foreach (Element block4 in blocks)
+                    int shift = (size.Width - clientBounds.Right) + leftmost;
+                    size.Width -= shift;
+                    foreach (Element block in blocks)
                     {
-                        if (block4.IsEnabled)
+                        if (block.IsEnabled)
                         {
-                            destination = block4.Location;
-                            destination.X -= num12;
-                            block4.SetLocation(destination);
+                            destination = block.Location;
+                            destination.X -= shift;
+                            block.SetLocation(destination);
                         }
                     }
                 }
@@ -343,49 +343,49 @@ namespace Imaging.Framework
                 if (lastRun != null)
                 {
                     System.Text.StringBuilder builder = new System.Text.StringBuilder();
-                    int num13 = 0;
-                    int num14 = 0;
-                    while (num13 < lineBreaks.Count)
+                    int line = 0;
+                    int position = 0;
+                    while (line < lineBreaks.Count)
                     {
-                        num13++;
-                        int num15 = (num13 < lineBreaks.Count) ? lineBreaks[num13] : blocks.Count;
+                        line++;
+                        int lineEnd = (line < lineBreaks.Count) ? lineBreaks[line] : blocks.Count;
                         // Non-text blocks at the start of the line are skipped. Only text runs
                         // open a merge group.
-                        while ((num14 < num15) && !(blocks.GetElement(num14) is TextRun))
+                        while ((position < lineEnd) && !(blocks.GetElement(position) is TextRun))
                         {
-                            num14++;
+                            position++;
                         }
-                        while (num14 < num15)
+                        while (position < lineEnd)
                         {
-                            int num16 = num14;
-                            Element block5 = blocks.GetElement(num14);
-                            TextStyle style = block5.Host;
-                            bool isRtl = block5.IsHitTestable;
-                            int num17 = 1;
-                            num14++;
-                            while (num14 < num15)
+                            int groupStart = position;
+                            Element run = blocks.GetElement(position);
+                            TextStyle style = run.Host;
+                            bool isRtl = run.IsHitTestable;
+                            int runCount = 1;
+                            position++;
+                            while (position < lineEnd)
                             {
-                                block5 = blocks.GetElement(num14);
-                                if (block5 is TextRun)
+                                run = blocks.GetElement(position);
+                                if (run is TextRun)
                                 {
-                                    if (!object.ReferenceEquals(style, block5.Host) || (isRtl != block5.IsHitTestable))
+                                    if (!object.ReferenceEquals(style, run.Host) || (isRtl != run.IsHitTestable))
                                     {
                                         break;
                                     }
-                                    num17++;
+                                    runCount++;
                                 }
-                                else if (block5.IsEnabled || (block5 is Html.ElementInfo))
+                                else if (run.IsEnabled || (run is Html.ElementInfo))
                                 {
                                     break;
                                 }
-                                num14++;
+                                position++;
                             }
-                            Rectangle empty = Rectangle.Empty;
+                            Rectangle mergedBounds = Rectangle.Empty;
                             builder.Length = 0;
                             // A single run is left as it is and needs no merging.
-                            if (num17 > 1)
+                            if (runCount > 1)
                             {
-                                for (int k = num16; k < num14; k++)
+                                for (int k = groupStart; k < position; k++)
                                 {
                                     TextRun span = blocks.GetElement(k) as TextRun;
                                     if (span != null)
@@ -393,13 +393,13 @@ namespace Imaging.Framework
                                         builder.Append(span.GetText());
                                         if (span.Width > 0)
                                         {
-                                            if (empty.Width > 0)
+                                            if (mergedBounds.Width > 0)
                                             {
-                                                empty = Rectangle.Union(empty, span.Bounds);
+                                                mergedBounds = Rectangle.Union(mergedBounds, span.Bounds);
                                             }
                                             else
                                             {
-                                                empty = span.Bounds;
+                                                mergedBounds = span.Bounds;
                                             }
                                         }
                                         span.SetFlag(ElementFlags.Enabled, false);
@@ -413,22 +413,22 @@ namespace Imaging.Framework
                                 // The merged run goes right after its group. Its bounds are set
                                 // after its own OnPaint2, so its layout does not override the
                                 // union of the original runs.
-                                blocks.Insert(num14, item);
+                                blocks.Insert(position, item);
                                 item.OnPaint2(g);
-                                item.SetBounds(empty);
+                                item.SetBounds(mergedBounds);
                                 // The insert moves later indices by one, so this line's end and
                                 // every later line start are bumped to stay in step with the
                                 // children.
-                                num15++;
-                                for (int m = num13; m < lineBreaks.Count; m++)
+                                lineEnd++;
+                                for (int m = line; m < lineBreaks.Count; m++)
                                 {
                                     lineBreaks[m]++;
                                 }
-                                num14++;
+                                position++;
                             }
-                            while ((num14 < num15) && !(blocks.GetElement(num14) is TextRun))
+                            while ((position < lineEnd) && !(blocks.GetElement(position) is TextRun))
                             {
-                                num14++;
+                                position++;
                             }
                         }
                     }
@@ -436,7 +436,7 @@ namespace Imaging.Framework
             }
             // Total height is the last line's Y plus its descent and ascent, measured from the
             // client top.
-            size.Height = ((destination.Y + top) + lineAscent) - clientBounds.Y;
+            size.Height = ((destination.Y + descent) + lineAscent) - clientBounds.Y;
             base.SetContentSize(size);
             if (lineBreaks.Count > 0)
             {
@@ -447,15 +447,15 @@ namespace Imaging.Framework
 
         private Element GetPreviousVisibleElement(int index)
         {
-            int num = index - 1;
+            int previous = index - 1;
             ElementCollection blocks = this.Children;
-            while ((num >= 0) && (!blocks.GetElement(num).IsEnabled || (blocks.GetElement(num).Width == 0)))
+            while ((previous >= 0) && (!blocks.GetElement(previous).IsEnabled || (blocks.GetElement(previous).Width == 0)))
             {
-                num--;
+                previous--;
             }
-            if (num >= 0)
+            if (previous >= 0)
             {
-                return blocks.GetElement(num);
+                return blocks.GetElement(previous);
             }
             return null;
         }
@@ -473,23 +473,23 @@ namespace Imaging.Framework
                 // closing lines are not stretched.
                 if ((textAlign != SpacingMode.Distribute) || !this.IsRightToLeft)
                 {
-                    int num7 = (textAlign == SpacingMode.Distribute) ? (lineBreaks.Count - 1) : lineBreaks.Count;
-                    for (int i = 0; i < num7; i++)
+                    int lineCount = (textAlign == SpacingMode.Distribute) ? (lineBreaks.Count - 1) : lineBreaks.Count;
+                    for (int i = 0; i < lineCount; i++)
                     {
                         int start = lineBreaks[i];
-                        int num3 = ((i + 1) < lineBreaks.Count) ? lineBreaks[i + 1] : this.Children.Count;
-                        if ((textAlign != SpacingMode.Distribute) || ((this.Children.GetElement(num3 - 1).GetLayoutKind() & LayoutKind.Vertical) == 0))
+                        int end = ((i + 1) < lineBreaks.Count) ? lineBreaks[i + 1] : this.Children.Count;
+                        if ((textAlign != SpacingMode.Distribute) || ((this.Children.GetElement(end - 1).GetLayoutKind() & LayoutKind.Vertical) == 0))
                         {
-                            this.DistributeHorizontal(clientBounds, textAlign, start, num3 - start);
+                            this.DistributeHorizontal(clientBounds, textAlign, start, end - start);
                         }
                     }
                 }
             }
             for (int j = 0; j < lineBreaks.Count; j++)
             {
-                int col = lineBreaks[j];
-                int row = (j + 1) < lineBreaks.Count ? lineBreaks[j + 1] : this.Children.Count;
-                this.BaselineAlignLine(col, row - col);
+                int start = lineBreaks[j];
+                int end = (j + 1) < lineBreaks.Count ? lineBreaks[j + 1] : this.Children.Count;
+                this.BaselineAlignLine(start, end - start);
             }
             if ((verticalAlign != SpacingMode.None) && (verticalAlign != SpacingMode.Leading))
             {
@@ -498,36 +498,36 @@ namespace Imaging.Framework
         }
 
         /// <summary>
-        /// col is the first child index and row the count, despite the names. Each block moves down
+        /// start is the first child index and count the number of children. Each block moves down
         /// so that all blocks on the line share the largest above-baseline extent.
         /// </summary>
-        private void BaselineAlignLine(int col, int row)
+        private void BaselineAlignLine(int start, int count)
         {
-            int num = 0;
-            for (int i = col; i < (col + row); i++)
+            int largest = 0;
+            for (int i = start; i < (start + count); i++)
             {
                 Element block = this.Children.GetElement(i);
-                num = System.Math.Max(num, block.Height - block.GetPreferredWidth());
+                largest = System.Math.Max(largest, block.Height - block.GetPreferredWidth());
             }
-            for (int j = col; j < (col + row); j++)
+            for (int j = start; j < (start + count); j++)
             {
-                Element block2 = this.Children.GetElement(j);
-                int num4 = block2.Height - block2.GetPreferredWidth();
-                block2.Offset(0, num - num4);
+                Element block = this.Children.GetElement(j);
+                int extent = block.Height - block.GetPreferredWidth();
+                block.Offset(0, largest - extent);
             }
         }
 
         private void AlignVertical(Rectangle r, SpacingMode vertAlign, System.Collections.Generic.List<int> lineBreaks)
         {
-            int num = 0;
+            int bottom = 0;
             // Only the last line's bottom is measured, since it is the lowest line.
             for (int i = lineBreaks[lineBreaks.Count - 1]; i < this.Children.Count; i++)
             {
-                num = System.Math.Max(num, this.Children.GetElement(i).Bounds.Bottom);
+                bottom = System.Math.Max(bottom, this.Children.GetElement(i).Bounds.Bottom);
             }
             // Vertical alignment happens only when there is spare room. Overflowing content stays
             // top-aligned.
-            int dy = r.Bottom - num;
+            int dy = r.Bottom - bottom;
             if (dy > 0)
             {
                 SpacingMode align = vertAlign;
@@ -546,8 +546,8 @@ namespace Imaging.Framework
                             for (int j = 0; j < lineBreaks.Count; j++)
                             {
                                 int k = lineBreaks[j];
-                                int num4 = ((j + 1) >= lineBreaks.Count) ? this.Children.Count : lineBreaks[j + 1];
-                                for (int m = k; m < num4; m++)
+                                int end = ((j + 1) >= lineBreaks.Count) ? this.Children.Count : lineBreaks[j + 1];
+                                for (int m = k; m < end; m++)
                                 {
                                     Element block = this.Children.GetElement(m);
                                     // Line j moves by dy*j/(n-1), so the first line stays put and
