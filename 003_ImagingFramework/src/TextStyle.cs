@@ -2376,14 +2376,14 @@ namespace Imaging.Framework
 
 		static Image _Disabled(Image img)
 		{
-			Bitmap foo = new Bitmap(img);
+			Bitmap disabled = new Bitmap(img);
 
-			using (Graphics g = Graphics.FromImage(foo))
+			using (Graphics g = Graphics.FromImage(disabled))
 			{
 				ControlPaint.DrawImageDisabled(g, img, 0, 0, Color.Transparent);
 			}
 
-			return foo;
+			return disabled;
 		}
 	}
 }
