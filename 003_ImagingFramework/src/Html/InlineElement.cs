@@ -227,9 +227,8 @@ namespace Imaging.Framework.Html
 			if(this.IsArranged)
 			{
 				int width =10;
-				// A parent width of 1000000 is treated as unbounded, and the rule then falls back
-				// to a width of 10.
-				if(this.Parent != null && this.Parent.Width != 1000000)
+				// With an unbounded parent width the rule falls back to a width of 10.
+				if(this.Parent != null && this.Parent.Width != WrappingLayout.UnboundedWidth)
 				{
 					if(this.Parent.GetVisibleBounds().Width > 0)
 						width = this.Parent.GetVisibleBounds().Width;
