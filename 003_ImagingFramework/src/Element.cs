@@ -83,8 +83,8 @@ namespace Imaging.Framework
 		{
 			get
 			{
-				// Without a host, the fallback style depends on layout state: DefaultStyle while a
-				// layout is pending, RootStyle otherwise.
+				// Without a host, the fallback style depends on direction: DefaultStyle right to
+				// left, RootStyle otherwise.
 				TextStyle style = this.ResolveHost();
 				if (style == null)
 				{

@@ -114,7 +114,7 @@ namespace Imaging.Framework
 			// This stays true until a child with positive extent advances pt. Only then has a
 			// trailing spacing been added that must be taken back.
 			bOverflowBack = true;
-			// While layout is pending, children fill from the right edge. In a vertical stack each
+			// Right to left, children fill from the right edge. In a vertical stack each
 			// child is right-aligned and rows still grow downward.
 			if (!this.IsRightToLeft)
 			{
