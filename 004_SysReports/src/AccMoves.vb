@@ -76,6 +76,10 @@ Public Class AccMoves
             myConnection.Close()
         Catch ex As Exception
             SayErr(ex.Message)
+        Finally
+            If myReader IsNot Nothing Then myReader.Close()
+            myCommand.Dispose()
+            myConnection.Close()
         End Try
 
     End Sub
