@@ -73,6 +73,7 @@ Module GeneralLib
             End If
             xDoc.Save(xDocFile)
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -100,11 +101,9 @@ Module GeneralLib
             doc.ReadToFollowing(Group)
             If doc.EOF = True Then Return DefaultValue
 
-            doc.ReadToFollowing(Key1)
-            If doc.EOF = True Then Return DefaultValue
+            If Not doc.ReadToDescendant(Key1) Then Return DefaultValue
             If Key2 <> "" Then
-                doc.ReadToFollowing(Key2)
-                If doc.EOF = True Then Return DefaultValue
+                If Not doc.ReadToDescendant(Key2) Then Return DefaultValue
             End If
             Return doc.ReadString
         End Using
@@ -222,7 +221,7 @@ Module GeneralLib
             cs.FlushFinalBlock()
             Return Convert.ToBase64String(ms.ToArray())
         Catch e As System.Exception
-            Return e.Message
+            Throw
         End Try
     End Function
 
@@ -241,7 +240,7 @@ Module GeneralLib
             cs.FlushFinalBlock()
             Return System.Text.Encoding.UTF8.GetString(ms.ToArray())
         Catch e As System.Exception
-            Return e.Message
+            Return String.Empty
         End Try
     End Function
 
@@ -316,6 +315,7 @@ Module GeneralLib
         Dim targetFile As String = sd.FileName
         If targetFile = "" Then Exit Sub
         fg.SaveExcel(targetFile, "sheet1", FileFlags.IncludeFixedCells Or FileFlags.ExcludeEmptyRows Or FileFlags.VisibleOnly)
+        If Information.Err.Number <> 0 Then MsgBox(Information.Err.Description)
 
     End Sub
 
