@@ -34,7 +34,7 @@ Public Class GeneralVoucher
         LoadGridDims(fgMain, Me.Name, "")
         LoadSplitDims(spltMain, Me.Name, "")
         LoadIgDims(igFilter, Me.Name, "")
-        If MyID > 0 Then
+        If MyID >= 0 Then
             LoadVoucher()
         End If
         ' Cleared only after the saved voucher is loaded, so the counts below include its lines.
@@ -63,7 +63,7 @@ Public Class GeneralVoucher
 
         Dim Conn As New SqlClient.SqlConnection
         Dim cmd As New SqlClient.SqlCommand
-        Dim MyReader As SqlClient.SqlDataReader
+        Dim MyReader As SqlClient.SqlDataReader = Nothing
         Dim OldInfoID As Integer = 0
         Dim BatchNo As Short
 
@@ -86,6 +86,7 @@ Public Class GeneralVoucher
         igFilter.SetRowValue("desc", BatchHead(4), True)
         ' fill header as data not loaded yet
         fgMain.Rows.Count = 1
+        fgMain.BeginUpdate()
         Try
             Conn.ConnectionString = SysDbConnection
             Conn.Open()
@@ -100,7 +101,6 @@ Public Class GeneralVoucher
                                 String.Format("Where AccMoveInfo.BatchID={0} ", MyID)
 
             MyReader = cmd.ExecuteReader
-            fgMain.BeginUpdate()
             Do While MyReader.Read
                 ' Ser numbers the entries in reader order and starts a new number only when
                 ' MoveInfoID differs from the row before, e.g. MoveInfoID 7, 7, 9 gives Ser 1, 1,
@@ -135,6 +135,11 @@ Public Class GeneralVoucher
             ShowCounts()
         Catch ex As Exception
             SayErr(ex.Message)
+            fgMain.EndUpdate()
+        Finally
+            If MyReader IsNot Nothing Then MyReader.Close()
+            cmd.Dispose()
+            Conn.Close()
         End Try
 
     End Sub
