@@ -324,7 +324,7 @@ Public Class InputGrid
         For RowIndex = 0 To fg.Rows.Count - 1
             If fg(RowIndex, "key") = RowKey Then
                 Dim CurrType As String = fg(RowIndex, "type")
-                Select Case CurrType
+                Select Case GeneralLib.StrPart(CurrType, 1, ";")
                     ' Date rows accept anything IsDate parses and store it as dd/MM/yyyy. Text
                     ' that is not a date clears the row.
                     Case "d"
@@ -743,7 +743,7 @@ Public Class InputGrid
                         ' remainder of 7 adds one step, giving 615 minutes, which is 10:15. An
                         ' exact multiple such as 10:30 is kept as it is.
                         Dim tMinutes As Integer = Int((Hour * 60 + Minutes) / Val(fMinuteRound)) * Val(fMinuteRound) + IIf(Int((Hour * 60 + Minutes) Mod Val(fMinuteRound)) > 0, Val(fMinuteRound), 0)
-                        Hour = Int(tMinutes / 60)
+                        Hour = Int(tMinutes / 60) Mod 24
                         Minutes = tMinutes Mod 60
                     End If
                     ' Seconds stay as typed; only hours and minutes are rounded.
@@ -1109,6 +1109,10 @@ Public Class InputGrid
                         ' A failed query is reported, and the style is still created with whatever
                         ' entries were read before the error.
                         SysMain.SayErr(ex.Message)
+                    Finally
+                        cmd.Dispose()
+                        cn.Close()
+                        cn.Dispose()
                     End Try
 
                 Else
@@ -1169,10 +1173,12 @@ Public Class InputGrid
         For RowIndex = 0 To fg.Rows.Count - 1
             If RowKey = fg(RowIndex, "key") Then
                 currFilter = SysMain.SafeS(fg(RowIndex, "filter"))
-                ' An empty filter takes the request as it is.
+                ' An empty filter takes a non-zero request as it is.
                 If currFilter = "" Then
-                    fg(RowIndex, "filter") = ReqFilter
-                    RefreshRow(fg(RowIndex, "type"))
+                    If Val(GeneralLib.StrPart(ReqFilter, 2, "=")) <> 0 Then
+                        fg(RowIndex, "filter") = ReqFilter
+                        RefreshRow(fg(RowIndex, "type"))
+                    End If
                 Else
                     filterArray = currFilter.Split("‚").ToList
                     For I = 0 To filterArray.Count - 1
@@ -1220,7 +1226,7 @@ Public Class InputGrid
         If FilterStr = "" Then
             For RowIndex = 0 To fg.Rows.Count - 1
                 If RowValueType = fg(RowIndex, "type") Then
-                    FilterStr = fg(RowIndex, "filter").ToString.Replace("‚", " And ")
+                    FilterStr = SysMain.SafeS(fg(RowIndex, "filter")).Replace("‚", " And ")
                 End If
             Next
         End If
@@ -1246,6 +1252,10 @@ Public Class InputGrid
                         cn.Close()
                     Catch ex As Exception
                         SysMain.SayErr(ex.Message)
+                    Finally
+                        cmd.Dispose()
+                        cn.Close()
+                        cn.Dispose()
                     End Try
                 Else
                     Dim ValuesList() = CurrItem.ListInfo.Split("‚")
@@ -1275,7 +1285,7 @@ Public Class InputGrid
             Case Keys.F10
                 FireHelp()
             Case Keys.Delete
-                ResetRowValue(fg(fg.Row, "key"))
+                If fg.Row >= 0 Then ResetRowValue(fg(fg.Row, "key"))
             Case Keys.F5
                 If fg.Row >= 0 AndAlso GeneralLib.StrPart(fg(fg.Row, "type"), 1, ";") = "d" Then
                     ' ApplyUpdate is False, so dates set by shortcut do not run linked or filtered
@@ -1377,7 +1387,7 @@ Public Class InputGrid
                 fieldKey = GeneralLib.StrPart(affectedList(I), 1, "-")
                 fieldValue = GetRowValue(fieldKey)
 
-                Select Case RowValueType(fieldKey)
+                Select Case GeneralLib.StrPart(SysMain.SafeS(RowValueType(fieldKey)), 1, ";")
                     Case "s"
                         If Not String.IsNullOrEmpty(fieldValue) Then
                             rtValue = rtValue + String.Format(" And {0}='{1}' ", fieldName, fieldValue.Replace("'", "''"))
@@ -1404,7 +1414,7 @@ Public Class InputGrid
             If e.NewRange.r1 >= 0 AndAlso GeneralLib.StrPart(fg(e.NewRange.r1, "type"), 1, ";") = "d" Then
                 fg.SetCellImage(e.NewRange.r1, fg.Cols("input").Index, My.Resources.CellHelpImage_Date)
             End If
-            If e.OldRange.r1 >= 0 AndAlso GeneralLib.StrPart(fg(e.OldRange.r1, "type"), 1, ";") = "d" Then
+            If e.OldRange.r1 >= 0 AndAlso e.OldRange.r1 <> e.NewRange.r1 AndAlso GeneralLib.StrPart(fg(e.OldRange.r1, "type"), 1, ";") = "d" Then
                 fg.SetCellImage(e.OldRange.r1, fg.Cols("input").Index, Nothing)
             End If
         End If
