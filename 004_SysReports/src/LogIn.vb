@@ -54,6 +54,7 @@ Public Class LogIn
 
     Private Sub LogIn_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Text = Trans("تسجيل الدخول")
+        Me.KeyPreview = True
         SetFormlanguage(Me)
         Dim Doc As XmlDocument = New XmlDocument
         Dim Node As XmlNode
