@@ -231,6 +231,7 @@ Partial Public Class ReportFilter
         Dim sqlCmd As New SqlClient.SqlCommand
         sqlConx.ConnectionString = SysDbConnection
         sqlConx.Open()
+        Try
         sqlCmd.Connection = sqlConx
         Dim MyDataAdapter As SqlDataAdapter = New SqlDataAdapter
         Dim MyDs As DataSet = New DataSet
@@ -250,7 +251,7 @@ Partial Public Class ReportFilter
         DBDsFilters = MyDs.Copy
 
         For Each aRow As DataRow In DBDsFilters.Tables(0).Rows
-            Dim myQty As Double = aRow("Q")
+            Dim myQty As Double = SafeN(aRow("Q"))
             Dim MainUnits As Integer = SafeN(aRow("MainUnitPack"))
             Dim SubUnits As Integer = SafeN(aRow("SubUnitPack"))
             ' Q1 is whole main units. Q is rounded to 8 places before Int so that a summed value
@@ -461,7 +462,7 @@ Partial Public Class ReportFilter
                 ' and number fields through SafeS and SafeN.
                 For Each MyRow As DataRow In DBDsFilters.Tables(0).Rows
                     Dim RowDet As String() = New String() {
-                            MyRow("Q"),                                         ' 00 Qty
+                            SafeN(MyRow("Q")),                                  ' 00 Qty
                             MyRow("Q1"),                                        ' 01 Qty
                             MyRow("Q2"),                                        ' 02 Qty
                             MyRow("Q3"),                                        ' 03 Qty
@@ -647,7 +648,9 @@ Partial Public Class ReportFilter
         ' Close.
         DBDsFilters.Dispose()
         MyDataAdapter.Dispose()
-        sqlConx.Close()
+        Finally
+            sqlConx.Close()
+        End Try
     End Sub
 
 #End Region
