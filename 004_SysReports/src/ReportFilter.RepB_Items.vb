@@ -150,6 +150,7 @@ Partial Public Class ReportFilter
         MySqlConnection.ConnectionString = SysDbConnection
         ' The connection is opened before Fill, so the adapter leaves it open afterwards. It stays
         ' open until one of the Close calls further down.
+        Try
         MySqlConnection.Open()
         TSqlCommand.Connection = MySqlConnection
 
@@ -234,7 +235,7 @@ Partial Public Class ReportFilter
                                               SafeS(SelectRs("TreeCode4")), SafeS(SelectRs("TreeCode5")),
                                               SafeS(SelectRs("TreeName1")), SafeS(SelectRs("TreeName2")), SafeS(SelectRs("TreeName3")),
                                               SafeS(SelectRs("TreeName4")), SafeS(SelectRs("TreeName5")),
-                                             SafeS(SelectRs("ItemName")), SafeS(SelectRs("ItemSign")), SelectRs("ItemClassID"), SafeS(SelectRs("BarCode")),
+                                             SafeS(SelectRs("ItemName")), SafeS(SelectRs("ItemSign")), SafeN(SelectRs("ItemClassID")), SafeS(SelectRs("BarCode")),
                                              SafeS(SelectRs("MainUnit")), SafeS(SelectRs("SubUnit")),
                                              SafeS(SelectRs("SmallUnit")), SafeN(SelectRs("MainUnitPack")), SafeN(SelectRs("SubUnitPack")),
                                              SafeS(SelectRs("PhotoPath")), SafeN(SelectRs("SaleTaxPer")), SafeN(SelectRs("SellPrice1")),
@@ -312,7 +313,9 @@ Partial Public Class ReportFilter
 
         ' This also covers the report path and the Catch path. Closing a connection that is
         ' already closed does nothing.
+        Finally
         MySqlConnection.Close()
+        End Try
 
     End Sub
 
