@@ -102,6 +102,7 @@ Partial Public Class ReportFilter
 
         Cn.ConnectionString = SysDbConnection
         Cn.Open()
+        Try
         Cmd.Connection = Cn
 
         DA = New SqlDataAdapter
@@ -211,11 +212,13 @@ Partial Public Class ReportFilter
 
         End If
 
+        Finally
         ' This runs for both display paths. Closing a SqlConnection that is already closed does
         ' not throw.
         Ds2.Dispose()
         DA.Dispose()
         Cn.Close()
+        End Try
 
     End Sub
 
