@@ -83,6 +83,7 @@ Partial Public Class ReportFilter
         Dim cn As New SqlConnection
         Dim cmd As New SqlCommand
         cn.ConnectionString = SysMain.SysDbConnection
+        Try
         cn.Open()
         cmd.Connection = cn
         Dim da As New SqlDataAdapter
@@ -131,7 +132,9 @@ Partial Public Class ReportFilter
         ' Closing again here covers the "Rep" branch, which does not close the connection itself.
         ds.Dispose()
         da.Dispose()
+        Finally
         cn.Close()
+        End Try
     End Sub
 
 #End Region
