@@ -369,7 +369,7 @@ Partial Public Class ReportFilter
             Case "b_vendors"
                 ' This branch only adds rows. Tabs, ReportCat, layouts, side column widths and the
                 ' title are not set here.
-                Call igMainFilter.AddRow("vendor id", "vendor", "n", Trans("المورد"), Trans("الكود"), "", "New", "@vendor name", "", "cust id")
+                Call igMainFilter.AddRow("vendor id", "vendor", "n", Trans("المورد"), Trans("الكود"), "", "New", "@vendor name", "", "vend id")
                 Call igMainFilter.AddRow("vendor name", "vendor", "vendor", Trans("المورد"), Trans("الاسم"), "", "New", "@vendor id", "", "")
 
                 For i = 1 To 20
