@@ -80,7 +80,7 @@ Partial Public Class ReportFilter
                 Q_fieldsList.Add(New MySysReportField("UserName", "اسم المستخدم"))
                 ' Only date-time fields pass the fifth argument. Plain date fields typed "d" get
                 ' the format the field applies when none is given.
-                Q_fieldsList.Add(New MySysReportField("LastDatetime", "تاريخ اخر تسجيل", , "d", "yyyy/MM/dd  HH: nn"))
+                Q_fieldsList.Add(New MySysReportField("LastDatetime", "تاريخ اخر تسجيل", , "d", "yyyy/MM/dd  HH:mm"))
             ' Several names repeat from AccMove (AccID, Debit, Credit, CurRate) but take captions
             ' from this list. CurRate here is captioned as an average rate, not a single rate.
             Case "AccTotals"
