@@ -178,6 +178,7 @@ Partial Public Class ReportFilter
             Dim SysDbConnection = New SqlConnection
             SysDbConnection.ConnectionString = SysMain.SysDbConnection
             SysDbConnection.Open()
+            Try
 
             ' A SqlParameter can belong to only one command's collection. The list is attached
             ' once, in whichever branch runs.
@@ -197,7 +198,9 @@ Partial Public Class ReportFilter
             ReportShow.Show()
             MyDS.Dispose()
             MyAdapt.Dispose()
-            SysDbConnection.Close()
+            Finally
+                SysDbConnection.Close()
+            End Try
 
         Else
             Dim SysDbConnection = New SqlConnection
@@ -230,6 +233,10 @@ Partial Public Class ReportFilter
                 SysDbConnection.Close()
             Catch ex As Exception
                 SayErr(ex.Message)
+            Finally
+                If MorderDataReader IsNot Nothing Then MorderDataReader.Close()
+                SysDbCommand.Dispose()
+                SysDbConnection.Close()
             End Try
 
             ' If the query failed, the error is shown and the grid still opens with only the
