@@ -170,7 +170,11 @@ Partial Public Class ReportFilter
         damt = New SqlClient.SqlDataAdapter(SqlStr, cn)
         damt.SelectCommand.Parameters.AddWithValue("@InvDoc", InvDoc)
         damt.SelectCommand.Parameters.AddWithValue("@InvEzn", InvEzn)
-        damt.Fill(ds)
+        Try
+            damt.Fill(ds)
+        Finally
+            cn.Close()
+        End Try
         dss = ds.Copy()
         QExTime = (Now.TimeOfDay - StDate).TotalMilliseconds()
         InvArr = New List(Of InvInfo)
