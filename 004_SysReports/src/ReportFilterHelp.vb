@@ -66,7 +66,7 @@ Public Class ReportFilterHelp
     Private Sub LoadHelpData()
         Dim cn As New SqlClient.SqlConnection
         Dim cmd As New SqlClient.SqlCommand
-        Dim dr As SqlClient.SqlDataReader
+        Dim dr As SqlClient.SqlDataReader = Nothing
         Dim colInfos As New List(Of ColInfo)
         Dim fldSplit As List(Of String)
         Dim r As Integer
@@ -133,7 +133,6 @@ Public Class ReportFilterHelp
             cmd.Dispose()
             cn.Close()
 
-            fgMain.EndUpdate()
             fgMain.Select()
             fgMain.Select()
             ' Falls back to column 0 when MyDefaultCol matches no Field. The current column is
@@ -142,6 +141,11 @@ Public Class ReportFilterHelp
             txtSearch.Select()
         Catch ex As Exception
             SayErr(ex.Message)
+        Finally
+            fgMain.EndUpdate()
+            If dr IsNot Nothing Then dr.Close()
+            cmd.Dispose()
+            cn.Close()
         End Try
     End Sub
 
@@ -167,8 +171,8 @@ Public Class ReportFilterHelp
 
     Private Sub fgMain_AfterRowColChange(ByVal sender As Object, ByVal e As C1.Win.C1FlexGrid.RangeEventArgs) Handles fgMain.AfterRowColChange
         ' Marks the header of the current column, which is the column the search box uses.
-        fgMain.SetCellStyle(0, e.NewRange.c1, fgMain.Styles.Highlight)
         fgMain.SetCellStyle(0, e.OldRange.c1, fgMain.Styles.Normal)
+        fgMain.SetCellStyle(0, e.NewRange.c1, fgMain.Styles.Highlight)
     End Sub
 
     Private Sub txtSearch_TextChanged(sender As Object, e As EventArgs) Handles txtSearch.TextChanged
