@@ -98,6 +98,10 @@ Public Class ReportPrev
         Catch ex As Exception
             ' On failure the grid keeps whatever rows were loaded before the error.
             SysMain.SayErr(ex.Message)
+        Finally
+            Cmd.Dispose()
+            Conn.Close()
+            Conn.Dispose()
         End Try
 
     End Sub
