@@ -20,10 +20,10 @@ Public Class ReportShow
         Me.Text = TranslationLib.Trans("", Nothing)
 
         '        Set Report Header
-        MyRepDoc.DataDefinition.FormulaFields("RepHead1").Text = "'" & MySysOptions.SysReports.ReportHeader1 & "'"
+        MyRepDoc.DataDefinition.FormulaFields("RepHead1").Text = "'" & Replace(MySysOptions.SysReports.ReportHeader1, "'", "''") & "'"
         ' The report must define the formula fields RepHead1 and RepHead2. Each value is wrapped
         ' in single quotes so the formula is a string literal.
-        MyRepDoc.DataDefinition.FormulaFields("RepHead2").Text = "'" & MySysOptions.SysReports.ReportHeader2 & "'"
+        MyRepDoc.DataDefinition.FormulaFields("RepHead2").Text = "'" & Replace(MySysOptions.SysReports.ReportHeader2, "'", "''") & "'"
 
         '       Set report Source
         CRV.ReportSource = MyRepDoc
@@ -45,13 +45,15 @@ Public Class ReportShow
         Try
             Dim fileInfo As New IO.FileInfo(ImageFilePath)
             Dim numBytes As Long = fileInfo.Length
-            Dim fs As New IO.FileStream(ImageFilePath, IO.FileMode.Open, IO.FileAccess.Read)
-            Dim br As New IO.BinaryReader(fs)
-            imageBytes = br.ReadBytes(Convert.ToInt32(numBytes))
-            numBytes = Nothing
-            fs.Close()
-            fs.Dispose()
-            br.Close()
+            Using fs As New IO.FileStream(ImageFilePath, IO.FileMode.Open, IO.FileAccess.Read)
+                Using br As New IO.BinaryReader(fs)
+                    imageBytes = br.ReadBytes(Convert.ToInt32(numBytes))
+                    numBytes = Nothing
+                    fs.Close()
+                    fs.Dispose()
+                    br.Close()
+                End Using
+            End Using
 
 
             Return imageBytes
