@@ -351,6 +351,8 @@ Module SysMain
             fgCol.DataType = GetType(Long)
             fgCol.DataMap = D
         Catch ex As Exception
+            If R IsNot Nothing Then R.Close()
+            If Dc Is Nothing Then Con.Close()
             SayErr(ex.Message)
             Exit Sub
         End Try
@@ -432,6 +434,7 @@ Module SysMain
             DC.Close()
             c.ResumeBinding()
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
         End Try
         If c.Splits(0).DisplayColumns.Count > 1 Then
@@ -846,6 +849,7 @@ Module SysMain
             Cmd.Dispose()
             DC.Close()
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
             Exit Sub
         End Try
@@ -862,6 +866,7 @@ Module SysMain
             Cmd.Dispose()
             DC.Close()
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
         End Try
     End Function
@@ -883,6 +888,7 @@ Module SysMain
             Cmd.Dispose()
             DC.Close()
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
         End Try
     End Function
@@ -902,6 +908,7 @@ Module SysMain
             Cmd.Dispose()
             DC.Close()
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
         End Try
     End Function
@@ -925,6 +932,7 @@ Module SysMain
             Cmd.Dispose()
             DC.Close()
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
         End Try
     End Function
@@ -936,12 +944,12 @@ Module SysMain
                 Dim arr() As String = FormulaValue.ToString.Split("‚"c)
                 For j = 0 To arr.Count - 1
                     If arr(j).Trim <> "" Then
-                        s &= " + '" & arr(j) & "' + ChrW(13) "
+                        s &= " + '" & arr(j).Replace("'", "''") & "' + ChrW(13) "
                     End If
                 Next
                 Cr.DataDefinition.FormulaFields(FormulaName).Text = s
             Else
-                Cr.DataDefinition.FormulaFields(FormulaName).Text = "'" & FormulaValue & "'"
+                Cr.DataDefinition.FormulaFields(FormulaName).Text = "'" & FormulaValue.ToString.Replace("'", "''") & "'"
             End If
         Else
             Cr.DataDefinition.FormulaFields(FormulaName).Text = FormulaValue
@@ -964,8 +972,10 @@ Module SysMain
                 End If
                 CR.Load(r)
                 comReportForm.AddItem(CR.SummaryInfo.ReportTitle & sComa & r)
+                CR.Close()
             End If
         Next
+        CR.Dispose()
         If comReportForm.ListCount > 0 Then
             comReportForm.Splits(0).DisplayColumns(1).Visible = False
             comReportForm.AddItem(sComa & 99)
@@ -1092,7 +1102,7 @@ Module SysMain
     End Function
 
     Public Sub SaveReportPrev(ByVal AllowedUsers As List(Of Integer), ByVal ReportID As Integer)
-        Dim DE As IDataAccess = GetDataEngin()
+        Dim DE As IDataAccess = GetDataEngin(True)
 
         Try
             DE.ExecuteData(String.Format("Delete From UsersReportsPrev Where ReportID={0}", ReportID), , True)
@@ -1101,7 +1111,7 @@ Module SysMain
             Next
             DE.CommitAndClose()
         Catch ex As Exception
-            DE.Rollback()
+            DE.RollbackAndClose()
             SayErr(Trans("Data not saved") & vbCrLf & ex.Message)
         End Try
 
