@@ -21,9 +21,9 @@ Module TranslationLib
                 Return nodeDic.Attributes.ItemOf("Value").Value
             End If
         Next
-        Dim srw As IO.StreamReader
-        srw = My.Computer.FileSystem.OpenTextFileReader("\MissedWords.txt")
-        srw.ReadLine()
+        Dim srw As IO.StreamWriter
+        srw = My.Computer.FileSystem.OpenTextFileWriter("\MissedWords.txt", True)
+        srw.WriteLine(s)
         srw.Close()
         Return s
     End Function
