@@ -141,6 +141,7 @@ Module SysMain
             DC.Close()
 
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
         End Try
 
@@ -160,6 +161,7 @@ Module SysMain
             DC.Close()
 
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
         End Try
 
@@ -179,6 +181,7 @@ Module SysMain
             DC.Close()
 
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
         End Try
 
@@ -708,6 +711,7 @@ Module SysMain
             DA.Dispose()
             DC.Close()
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
         End Try
     End Sub
@@ -774,6 +778,7 @@ Module SysMain
             Cmd.Dispose()
 
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
         End Try
     End Sub
@@ -804,6 +809,7 @@ Module SysMain
             DC.Close()
 
         Catch ex As Exception
+            DC.Close()
             SayErr(ex.Message)
         End Try
 
