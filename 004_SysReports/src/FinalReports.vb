@@ -179,6 +179,8 @@ Public Class FinalReports
         Catch ex As Exception
             SayErr(ex.Message)
             r = 0.0
+        Finally
+            cn.Close()
         End Try
 
         Return r

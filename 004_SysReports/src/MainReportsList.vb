@@ -527,6 +527,8 @@ Public Class MainReportsList
             End With
         Catch ex As Exception
             SayErr(ex.Message)
+        Finally
+            DbConn.Close()
         End Try
 
 
@@ -569,6 +571,8 @@ Public Class MainReportsList
         Catch ex As Exception
             SayErr(ex.Message)
             Exit Sub
+        Finally
+            DbConn.Close()
         End Try
         '-
         Dim iID As Integer
@@ -663,6 +667,8 @@ Public Class MainReportsList
 
         Catch ex As Exception
             SayErr(ex.Message)
+        Finally
+            DbConn.Close()
         End Try
     End Sub
 
@@ -779,6 +785,8 @@ Public Class MainReportsList
 
         Catch ex As Exception
             SayErr(ex.Message)
+        Finally
+            DbConn.Close()
         End Try
     End Sub
 
@@ -852,6 +860,8 @@ Public Class MainReportsList
 
         Catch ex As Exception
             SayErr(ex.Message)
+        Finally
+            DbConn.Close()
         End Try
 
     End Sub

@@ -186,6 +186,8 @@ Partial Public Class ReportFilter
             cn.Close()
         Catch ex As Exception
             SayErr(ex.Message)
+        Finally
+            cn.Close()
         End Try
     End Sub
 

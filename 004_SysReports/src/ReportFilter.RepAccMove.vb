@@ -208,6 +208,7 @@ Partial Public Class ReportFilter
             Dim SqlCon = New SqlClient.SqlConnection
             SqlCon.ConnectionString = SysDbConnection
             SqlCon.Open()
+            Try
             Dim myDbCom As SqlClient.SqlDataAdapter
             myDbCom = New SqlClient.SqlDataAdapter(Q1, SqlCon)
             ' The opening-balance part reuses @dm1, so each parameter is added once and serves
@@ -228,7 +229,9 @@ Partial Public Class ReportFilter
 
             SqlDt.Dispose()
             myDbCom.Dispose()
-            SqlCon.Close()
+            Finally
+                SqlCon.Close()
+            End Try
             Exit Sub
         End If
 
@@ -268,6 +271,8 @@ Partial Public Class ReportFilter
             SrcConn.Close()
         Catch ex As Exception
             SayErr(ex.Message)
+        Finally
+            SrcConn.Close()
         End Try
         Dim MyRepBrowser As New ReportGrid
         MyRepBrowser.MyRepCat = "AccMove"

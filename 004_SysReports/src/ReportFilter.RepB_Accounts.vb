@@ -104,6 +104,7 @@ Partial Public Class ReportFilter
         Dim SConn As New SqlConnection
         Dim SComm As New SqlCommand
         SConn.ConnectionString = SysDbConnection : SConn.Open() : SComm.Connection = SConn
+        Try
         Dim SDA As New SqlDataAdapter
         Dim MyDS As New DataSet, MyDT As New DataSet
         SDA = New SqlDataAdapter(cS, SConn)
@@ -198,7 +199,10 @@ Partial Public Class ReportFilter
                 .Show()
             End With
         End If
-        MyDT.Dispose() : SDA.Dispose() : SConn.Close()
+        MyDT.Dispose() : SDA.Dispose()
+        Finally
+        SConn.Close()
+        End Try
 
 
     End Sub

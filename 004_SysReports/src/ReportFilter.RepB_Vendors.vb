@@ -124,6 +124,7 @@ Partial Public Class ReportFilter
         DbConn.ConnectionString = SysDbConnection
 
         DbConn.Open()
+        Try
         DbCmd.Connection = DbConn
 
         Dim DbAdapter As New SqlDataAdapter
@@ -139,7 +140,7 @@ Partial Public Class ReportFilter
                 DbAdapter.SelectCommand.Parameters.AddWithValue("@Spec" & I, ItSpecs(I))
             End If
         Next
-        ' Fill runs outside any Try, so a query error leaves this method before either view opens.
+        ' Fill has no Catch, so a query error leaves this method before either view opens.
         DbAdapter.Fill(DbDs)
         RepDs = DbDs.Copy
 
@@ -349,6 +350,8 @@ Partial Public Class ReportFilter
         ' is closed. After the grid branch has already closed it, closing again has no effect.
         DbDs.Dispose()
         DbAdapter.Dispose()
+        Finally
         DbConn.Close()
+        End Try
     End Sub
 End Class

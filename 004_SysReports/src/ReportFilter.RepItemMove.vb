@@ -389,6 +389,7 @@ Partial Public Class ReportFilter
         Dim Sdbc As New SqlCommand
         Sdb.ConnectionString = SysDbConnection
         Sdb.Open()
+        Try
         Sdbc.Connection = Sdb
 
         Sdbc.CommandText = $"CREATE VIEW {VInvM} AS " & SqlCV
@@ -619,7 +620,9 @@ Partial Public Class ReportFilter
         Sda.Dispose()
         ' SqlConnection.Close can be called on an already closed connection without error, so this
         ' also runs after the grid path's earlier close.
+        Finally
         Sdb.Close()
+        End Try
     End Sub
 
 End Class
