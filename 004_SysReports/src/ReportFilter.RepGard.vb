@@ -484,7 +484,7 @@ Partial Public Class ReportFilter
                             SafeS(MyRow("TreeName5")),                          ' 19 String(50)
                             SafeS(MyRow("ItemName")),                           ' 20 String(100)
                             SafeS(MyRow("ItemSign")),                           ' 21 String(100)
-                            MyRow("ItemClassID"),                               ' 22 id
+                            SafeN(MyRow("ItemClassID")),                        ' 22 id
                             SafeS(MyRow("BarCode")),                            ' 23 String(30)
                             SafeS(MyRow("MainUnit")),                           ' 24 String(30)
                             SafeS(MyRow("SubUnit")),                            ' 25 String(30)
