@@ -300,11 +300,13 @@ Public Class FilterReportsTests
     ' and the linked row follows.
     <Theory>
     <InlineData("ItemMove", "vendor id", "Ve", "vendor name", "1=1|Vend=1")>
+    <InlineData("B_Vendors", "vendor id", "Sup", "vendor name", "5=5|Supplier=5")>
     <InlineData("ItemMove", "item sign", "Bre", "item name", "BR=BR|Bread=2")>
     <InlineData("FixedAssets", "asset sign", "Des", "asset name", "FA2=FA2|Desk=2")>
     Public Sub LookupRows(ByVal Cat As String, ByVal Key As String, ByVal Search As String, ByVal Linked As String, ByVal Result As String)
         StockData()
         Exec("Insert Into FixedAssets (ID, FaSign, Describtion) Values (1, 'FA1', 'Car'), (2, 'FA2', 'Desk')")
+        Exec("Insert Into Vendors (ID, Name) Values (5, 'Supplier')")
         Dim F = Run(Cat, Qr("X"))
         Dim Seen = Lookup(F, Key, Sub(H)
                                       H.txtSearch.Text = Search
