@@ -322,16 +322,18 @@ Public Class FilterReportsTests
 
 #Region "grid reports"
     ' AccMove: the account by its sign, moves from 05/02/2025: first one opening row with the balance before that date,
-    ' dated the day before, then the moves, debit first for a debit-nature account, with the other side's account.
+    ' dated the day before, then the moves, debit first for a debit-nature account, with the other side's account; the
+    ' last-entry time shows hours and minutes.
     <Fact>
     Public Sub GridAccMove()
         AccData()
-        Dim F = Run("AccMove", Qr("MoveDate", "AccName", "MasterNote", "OtherSideAccName", "Debit", "Credit"))
+        Exec("Update AccMoveBatch Set LastDatetime=@p0 Where ID=2", New DateTime(2025, 2, 10, 9, 5, 0))
+        Dim F = Run("AccMove", Qr("MoveDate", "AccName", "MasterNote", "OtherSideAccName", "Debit", "Credit", "LastDatetime"))
         Type(F, "acc sign", "CA")
         Type(F, "move date f", "05/02/2025")
         Dim G = Grid(F)
-        Assert.Equal("MoveDate:تاريخ القيد/تاريخ القيد AccName:اسم الحساب/اسم الحساب OtherSideAccName:الحساب المقابل/الحساب المقابل MasterNote:بيان السجل/بيان السجل Debit:مدين/مدين Credit:دائن/دائن", Heads(G))
-        Assert.Equal("2025/02/04|Cash||رصيد ماقبله|100|0 ; 2025/02/10|Cash|Sales|d|50|0 ; 2025/03/20|Cash|Bank|c|0|30", Cells(G))
+        Assert.Equal("MoveDate:تاريخ القيد/تاريخ القيد AccName:اسم الحساب/اسم الحساب OtherSideAccName:الحساب المقابل/الحساب المقابل MasterNote:بيان السجل/بيان السجل Debit:مدين/مدين Credit:دائن/دائن LastDatetime:تاريخ اخر تسجيل/تاريخ اخر تسجيل", Heads(G))
+        Assert.Equal("2025/02/04|Cash||رصيد ماقبله|100|0|2000/01/01  00:00 ; 2025/02/10|Cash|Sales|d|50|0|2025/02/10  09:05 ; 2025/03/20|Cash|Bank|c|0|30|", Cells(G))
         Assert.Empty(Boxes)
     End Sub
 
