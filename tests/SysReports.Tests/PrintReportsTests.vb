@@ -189,14 +189,15 @@ Public Class PrintReportsTests
 #End Region
 
 #Region "Rules"
-    ' ReportShow heads the report with Settings.xml's ReportsHeader (read at the start). A second Print while it is open
-    ' hands the default instance the new document, but its Load does not run again: the viewer keeps the first report.
-    ' Closing releases the document it holds; the next Print opens anew.
+    ' ReportShow heads the report with Settings.xml's ReportsHeader (read at the start), apostrophes kept. A second
+    ' Print while it is open hands the default instance the new document, but its Load does not run again: the viewer
+    ' keeps the first report. Closing releases the document it holds; the next Print opens anew.
     <Fact>
     Public Sub HeadersSecondPrintAndClose()
         Dim X As New XmlDocument
         X.Load(MySysPaths.SysSettings)
         X.SelectSingleNode("//Reports/ReportsHeader").Attributes("Header1").Value = "Acme"
+        X.SelectSingleNode("//Reports/ReportsHeader").Attributes("Header2").Value = "Ali's Store"
         X.Save(MySysPaths.SysSettings)
         MySysOptions.Initialize()
         AccData()
@@ -205,7 +206,7 @@ Public Class PrintReportsTests
         F.cmdPrint.PerformClick()
         Dim V = Viewer(), First = V.MyRepDoc
         Assert.Equal("0|0|20|21|30|31", Shown("MasterID"))
-        Assert.Equal({"RepFilterText: ت القيد من : 05/02/2025", "RepHead1: Acme", "RepHead2: "}, V.CRV.ShownFormulas)
+        Assert.Equal({"RepFilterText: ت القيد من : 05/02/2025", "RepHead1: Acme", "RepHead2: Ali's Store"}, V.CRV.ShownFormulas)
         Type(F, "move date f", "01/03/2025")
         F.cmdPrint.PerformClick()
         Assert.Same(V, Viewer())
