@@ -378,7 +378,8 @@ Public Class FilterReportsTests
         Assert.Empty(Boxes)
     End Sub
 
-    ' Gard: the stock of each item in a store (purchases in, sales out), split into units; one store only.
+    ' Gard: the stock of each item in a store (purchases in, sales out), split into units; one store only; an invoice
+    ' type without a sign leaves its item at 0.
     <Fact>
     Public Sub GridGard()
         StockData()
@@ -387,6 +388,10 @@ Public Class FilterReportsTests
         Type(F, "store id", "1")
         Assert.Equal("Main=1", Shown(F, "store name"))
         Assert.Equal("20|20|0|0|20|Main|Bread ; 2.45|2|5|4|2 / 5 / 4|Main|Apple", Cells(Grid(F)))
+        Exec("Insert Into InvMaster (ID, InvType, InvDate) Values (4, 50, @p0)", D("01/03/2025"))
+        Exec("Insert Into InvDetail (ID, InvID, StoreID, ItemID, Qty) Values (5, 4, 2, 1, 7)")
+        Type(F, "store id", "2")
+        Assert.Equal("-3|-3|0|0|-3|Side|Bread ; 0|0|0|0|0|Side|Apple", Cells(Grid(F)))
         Assert.Empty(Boxes)
     End Sub
 
