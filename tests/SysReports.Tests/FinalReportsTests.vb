@@ -115,7 +115,7 @@ Public Class FinalReportsTests
         T.Start()
     End Sub
 
-    ' Job 1: revenues left, expenses right, the net profit label; cost center 1 leaves the customer line on the balance
+    ' Gain: revenues left, expenses right, the net profit label; cost center 1 leaves the customer line on the balance
     ' side (profit 500) against sales 500 and salaries 200, so a gross profit row of 200 + 500 - 500 balances the left.
     <Fact>
     Public Sub Gain()
@@ -137,7 +137,7 @@ Public Class FinalReportsTests
         Assert.Empty(Boxes)
     End Sub
 
-    ' Job 2: liabilities left, assets right (the tree rolled up by codes), the profit beside the liabilities.
+    ' Balance: liabilities left, assets right (the tree rolled up by codes), the profit beside the liabilities.
     <Fact>
     Public Sub Balance()
         Dim F = Run("Balance")
@@ -161,7 +161,7 @@ Public Class FinalReportsTests
         Assert.Empty(Boxes)
     End Sub
 
-    ' Job 3: credit accounts left, debit right; the I tab's gross debit/credit, net columns and the totals row.
+    ' Trial balance: credit accounts left, debit right; the I tab's gross debit/credit, net columns and the totals row.
     <Fact>
     Public Sub TrialBalance()
         Dim F = Run("TrialBalance")
@@ -179,7 +179,7 @@ Public Class FinalReportsTests
         Assert.Empty(Boxes)
     End Sub
 
-    ' Job 4: filters and Show, show zeros at once, collapse depth, export, print preview, window dims kept.
+    ' Filters and Show, show zeros at once, collapse depth, export, print preview, window dims kept.
     <Fact>
     Public Sub FiltersExportPrintDims()
         Dim F = Run("Gain")
@@ -238,7 +238,7 @@ Public Class FinalReportsTests
         Assert.Empty(Boxes)
     End Sub
 
-    ' Job 5: the account's movements with a running balance (debit nature: debit - credit), a voucher from a movement, export.
+    ' AccMoves: the account's movements with a running balance (debit nature: debit - credit), a voucher from a movement, export.
     <Fact>
     Public Sub AccMovesAndVoucher()
         Dim F = Run("Balance")
