@@ -49,9 +49,6 @@ Public Class ReportShow
                 Using br As New IO.BinaryReader(fs)
                     imageBytes = br.ReadBytes(Convert.ToInt32(numBytes))
                     numBytes = Nothing
-                    fs.Close()
-                    fs.Dispose()
-                    br.Close()
                 End Using
             End Using
 
