@@ -90,6 +90,16 @@ namespace DataAcessLib
         }
 
         /// <summary>
+        /// A behavior other than None ends the transaction at the end of each call, so the next
+        /// call starts a new one.
+        /// </summary>
+        private SqlTransaction CallTransaction()
+        {
+            if (MyConnectionBehavior != ConBehavior.None && MyTrans.Connection == null) MyTrans = MyDc.BeginTransaction();
+            return MyTrans;
+        }
+
+        /// <summary>
         /// Date text becomes a CONVERT expression. Style 20 with time, style 103 (dd/MM/yyyy)
         /// without. Example: "2024-03-05 14:07" with AddTime gives '2024/03/05 14:07:00', and
         /// smalldatetime keeps minute precision.
@@ -121,7 +131,7 @@ namespace DataAcessLib
                 Cmd.Connection = MyDc;
                 // SqlClient throws if a command on a connection with a pending transaction is not
                 // given that transaction.
-                if(UseTransaction) Cmd.Transaction = MyTrans;
+                if(UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 DbReader = Cmd.ExecuteReader();
                 //Header 
@@ -158,18 +168,18 @@ namespace DataAcessLib
                 DbReader.Close();
                 RetData.Count = RetData.Data.Count;
                 RetData.FieldsCount = RetData.Header.Count();
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
             }
             catch (Exception ex)
             {
                 RetData.RetDataState = DataState.Error;
                 RetData.ErrorMessage = ex.Message;
+                DbReader?.Close();
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             } finally
             {
                 Cmd.Dispose();
-                // Any behavior other than None commits here, even after an error. The transaction
-                // is not restarted, so later transactional calls fail.
-                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
                 if (MyConnectionBehavior == ConBehavior.AutoClose) MyDc.Close();
             }
             return RetData;
@@ -183,7 +193,7 @@ namespace DataAcessLib
             ResultSet RetData = new ResultSet();
 
             SqlCommand Cmd = new SqlCommand();
-            SqlDataReader DbReader;
+            SqlDataReader DbReader = null;
             try
             {
                 if (MyDc.State == ConnectionState.Closed)
@@ -191,7 +201,7 @@ namespace DataAcessLib
                     MyDc.Open();
                 }
                 Cmd.Connection = MyDc;
-                if (UseTransaction) Cmd.Transaction = MyTrans;
+                if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 DbReader =await Cmd.ExecuteReaderAsync();
                 //Header 
@@ -225,17 +235,19 @@ namespace DataAcessLib
                 DbReader.Close();
                 RetData.Count = RetData.Data.Count;
                 RetData.FieldsCount = RetData.Header.Count();
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
             }
             catch (Exception ex)
             {
                 RetData.RetDataState = DataState.Error;
                 RetData.ErrorMessage = ex.Message;
+                DbReader?.Close();
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
             finally
             {
                 Cmd.Dispose();
-                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
                 if (MyConnectionBehavior == ConBehavior.AutoClose) MyDc.Close();
             }
             return RetData;
@@ -254,7 +266,7 @@ namespace DataAcessLib
             {
                 if (MyDc.State == ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
-                if (UseTransaction) Cmd.Transaction = MyTrans;
+                if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 Cmd.ExecuteNonQuery();
                 if (GetNewID)
@@ -274,7 +286,7 @@ namespace DataAcessLib
             {
                 RetValue.ExecState = DataState.Error;
                 RetValue.ErrorMessage = ex.Message;
-                // Ends the shared transaction, so later transactional calls fail.
+                // With ConBehavior.None this ends the shared transaction, so later transactional calls fail.
                 if (UseTransaction) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
@@ -297,7 +309,7 @@ namespace DataAcessLib
             {
                 if (MyDc.State == ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
-                if (UseTransaction) Cmd.Transaction = MyTrans;
+                if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 await Cmd.ExecuteNonQueryAsync();
                 if (GetNewID)
@@ -335,24 +347,24 @@ namespace DataAcessLib
             {
                 if (MyDc.State == ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
-                if (UseTransaction) Cmd.Transaction = MyTrans;
+                if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 object tmp = Cmd.ExecuteScalar();
                 RetValue.Data = tmp;
                 RetValue.ExecState = DataState.Ok;
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
             }
             catch (Exception ex)
             {
                 RetValue.Data = null;
                 RetValue.ExecState = DataState.Error;
                 RetValue.ErrorMessage = ex.Message;
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
             finally
             {
                 Cmd.Dispose();
-                // The commit sits in finally, so it also runs after a failed query.
-                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
                 if (MyConnectionBehavior == ConBehavior.AutoClose) MyDc.Close();
             }
             return RetValue;
@@ -368,23 +380,24 @@ namespace DataAcessLib
             {
                 if (MyDc.State == ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
-                if (UseTransaction) Cmd.Transaction = MyTrans;
+                if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 object tmp = await Cmd.ExecuteScalarAsync();
                 RetValue.Data = tmp;
                 RetValue.ExecState = DataState.Ok;
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
             }
             catch (Exception ex)
             {
                 RetValue.Data = null;
                 RetValue.ExecState = DataState.Error;
                 RetValue.ErrorMessage = ex.Message;
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
             finally
             {
                 Cmd.Dispose();
-                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
                 if (MyConnectionBehavior == ConBehavior.AutoClose) MyDc.Close();
             }
             return RetValue;

@@ -45,8 +45,8 @@ namespace DataAcessLib
             UseTransaction = _UseTransaction;
             MyDc.ConnectionString = MyConnectionString;
             MyDc.Open();
-            // MyTrans is only assigned here, so with UseTransaction false it stays null. Every use
-            // of it is guarded by UseTransaction.
+            // MyTrans is only assigned here and in CallTransaction, so with UseTransaction false it
+            // stays null. Every use of it is guarded by UseTransaction.
             if (_UseTransaction) MyTrans = MyDc.BeginTransaction();
 
         }
@@ -100,6 +100,16 @@ namespace DataAcessLib
         }
 
         /// <summary>
+        /// A behavior other than None ends the transaction at the end of each call, so the next
+        /// call starts a new one.
+        /// </summary>
+        private SqliteTransaction CallTransaction()
+        {
+            if (MyConnectionBehavior != ConBehavior.None && MyTrans.Connection == null) MyTrans = MyDc.BeginTransaction();
+            return MyTrans;
+        }
+
+        /// <summary>
         /// Builds an SQL Server CONVERT fragment around the date, for splicing into query text.
         /// Convert.ToDateTime parses with the current culture and throws on text it cannot read.
         /// Example: "2024-03-05" without AddTime gives " convert(smalldatetime,'05/03/2024',103) ",
@@ -135,7 +145,7 @@ namespace DataAcessLib
                 Cmd.Connection = MyDc;
                 // A command on a connection that has an open transaction must be enlisted in it,
                 // or the provider rejects it.
-                if (UseTransaction) Cmd.Transaction = MyTrans;
+                if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 DbReader = Cmd.ExecuteReader();
                 //Header 
@@ -174,21 +184,20 @@ namespace DataAcessLib
                 DbReader.Close();
                 RetData.Count = RetData.Data.Count;
                 RetData.FieldsCount = RetData.Header.Count();
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
             }
             catch (Exception ex)
             {
                 RetData.RetDataState = DataState.Error;
                 RetData.ErrorMessage = ex.Message;
+                DbReader?.Close();
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 // A new exception carrying only the message. The original type and stack trace are
                 // lost.
                 if (RaiseErr) throw new Exception(ex.Message);
             } finally
             {
                 Cmd.Dispose();
-                // With any behavior other than None, each call commits the shared transaction.
-                // Because MyTrans is never replaced, a later call under UseTransaction runs
-                // against a finished transaction and fails.
-                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
                 // The finally block runs on success and on error, so AutoClose closes the
                 // connection either way.
                 if (MyConnectionBehavior == ConBehavior.AutoClose) MyDc.Close();
@@ -205,7 +214,7 @@ namespace DataAcessLib
             ResultSet RetData = new ResultSet();
 
             SqliteCommand Cmd = new SqliteCommand();
-            SqliteDataReader DbReader;
+            SqliteDataReader DbReader = null;
             try
             {
                 if (MyDc.State == System.Data.ConnectionState.Closed)
@@ -213,7 +222,7 @@ namespace DataAcessLib
                     MyDc.Open();
                 }
                 Cmd.Connection = MyDc;
-                if (UseTransaction) Cmd.Transaction = MyTrans;
+                if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 DbReader = await Cmd.ExecuteReaderAsync();
                 //Header 
@@ -248,17 +257,19 @@ namespace DataAcessLib
                 DbReader.Close();
                 RetData.Count = RetData.Data.Count;
                 RetData.FieldsCount = RetData.Header.Count();
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
             }
             catch (Exception ex)
             {
                 RetData.RetDataState = DataState.Error;
                 RetData.ErrorMessage = ex.Message;
+                DbReader?.Close();
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
             finally
             {
                 Cmd.Dispose();
-                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
                 if (MyConnectionBehavior == ConBehavior.AutoClose) MyDc.Close();
             }
             return RetData;
@@ -279,7 +290,7 @@ namespace DataAcessLib
                 // AutoClose closes the connection after each call, so it is reopened here.
                 if (MyDc.State == System.Data.ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
-                if (UseTransaction) Cmd.Transaction = MyTrans;
+                if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 Cmd.ExecuteNonQuery();
                 if (GetNewID)
@@ -299,8 +310,8 @@ namespace DataAcessLib
             {
                 RetValue.ExecState = DataState.Error;
                 RetValue.ErrorMessage = ex.Message;
-                // Rollback also ends the shared transaction, so later transactional calls on this
-                // object fail.
+                // With ConBehavior.None, rollback also ends the shared transaction, so later
+                // transactional calls on this object fail.
                 if (UseTransaction) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
@@ -323,7 +334,7 @@ namespace DataAcessLib
             {
                 if (MyDc.State == System.Data.ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
-                if (UseTransaction) Cmd.Transaction = MyTrans;
+                if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 await Cmd.ExecuteNonQueryAsync();
                 if (GetNewID)
@@ -361,24 +372,24 @@ namespace DataAcessLib
             {
                 if (MyDc.State == System.Data.ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
-                if (UseTransaction) Cmd.Transaction = MyTrans;
+                if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 object tmp = Cmd.ExecuteScalar();
                 RetValue.Data = tmp;
                 RetValue.ExecState = DataState.Ok;
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
             }
             catch (Exception ex)
             {
                 RetValue.Data = null;
                 RetValue.ExecState = DataState.Error;
                 RetValue.ErrorMessage = ex.Message;
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
             finally
             {
                 Cmd.Dispose();
-                // Commits even after an error, as GetData does, because this sits in finally.
-                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
                 if (MyConnectionBehavior == ConBehavior.AutoClose) MyDc.Close();
             }
             return RetValue;
@@ -394,23 +405,24 @@ namespace DataAcessLib
             {
                 if (MyDc.State == System.Data.ConnectionState.Closed) MyDc.Open();
                 Cmd.Connection = MyDc;
-                if (UseTransaction) Cmd.Transaction = MyTrans;
+                if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
                 object tmp = await Cmd.ExecuteScalarAsync();
                 RetValue.Data = tmp;
                 RetValue.ExecState = DataState.Ok;
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
             }
             catch (Exception ex)
             {
                 RetValue.Data = null;
                 RetValue.ExecState = DataState.Error;
                 RetValue.ErrorMessage = ex.Message;
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
             finally
             {
                 Cmd.Dispose();
-                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
                 if (MyConnectionBehavior == ConBehavior.AutoClose) MyDc.Close();
             }
             return RetValue;

@@ -175,6 +175,19 @@ namespace DataAcessLib.Tests
         }
 
         [Fact]
+        public void AutoCommitTransaction_FailedCallsRollBack_AndLaterCallsRunInANewOne()
+        {
+            var db = new DataAccessSqlServer(cs, true, ConBehavior.AutoCommit);
+            Assert.Equal(DataState.Error, db.ExecuteScalar("INSERT INTO Items (Name) VALUES ('Lost'); SELECT x FROM Nope").ExecState);
+            Assert.Equal(DataState.Error, db.GetData("INSERT INTO Items (Name) VALUES ('Lost'); SELECT x FROM Nope").RetDataState);
+            Assert.Equal(DataState.Ok, db.GetData("SELECT * FROM Items").RetDataState);
+            Assert.Equal(DataState.Ok, db.ExecuteData("INSERT INTO Items (Name) VALUES ('Ink')").ExecState);
+            db.Close();
+            Assert.Equal(0, Count("WHERE Name = 'Lost'"));
+            Assert.Equal(1, Count("WHERE Name = 'Ink'"));
+        }
+
+        [Fact]
         public void DBDateFormat_FindsTheRightRow()
         {
             var db = new DataAccessSqlServer(cs);

@@ -212,6 +212,19 @@ namespace DataAcessLib.Tests
         }
 
         [Fact]
+        public void AutoCommitTransaction_FailedCallsRollBack_AndLaterCallsRunInANewOne()
+        {
+            var db = new DataAccessSqlite(cs, true, ConBehavior.AutoCommit);
+            Assert.Equal(DataState.Error, db.ExecuteScalar("insert into Items (Name) values ('Lost'); select x from Nope").ExecState);
+            Assert.Equal(DataState.Error, db.GetData("insert into Items (Name) values ('Lost'); select x from Nope").RetDataState);
+            Assert.Equal(DataState.Ok, db.GetData("select * from Items").RetDataState);
+            Assert.Equal(DataState.Ok, db.ExecuteData("insert into Items (Name) values ('Ink')").ExecState);
+            db.Close();
+            Assert.Equal(0, Count("where Name = 'Lost'"));
+            Assert.Equal(1, Count("where Name = 'Ink'"));
+        }
+
+        [Fact]
         public void DBDateFormat_DayFirstOrWithTime()
         {
             var db = new DataAccessSqlite(cs);
