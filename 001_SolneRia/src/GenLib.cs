@@ -160,9 +160,11 @@ namespace SolneRia
                         InsertNodeElement(xDoc.DocumentElement, sParNode.Substring(2), "");
                     }
 
-                    InsertNodeElement((XmlElement)xDoc.SelectSingleNode(sParNode), sChNode, "");
-
-                    xNode1 = xDoc.SelectSingleNode(xNode);
+                    // The new node is named without the predicate and gets the predicate's
+                    // attribute values, so the same path finds it next time.
+                    xNode1 = InsertNodeElement((XmlElement)xDoc.SelectSingleNode(sParNode), sChNode.Split('[')[0], "");
+                    foreach (Match m in Regex.Matches(sChNode, @"@(\w+)\s*=\s*'([^']*)'"))
+                        ((XmlElement)xNode1).SetAttribute(m.Groups[1].Value, m.Groups[2].Value);
                     XmlAttribute newAtt = xDoc.CreateAttribute(Att);
                     newAtt.Value = xValue;
                     xNode1.Attributes.Append(newAtt);
@@ -913,7 +915,19 @@ namespace SolneRia
         /// </summary>
         public static bool IsValidLocation(string LocationStr, string Sep = "-")
         {
-            return CoordinateValidator.Validate(SafeN(StrPart(LocationStr, 1, Sep)), SafeN(StrPart(LocationStr, 2, Sep)));
+            return CoordinateValidator.Validate(SafeN(LocationPart(LocationStr, 1, Sep)), SafeN(LocationPart(LocationStr, 2, Sep)));
+        }
+
+        /// <summary>
+        /// Part p (1 or 2) of a "lat{Sep}long" text. Either part may begin with a minus sign, so the
+        /// separator is looked for after the first character.
+        /// </summary>
+        internal static string LocationPart(string s, int p, string Sep)
+        {
+            s = s ?? "";
+            int i = s.Length > 0 ? s.IndexOf(Sep, 1, StringComparison.Ordinal) : -1;
+            if (i < 0) return p == 1 ? s : "";
+            return p == 1 ? s.Substring(0, i) : s.Substring(i + Sep.Length);
         }
 
         /// <summary>
@@ -940,14 +954,14 @@ namespace SolneRia
             if (StartPoint == null || EndPoint == null)
                 return -1;
 
-            string SL = GenLib.StrPart(StartPoint, 1, Sep);
-            string SlL = GenLib.StrPart(StartPoint, 2, Sep);
+            string SL = LocationPart(StartPoint, 1, Sep);
+            string SlL = LocationPart(StartPoint, 2, Sep);
 
             if (!(IsNumeric(SL) && IsNumeric(SlL)))
                 return -1;
 
-            string EL = GenLib.StrPart(EndPoint, 1, Sep);
-            string ElL = GenLib.StrPart(EndPoint, 2, Sep);
+            string EL = LocationPart(EndPoint, 1, Sep);
+            string ElL = LocationPart(EndPoint, 2, Sep);
 
             if (!(IsNumeric(EL) && IsNumeric(ElL)))
                 return -1;
@@ -961,8 +975,8 @@ namespace SolneRia
             if (!(CoordinateValidator.Validate(_SL, _SlL) && CoordinateValidator.Validate(_EL, _ElL) ))
                 return -1;
 
-            Coordinate c1 = new Coordinate { Latitude = Convert.ToDouble(GenLib.StrPart(StartPoint, 1, Sep)), Longitude = Convert.ToDouble(GenLib.StrPart(StartPoint, 2, Sep)) };
-            Coordinate c2 = new Coordinate { Latitude = Convert.ToDouble(GenLib.StrPart(EndPoint, 1, Sep)), Longitude = Convert.ToDouble(GenLib.StrPart(EndPoint, 2, Sep)) };
+            Coordinate c1 = new Coordinate { Latitude = Convert.ToDouble(LocationPart(StartPoint, 1, Sep)), Longitude = Convert.ToDouble(LocationPart(StartPoint, 2, Sep)) };
+            Coordinate c2 = new Coordinate { Latitude = Convert.ToDouble(LocationPart(EndPoint, 1, Sep)), Longitude = Convert.ToDouble(LocationPart(EndPoint, 2, Sep)) };
             return GeoCalculator.GetDistance(c1, c2, 2, DistanceUnit.Meters);
         }
 
@@ -1075,8 +1089,8 @@ namespace SolneRia
 
         public LocationInfo(string _Location, string _Sep = "-")
         {
-            Latitude = GenLib.SafeN(GenLib.StrPart(_Location, 1, _Sep));
-            Longitude = GenLib.SafeN(GenLib.StrPart(_Location, 2, _Sep));
+            Latitude = GenLib.SafeN(GenLib.LocationPart(_Location, 1, _Sep));
+            Longitude = GenLib.SafeN(GenLib.LocationPart(_Location, 2, _Sep));
         }
 
         public override string ToString()

@@ -44,6 +44,8 @@ namespace SolneRia.Tests
             Assert.Equal("z", GenLib.XmlGetAttValue(f, "//List/Item[@a='1']", "b"));
             Assert.Equal("new", GenLib.XmlGetAttValue(f, "//List/Item[@a='1']", "c"));
             Assert.Equal("300", GenLib.XmlGetAttValue(f, "//Dims/Form1", "W"));
+            GenLib.XmlSetAttValue(f, "//List/Item[@a='3']", "b", "w");
+            Assert.Equal("w", GenLib.XmlGetAttValue(f, "//List/Item[@a='3']", "b"));
         }
 
         [Fact]
@@ -129,6 +131,10 @@ namespace SolneRia.Tests
             Assert.Equal(d, GenLib.CalcDistance(new LocationInfo(51.5074, -0.1278), new LocationInfo(48.8566, 2.3522)));
             Assert.Equal(Math.Round(d, 2), d);
             Assert.Equal(-1, GenLib.CalcDistance("91-0", "0-0"));
+            // With the default minus separator, a part may carry its own minus sign.
+            Assert.Equal(d, GenLib.CalcDistance("51.5074--0.1278", "48.8566-2.3522"));
+            Assert.True(GenLib.IsValidLocation("-33.9-18.4"));
+            Assert.Equal("51.5--0.12", new LocationInfo(new LocationInfo(51.5, -0.12).ToString()).ToString());
 
             var li = new LocationInfo("51.5-0.12");
             Assert.True(li.IsAvailable);
