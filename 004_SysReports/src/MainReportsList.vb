@@ -632,6 +632,8 @@ Public Class MainReportsList
 
             With DbCmd
                 .Connection = DbConn
+                ' One transaction, so a failure leaves the stored list as it was.
+                .Transaction = DbConn.BeginTransaction()
                 ' The table is emptied and rebuilt from the grid. The tree shape is stored only as
                 ' insert order plus TreeLevel, and LoadReportsTree rebuilds it from the rows in
                 ' the order they are read.
@@ -639,6 +641,7 @@ Public Class MainReportsList
                 .ExecuteNonQuery()
 
                 Dim iRepID As Integer
+                Dim NewIDs As New List(Of Integer)
 
                 ' Row 0 is the root that LoadReportsTree always creates, so it is never stored.
                 For i = 1 To fgReports.Rows.Count - 1
@@ -657,7 +660,26 @@ Public Class MainReportsList
                     ' later permission copy and paste use the stored ID.
                     .CommandText = "Select @@Identity"
                     iRepID = .ExecuteScalar
-                    fgReports(i, "RepID") = iRepID
+                    NewIDs.Add(iRepID)
+
+                    ' The report's permission rows follow it to its new ID, marked negative until
+                    ' every report is renumbered.
+                    .CommandText = "Update UsersReportsPrev Set ReportID=-@NewID Where ReportID=@OldID"
+                    .Parameters.Clear()
+                    .Parameters.AddWithValue("@NewID", iRepID)
+                    .Parameters.AddWithValue("@OldID", Val(fgReports(i, "RepID")))
+                    .ExecuteNonQuery()
+                Next
+
+                ' Rows of deleted reports are dropped, so no new report takes them over.
+                .CommandText = "Delete From UsersReportsPrev Where ReportID>0"
+                .ExecuteNonQuery()
+                .CommandText = "Update UsersReportsPrev Set ReportID=-ReportID"
+                .ExecuteNonQuery()
+                .Transaction.Commit()
+
+                For i = 1 To fgReports.Rows.Count - 1
+                    fgReports(i, "RepID") = NewIDs(i - 1)
                 Next
 
                 .Dispose()

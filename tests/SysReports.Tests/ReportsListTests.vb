@@ -302,6 +302,7 @@ Public Class ReportsListTests
         AddRep("A", "AccMove", 2, "1‚AccMove.rpt", "1‚AccName")
         AddRep("B", "Gard", 2)
         AddRep("T", "TrialBalance", 1)
+        Exec("Insert Into UsersReportsPrev (UserID, ReportID, Prev) Values (2, 3, 1), (3, 4, 1)")
         Dim F = Open()
         CtrlD(F)
         F.cmdDesign.PerformClick()
@@ -317,6 +318,8 @@ Public Class ReportsListTests
         Assert.Equal({"1 G node", "2 H node", "2 B Gard", "2 A AccMove 1‚AccMove.rpt 1‚AccName", "1 T TrialBalance"}, OnScreen)
         Assert.Equal(OnScreen, Stored())
         Assert.Equal({"1", "2", "3", "4", "5"}, Enumerable.Range(1, 5).Select(Function(i) CStr(F.fgReports(i, "RepID"))))
+        ' B keeps ID 3; T, renumbered from 4 to 5, keeps its user.
+        Assert.Equal({"3", "5"}, {CStr(Exec("Select ReportID From UsersReportsPrev Where UserID=2")), CStr(Exec("Select ReportID From UsersReportsPrev Where UserID=3"))})
         F.Close()
         Assert.Equal(OnScreen, Shown(Open()))
     End Sub
