@@ -924,7 +924,7 @@ Public Class ReportGrid
 
     ''' <summary>
     ''' Shows statistics for the current column, computed only while the data tab is selected. fIx
-    ''' counts the rows below the two fixed header rows.
+    ''' counts the data rows below the two fixed header rows; subtotal rows (nodes) are left out.
     ''' </summary>
     Private Sub UpdateColInfoGrid()
         If FormIsLoading Then Exit Sub
@@ -933,7 +933,8 @@ Public Class ReportGrid
             Exit Sub
         End If
 
-        Dim fIx As Integer = fgReport.Rows.Count - 2
+        Dim DataRows = Enumerable.Range(2, fgReport.Rows.Count - 2).Where(Function(r) Not fgReport.Rows(r).IsNode).ToList()
+        Dim fIx As Integer = DataRows.Count
         fgDataInfo.AddItem("العدد" & vbTab & fIx)
         Dim CIx As Integer = fgReport.Col
         Dim FdName As String = fgReport.Cols(CIx).Name
@@ -943,11 +944,11 @@ Public Class ReportGrid
 
             Case "n"
                 Dim Fmin As Double, Fmax As Double, fTotal As Double
-                If fgReport.Rows.Count > 2 Then
-                    Fmin = Val(fgReport(2, CIx))
-                    Fmax = Val(fgReport(2, CIx))
+                If fIx > 0 Then
+                    Fmin = Val(fgReport(DataRows(0), CIx))
+                    Fmax = Val(fgReport(DataRows(0), CIx))
                 End If
-                For i As Integer = 2 To fgReport.Rows.Count - 1
+                For Each i As Integer In DataRows
                     fTotal += Val(fgReport(i, CIx))
                     Fmax = Math.Max(Fmax, Val(fgReport(i, CIx)))
                     Fmin = Math.Min(Fmin, Val(fgReport(i, CIx)))
@@ -964,11 +965,11 @@ Public Class ReportGrid
             Case "d"
                 Dim Dmin As String, Dmax As String
                 Dim Strvar As String
-                If fgReport.Rows.Count > 2 Then
-                    Dmin = fgReport(2, CIx)
-                    Dmax = fgReport(2, CIx)
+                If fIx > 0 Then
+                    Dmin = fgReport(DataRows(0), CIx)
+                    Dmax = fgReport(DataRows(0), CIx)
                 End If
-                For i As Integer = 2 To fgReport.Rows.Count - 1
+                For Each i As Integer In DataRows
                     Strvar = fgReport(i, CIx)
                     If IsDate(Strvar) Then
                         If IsDate(Dmax) Then
@@ -995,7 +996,7 @@ Public Class ReportGrid
                 fgDataInfo.AddItem("المجال - يوم" & vbTab & Drange)
             Case "b"
                 Dim fYes As Integer
-                For i As Integer = 2 To fgReport.Rows.Count - 1
+                For Each i As Integer In DataRows
                     ' FillReportData shows a true value as "X".
                     If fgReport(i, CIx) = "X" Then fYes += 1
                 Next

@@ -210,6 +210,14 @@ Public Class ReportGridTests
         Assert.Equal("6 180 30 100 0", Stat())
         G.fgReport.Col = G.fgReport.Cols("MoveDate").Index
         Assert.Equal("6 2025/02/01 2025/03/20 47", Stat())
+        ' Subtotal rows of a grouping are not data rows.
+        Dim Tabs = CType(G.c1tpDataInfo.Parent, C1.Win.C1Command.C1DockingTab)
+        Tabs.SelectedIndex = 0 ' the layout designer
+        G.cmdNewForm.PerformClick()
+        Prop(G, "Gr1Field", "معرف الصفحة") : Prop(G, "Gr1CalcField", "مدين") : Prop(G, "Gr1CalcType", "مجموع")
+        Tabs.SelectedTab = G.c1tpDataInfo
+        G.fgReport.Col = G.fgReport.Cols("Debit").Index
+        Assert.Equal("6 180 30 100 0", Stat())
         Exec("Update Customers Set PayCashFlag = 1")
         Exec("Insert Into Customers (ID, Name) Values (2, 'Sara'), (3, 'Hana')")
         Dim C = Grid("1‚CustID‚CustName‚PayCashFlag", "B_Customers")
