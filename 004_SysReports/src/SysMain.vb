@@ -128,7 +128,7 @@ Module SysMain
 
     End Sub
 
-    Public Function DbGetData(ByVal S As String) As VariantType
+    Public Function DbGetData(ByVal S As String) As Object
         Dim DC As SqlConnection = New SqlConnection, Cmd As New SqlCommand
 
         Try
