@@ -270,10 +270,10 @@ namespace Imaging.Framework
                     ? view.GetElementRect(_shape, false, true)
                     : _shape.GetBoundsRelativeTo(null, false, true);
                 rc = owner.RectangleToScreen(rc);
+                Bounds = rc;
                 // Clips the region to the element's current visible screen rectangle; the region
                 // can only shrink over the fade.
                 Region.Intersect(RectangleToClient(rc));
-                Bounds = rc;
 
                 // set opacity, avoid Win64 argument errors
                 try

@@ -93,6 +93,37 @@ namespace ImagingFramework.Tests
         }
 
         [Fact]
+        public void FadeOverlay_KeepsTheRegionOfAnElementAwayFromTheScreenOrigin()
+        {
+            var item = new PanelElement(new TextStyle { HoverStyle = new TextStyle() });
+            Element inner = Box(10, 10);
+            item.Children.Add(inner);
+            var root = new PanelElement();
+            root.Children.Add(item);
+
+            using (var form = new Form { ClientSize = new Size(200, 120), StartPosition = FormStartPosition.Manual, Location = new Point(300, 200) })
+            {
+                var view = new XView { Dock = DockStyle.Fill };
+                form.Controls.Add(view);
+                view.Element = root;
+                // a hosted control adds a closed figure, which Mono needs to intersect the region
+                view.Controls.Add(new Control { Tag = inner });
+                form.Show();
+                root.SetSize(new Size(200, 120));
+                item.SetSize(new Size(60, 20));
+                item.SetLocation(new Point(50, 40));
+                view.DrawToBitmap(new Bitmap(200, 120), new Rectangle(0, 0, 200, 120));
+
+                new FadeOverlayManager(view).UpdateFade(item);
+                using (Form overlay = form.OwnedForms.Single())
+                {
+                    Assert.Equal(view.RectangleToScreen(new Rectangle(50, 40, 60, 20)), overlay.Bounds);
+                    Assert.True(overlay.Region.IsVisible(30, 10));
+                }
+            }
+        }
+
+        [Fact]
         public void StackLayout_PlacesChildrenInOrderWithTheGapAndAlignsThem()
         {
             var row = Layout(new HorizontalStackLayout(new TextStyle { FixedSize = new Size(5, 0) }), -1, -1, Box(20, 10), Box(30, 15));
