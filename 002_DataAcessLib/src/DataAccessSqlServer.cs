@@ -58,17 +58,18 @@ namespace DataAcessLib
             MyDc.Close();
         }
         /// <summary>
-        /// Commit errors are ignored so the close always happens.
+        /// A transaction already ended by an earlier call has nothing to commit. A failed commit
+        /// still closes the connection and is thrown to the caller.
         /// </summary>
         public void CommitAndClose()
         {
-            if (UseTransaction)
+            if (UseTransaction && MyTrans.Connection != null)
             {
                 try
                 {
                     MyTrans.Commit();
                 }
-                catch (Exception){ }
+                catch (Exception){ MyDc.Close(); throw; }
             }
 
             MyDc.Close();
@@ -268,15 +269,14 @@ namespace DataAcessLib
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
-                Cmd.ExecuteNonQuery();
+                if (!GetNewID) Cmd.ExecuteNonQuery();
                 if (GetNewID)
                 {
-                    // @@Identity gives the last identity made in this session in any table, so an
-                    // insert made by a trigger is reported instead of the row this statement
-                    // inserted.
-                    Cmd.CommandText = "Select @@Identity";
+                    // SCOPE_IDENTITY() in the same batch gives the identity this statement made; an
+                    // insert made by a trigger is in another scope and is not reported.
+                    Cmd.CommandText = Sql + "\r\nSelect SCOPE_IDENTITY()";
                     // Convert.ToInt32 throws if no identity exists yet (DBNull) or the value
-                    // exceeds int. That path reports Error and rolls back.
+                    // exceeds int. That path reports Error, and rolls back unless the behavior is None.
                     RetValue.NewID = Convert.ToInt32(Cmd.ExecuteScalar());
                 }
                 if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
@@ -286,8 +286,8 @@ namespace DataAcessLib
             {
                 RetValue.ExecState = DataState.Error;
                 RetValue.ErrorMessage = ex.Message;
-                // With ConBehavior.None this ends the shared transaction, so later transactional calls fail.
-                if (UseTransaction) MyTrans.Rollback();
+                // With ConBehavior.None the shared transaction stays open for the caller to end.
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
             finally
@@ -311,10 +311,10 @@ namespace DataAcessLib
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
-                await Cmd.ExecuteNonQueryAsync();
+                if (!GetNewID) await Cmd.ExecuteNonQueryAsync();
                 if (GetNewID)
                 {
-                    Cmd.CommandText = "Select @@Identity";
+                    Cmd.CommandText = Sql + "\r\nSelect SCOPE_IDENTITY()";
                     RetValue.NewID = Convert.ToInt32(await Cmd.ExecuteScalarAsync());
                 }
                 if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
@@ -324,7 +324,7 @@ namespace DataAcessLib
             {
                 RetValue.ExecState = DataState.Error;
                 RetValue.ErrorMessage = ex.Message;
-                if (UseTransaction) MyTrans.Rollback();
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
             finally

@@ -63,12 +63,12 @@ namespace DataAcessLib
             MyDc.Close();
         }
         /// <summary>
-        /// Errors from the commit are swallowed so the connection is always closed, even if the
-        /// transaction was already committed by an earlier call.
+        /// A transaction already committed by an earlier call is not committed again. A failed
+        /// commit still closes the connection and is thrown to the caller.
         /// </summary>
         public void CommitAndClose()
         {
-            if (UseTransaction)
+            if (UseTransaction && MyTrans.Connection != null)
             {
                 try
                 {
@@ -76,13 +76,15 @@ namespace DataAcessLib
                 }
                 catch (Exception)
                 {
+                    MyDc.Close();
+                    throw;
                 }
             }
 
             MyDc.Close();
         }
         /// <summary>
-        /// Errors from the rollback are swallowed, as in CommitAndClose, so Close always runs.
+        /// Errors from the rollback are swallowed, so Close always runs.
         /// </summary>
         public void RollbackAndClose()
         {
@@ -110,18 +112,18 @@ namespace DataAcessLib
         }
 
         /// <summary>
-        /// Builds an SQL Server CONVERT fragment around the date, for splicing into query text.
+        /// Builds an SQLite datetime() fragment around the date, for splicing into query text.
         /// Convert.ToDateTime parses with the current culture and throws on text it cannot read.
-        /// Example: "2024-03-05" without AddTime gives " convert(smalldatetime,'05/03/2024',103) ",
-        /// day first to match style 103.
+        /// Example: "2024-03-05" without AddTime gives " datetime('2024-03-05') ", which is
+        /// '2024-03-05 00:00:00', the form stored dates take.
         /// </summary>
         public string DBDateFormat(string dt, bool AddTime = false)
         {
             if (AddTime)
             {
-                return string.Format(" convert(smalldatetime,'{0:yyyy/MM/dd HH:mm:ss}',20) ", Convert.ToDateTime(dt));
+                return string.Format(" datetime('{0:yyyy-MM-dd HH:mm:ss}') ", Convert.ToDateTime(dt));
             }
-            return string.Format(" convert(smalldatetime,'{0:dd/MM/yyyy}',103) ", Convert.ToDateTime(dt));
+            return string.Format(" datetime('{0:yyyy-MM-dd}') ", Convert.ToDateTime(dt));
         }
         /// <summary>
         /// Reads every row into memory. State is Ok when there are rows, Empty when there are none,
@@ -298,7 +300,7 @@ namespace DataAcessLib
                     Cmd.CommandText = "Select last_insert_rowid()";
                     // Convert.ToInt32 throws OverflowException once the rowid exceeds int range.
                     // That is caught, the call is reported as Error, and the insert is rolled back
-                    // when a transaction is in use.
+                    // when a transaction is in use with a behavior other than None.
                     RetValue.NewID = Convert.ToInt32(Cmd.ExecuteScalar());
                 }
                 // The commit happens inside try, so a failed commit is handled by the rollback
@@ -310,9 +312,8 @@ namespace DataAcessLib
             {
                 RetValue.ExecState = DataState.Error;
                 RetValue.ErrorMessage = ex.Message;
-                // With ConBehavior.None, rollback also ends the shared transaction, so later
-                // transactional calls on this object fail.
-                if (UseTransaction) MyTrans.Rollback();
+                // With ConBehavior.None the shared transaction stays open for the caller to end.
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
             finally
@@ -349,7 +350,7 @@ namespace DataAcessLib
             {
                 RetValue.ExecState = DataState.Error;
                 RetValue.ErrorMessage = ex.Message;
-                if (UseTransaction) MyTrans.Rollback();
+                if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Rollback();
                 if (RaiseErr) throw new Exception(ex.Message);
             }
             finally

@@ -161,6 +161,13 @@ namespace DataAcessLib.Tests
             t2.RollbackAndClose();
             Assert.Equal(1, Count("WHERE Name = 'Kept'"));
             Assert.Equal(0, Count("WHERE Name = 'Dropped'"));
+            // A failed statement leaves the shared transaction to the caller.
+            var t3 = new DataAccessSqlServer(cs, true);
+            t3.ExecuteData("INSERT INTO Items (Name) VALUES ('Kept')");
+            Assert.Equal(DataState.Error, t3.ExecuteData("INSERT INTO Nope VALUES (1)").ExecState);
+            Assert.Equal(DataState.Ok, t3.ExecuteData("INSERT INTO Items (Name) VALUES ('Kept')").ExecState);
+            t3.CommitAndClose();
+            Assert.Equal(3, Count("WHERE Name = 'Kept'"));
         }
 
         [Fact]

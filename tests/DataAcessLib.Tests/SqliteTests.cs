@@ -202,13 +202,27 @@ namespace DataAcessLib.Tests
         }
 
         [Fact]
-        public void FailedStatementInTransaction_RollsBackTheWholeTransaction()
+        public void FailedStatementInTransaction_LeavesTheTransactionToTheCaller()
         {
             var db = new DataAccessSqlite(cs, true);
             db.ExecuteData("insert into Items (Name) values ('Ink')");
             Assert.Equal(DataState.Error, db.ExecuteData("insert into Nope values (1)").ExecState);
-            db.Close();
-            Assert.Equal(2, Count());
+            Assert.Equal(DataState.Ok, db.ExecuteData("insert into Items (Name) values ('Ink')").ExecState);
+            db.Commit();
+            Assert.Equal(DataState.Error, db.ExecuteData("insert into Nope values (1)").ExecState);
+            db.CommitAndClose();
+            Assert.Equal(2, Count("where Name = 'Ink'"));
+        }
+
+        [Fact]
+        public void FailedCommit_IsThrownAndTheConnectionClosed()
+        {
+            new DataAccessSqlite(cs).ExecuteData("create table Lines (ID integer, ItemID int references Items(ID) deferrable initially deferred)");
+            var db = new DataAccessSqlite(cs + ";Foreign Keys=True", true);
+            Assert.Equal(DataState.Ok, db.ExecuteData("insert into Lines values (1, 99)").ExecState);
+            Assert.ThrowsAny<Exception>(() => db.CommitAndClose());
+            Assert.Equal(ConnectionState.Closed, db.MyDc.State);
+            Assert.Equal(0L, new DataAccessSqlite(cs).ExecuteScalar("select count(*) from Lines").Data);
         }
 
         [Fact]
@@ -225,11 +239,11 @@ namespace DataAcessLib.Tests
         }
 
         [Fact]
-        public void DBDateFormat_DayFirstOrWithTime()
+        public void DBDateFormat_FindsTheRightRow()
         {
             var db = new DataAccessSqlite(cs);
-            Assert.Equal(" convert(smalldatetime,'05/03/2024',103) ", db.DBDateFormat("05/03/2024"));
-            Assert.Equal(" convert(smalldatetime,'2024/03/05 14:07:00',20) ", db.DBDateFormat("05/03/2024 14:07", true));
+            Assert.Equal("Pen", db.ExecuteScalar("select Name from Items where Dt >= " + db.DBDateFormat("05/03/2024") + " and Dt < " + db.DBDateFormat("06/03/2024")).ValueString());
+            Assert.Equal("Pen", db.ExecuteScalar("select Name from Items where Dt = " + db.DBDateFormat("05/03/2024 14:07", true)).ValueString());
         }
     }
 }
