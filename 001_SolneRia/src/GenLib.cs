@@ -243,8 +243,7 @@ namespace SolneRia
             }
             else
             {
-                x.ReadToFollowing(Key1);
-                if (x.EOF)
+                if (!x.ReadToDescendant(Key1))
                 {
                     x.Close();
                     return DefaultValue;
@@ -253,8 +252,7 @@ namespace SolneRia
                 {
                     if (!string.IsNullOrEmpty(Key2))
                     {
-                        x.ReadToFollowing(Key2);
-                        if (x.EOF)
+                        if (!x.ReadToDescendant(Key2))
                         {
                             x.Close();
                             return DefaultValue;
@@ -615,8 +613,8 @@ namespace SolneRia
                 cs.FlushFinalBlock();
                 return Convert.ToBase64String(ms.ToArray());
             }
-            catch (Exception ex)
-            { return ex.Message; }
+            catch (Exception)
+            { throw; }
         }
 
         public static string Decrypt(string strText, string sDecrKey)
@@ -640,8 +638,8 @@ namespace SolneRia
                 Encoding encoding = System.Text.Encoding.UTF8;
                 return encoding.GetString(ms.ToArray());
             }
-            catch (Exception e)
-            { return e.Message; }
+            catch (Exception)
+            { return ""; }
         }
 
         #endregion

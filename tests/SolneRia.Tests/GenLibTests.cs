@@ -60,6 +60,8 @@ namespace SolneRia.Tests
             Assert.Equal("ann", GenLib.GetSetting(f, "General", "LastUserName"));
             Assert.Equal("120", GenLib.GetSetting(f, "Grid", "Cols", "Width"));
             Assert.Equal("20", GenLib.GetSetting(f, "Grid", "Cols", "Height"));
+            Assert.Equal("none", GenLib.GetSetting(f, "General", "Cols", "Width", "none"));
+            Assert.Equal("none", GenLib.GetSetting(f, "General", "LastUserName", "Width", "none"));
 
             Assert.True(GenLib.CheckSettingItem(f, "//Settings", "DefAcc", "AccID,;BankRate,0"));
             Assert.Equal("0", GenLib.XmlGetAttValue(f, "//Settings/DefAcc", "BankRate"));
@@ -202,7 +204,9 @@ namespace SolneRia.Tests
         public void Decrypt_WithWrongKey_DoesNotGiveText()
         {
             string enc = GenLib.Encrypt("secret text", "12345678");
-            Assert.NotEqual("secret text", GenLib.Decrypt(enc, "87654321"));
+            Assert.Equal("", GenLib.Decrypt(enc, "87654321"));
+            Assert.Equal("", GenLib.Decrypt("not base64", "12345678"));
+            Assert.ThrowsAny<Exception>(() => GenLib.Encrypt("secret text", "1234"));
         }
 
         [Theory]
