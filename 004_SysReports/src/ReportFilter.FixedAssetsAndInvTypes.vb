@@ -24,10 +24,10 @@ Partial Public Class ReportFilter
         f_DateF = igMainFilter.GetRowValue("date f")
         f_DateT = igMainFilter.GetRowValue("date t")
         Dim FilterText As String
-        Dim AccDepDateWhr1 As String = ""
+        Dim AccDepDateWhr1 As String = " And (1=0) "
         Dim AccDepDateWhr2 As String = ""
         ' Only a start date bounds the first sum, giving depreciation before the range; the second
-        ' sum takes both bounds. With no start date the first sum covers every date.
+        ' sum takes both bounds. With no start date nothing lies before the range, so the first sum is empty.
         If f_DateF <> "" Or f_DateT <> "" Then
             If f_DateF <> "" Then AccDepDateWhr1 = " And AccMoveBatch.Date<" & GeneralLib.DBDateFormat(f_DateF, False) & " "
             If f_DateF <> "" Then AccDepDateWhr2 = AccDepDateWhr2 & " And AccMoveBatch.Date>=" & GeneralLib.DBDateFormat(f_DateF, False) & " "

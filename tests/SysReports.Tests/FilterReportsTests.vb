@@ -438,6 +438,7 @@ Public Class FilterReportsTests
         Exec("Insert Into FixedAssets (ID, FaSign, Describtion, AssetLife, OriginalValue, AssetState, AssetAccID) Values (1, 'FA1', 'Car', 8, 1000, 1, 3), (2, 'FA2', 'Desk', 0, 200, 4, 0)")
         Exec("Insert Into AssetsDep (ID, AssetID, DepVal, BatchID) Values (1, 1, 100, 1), (2, 1, 50, 3)")
         Dim F = Run("FixedAssets", Qr("FaSign", "Describtion", "FaAccName", "AssetLife", "AccDepVal1", "AccDepVal2", "LastDeprDate", "AssetState"))
+        Assert.Equal("FA1|Car|Bank|12.5|0|150|2025/03/20|تحت الاستخدام ; FA2|Desk||0|0|0|1900/01/01|تم البيع", Cells(Grid(F)))
         Type(F, "date f", "05/02/2025")
         Assert.Equal("FA1|Car|Bank|12.5|100|50|2025/03/20|تحت الاستخدام ; FA2|Desk||0|0|0|1900/01/01|تم البيع", Cells(Grid(F)))
         Pick(F, "asset state", "تحت الاستخدام")
