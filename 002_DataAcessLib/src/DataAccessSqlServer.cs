@@ -269,7 +269,6 @@ namespace DataAcessLib
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
-                if (!GetNewID) Cmd.ExecuteNonQuery();
                 if (GetNewID)
                 {
                     // SCOPE_IDENTITY() in the same batch gives the identity this statement made; an
@@ -279,6 +278,7 @@ namespace DataAcessLib
                     // exceeds int. That path reports Error, and rolls back unless the behavior is None.
                     RetValue.NewID = Convert.ToInt32(Cmd.ExecuteScalar());
                 }
+                else Cmd.ExecuteNonQuery();
                 if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
                 RetValue.ExecState = DataState.Ok;
             }
@@ -311,12 +311,12 @@ namespace DataAcessLib
                 Cmd.Connection = MyDc;
                 if (UseTransaction) Cmd.Transaction = CallTransaction();
                 Cmd.CommandText = Sql;
-                if (!GetNewID) await Cmd.ExecuteNonQueryAsync();
                 if (GetNewID)
                 {
                     Cmd.CommandText = Sql + "\r\nSelect SCOPE_IDENTITY()";
                     RetValue.NewID = Convert.ToInt32(await Cmd.ExecuteScalarAsync());
                 }
+                else await Cmd.ExecuteNonQueryAsync();
                 if (UseTransaction && MyConnectionBehavior != ConBehavior.None) MyTrans.Commit();
                 RetValue.ExecState = DataState.Ok;
             }
